@@ -1,0 +1,13 @@
+using System.Runtime.Serialization;
+using ServiceStack.ServiceHost;
+
+namespace tortatra.cms.dto
+    {
+    /// <summary>
+    /// Declares no members beyond WebServiceResponse.
+    /// </summary>
+    [DataContract]
+    public class CmsApplicationStatusAddResponse : WebServiceResponse
+        {
+        }
+    }

@@ -1,0 +1,13 @@
+using System.Runtime.Serialization;
+
+namespace tortatra.cms.dto;
+
+/// <summary>
+/// Returns the message ID, whether supplied or created.
+/// </summary>
+[DataContract]
+public class MessageSendTextResponse : WebServiceResponse
+{
+    [DataMember(Order = 1)]
+    public string MessageId { get; set; }
+}

@@ -1,0 +1,265 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ArdopSetup
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ArdopSetup))
+        Me.txtDataPort = New System.Windows.Forms.TextBox()
+        Me.Label16 = New System.Windows.Forms.Label()
+        Me.Label15 = New System.Windows.Forms.Label()
+        Me.nudCommandPort = New System.Windows.Forms.NumericUpDown()
+        Me.chkMorseCodeId = New System.Windows.Forms.CheckBox()
+        Me.btnCancel = New System.Windows.Forms.Button()
+        Me.btnUpdate = New System.Windows.Forms.Button()
+        Me.Label12 = New System.Windows.Forms.Label()
+        Me.nudDriveLevel = New System.Windows.Forms.NumericUpDown()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.cmbBandwidth = New System.Windows.Forms.ComboBox()
+        Me.txtTNCAddress = New System.Windows.Forms.TextBox()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.chkShowARDOP = New System.Windows.Forms.CheckBox()
+        Me.nudNumCallTries = New System.Windows.Forms.NumericUpDown()
+        Me.Label4 = New System.Windows.Forms.Label()
+        CType(Me.nudCommandPort, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.nudDriveLevel, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.nudNumCallTries, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'txtDataPort
+        '
+        Me.txtDataPort.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
+        Me.txtDataPort.Enabled = False
+        Me.txtDataPort.Location = New System.Drawing.Point(333, 101)
+        Me.txtDataPort.MaxLength = 2
+        Me.txtDataPort.Name = "txtDataPort"
+        Me.txtDataPort.Size = New System.Drawing.Size(73, 20)
+        Me.txtDataPort.TabIndex = 5
+        Me.txtDataPort.TabStop = False
+        Me.txtDataPort.Text = "8200"
+        Me.txtDataPort.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
+        '
+        'Label16
+        '
+        Me.Label16.AutoSize = True
+        Me.Label16.Location = New System.Drawing.Point(268, 104)
+        Me.Label16.Name = "Label16"
+        Me.Label16.Size = New System.Drawing.Size(55, 13)
+        Me.Label16.TabIndex = 293
+        Me.Label16.Text = "Data Port:"
+        '
+        'Label15
+        '
+        Me.Label15.AutoSize = True
+        Me.Label15.Location = New System.Drawing.Point(36, 104)
+        Me.Label15.Name = "Label15"
+        Me.Label15.Size = New System.Drawing.Size(136, 13)
+        Me.Label15.TabIndex = 291
+        Me.Label15.Text = "Virtual TNC Command Port:"
+        '
+        'nudCommandPort
+        '
+        Me.nudCommandPort.Location = New System.Drawing.Point(176, 101)
+        Me.nudCommandPort.Maximum = New Decimal(New Integer() {32000, 0, 0, 0})
+        Me.nudCommandPort.Minimum = New Decimal(New Integer() {2000, 0, 0, 0})
+        Me.nudCommandPort.Name = "nudCommandPort"
+        Me.nudCommandPort.Size = New System.Drawing.Size(73, 20)
+        Me.nudCommandPort.TabIndex = 4
+        Me.nudCommandPort.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
+        Me.nudCommandPort.Value = New Decimal(New Integer() {8200, 0, 0, 0})
+        '
+        'chkMorseCodeId
+        '
+        Me.chkMorseCodeId.AutoSize = True
+        Me.chkMorseCodeId.CheckAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.chkMorseCodeId.Location = New System.Drawing.Point(146, 9)
+        Me.chkMorseCodeId.Name = "chkMorseCodeId"
+        Me.chkMorseCodeId.Size = New System.Drawing.Size(142, 17)
+        Me.chkMorseCodeId.TabIndex = 0
+        Me.chkMorseCodeId.Text = "Identify with Morse Code"
+        Me.chkMorseCodeId.UseVisualStyleBackColor = True
+        '
+        'btnCancel
+        '
+        Me.btnCancel.Location = New System.Drawing.Point(226, 225)
+        Me.btnCancel.Name = "btnCancel"
+        Me.btnCancel.Size = New System.Drawing.Size(98, 29)
+        Me.btnCancel.TabIndex = 296
+        Me.btnCancel.Text = "Cancel"
+        Me.btnCancel.UseVisualStyleBackColor = True
+        '
+        'btnUpdate
+        '
+        Me.btnUpdate.Location = New System.Drawing.Point(110, 225)
+        Me.btnUpdate.Name = "btnUpdate"
+        Me.btnUpdate.Size = New System.Drawing.Size(98, 29)
+        Me.btnUpdate.TabIndex = 295
+        Me.btnUpdate.Text = "Update"
+        Me.btnUpdate.UseVisualStyleBackColor = True
+        '
+        'Label12
+        '
+        Me.Label12.AutoSize = True
+        Me.Label12.Location = New System.Drawing.Point(290, 133)
+        Me.Label12.Name = "Label12"
+        Me.Label12.Size = New System.Drawing.Size(64, 13)
+        Me.Label12.TabIndex = 301
+        Me.Label12.Text = "Drive Level:"
+        '
+        'nudDriveLevel
+        '
+        Me.nudDriveLevel.Location = New System.Drawing.Point(357, 130)
+        Me.nudDriveLevel.Name = "nudDriveLevel"
+        Me.nudDriveLevel.Size = New System.Drawing.Size(48, 20)
+        Me.nudDriveLevel.TabIndex = 300
+        Me.nudDriveLevel.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
+        Me.nudDriveLevel.Value = New Decimal(New Integer() {90, 0, 0, 0})
+        '
+        'Label3
+        '
+        Me.Label3.AutoSize = True
+        Me.Label3.Location = New System.Drawing.Point(72, 133)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(100, 13)
+        Me.Label3.TabIndex = 297
+        Me.Label3.Text = "Session Bandwidth:"
+        '
+        'cmbBandwidth
+        '
+        Me.cmbBandwidth.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbBandwidth.FormattingEnabled = True
+        Me.cmbBandwidth.Items.AddRange(New Object() {"500", "2500"})
+        Me.cmbBandwidth.Location = New System.Drawing.Point(176, 130)
+        Me.cmbBandwidth.Name = "cmbBandwidth"
+        Me.cmbBandwidth.Size = New System.Drawing.Size(72, 21)
+        Me.cmbBandwidth.TabIndex = 298
+        '
+        'txtTNCAddress
+        '
+        Me.txtTNCAddress.Location = New System.Drawing.Point(176, 72)
+        Me.txtTNCAddress.Name = "txtTNCAddress"
+        Me.txtTNCAddress.Size = New System.Drawing.Size(227, 20)
+        Me.txtTNCAddress.TabIndex = 3
+        '
+        'Label1
+        '
+        Me.Label1.AutoSize = True
+        Me.Label1.Location = New System.Drawing.Point(14, 75)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(158, 13)
+        Me.Label1.TabIndex = 307
+        Me.Label1.Text = "Virtual TNC host address/name:"
+        '
+        'Label2
+        '
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(36, 41)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(356, 13)
+        Me.Label2.TabIndex = 308
+        Me.Label2.Text = "Set the soundcards in the ARDOP TNC by clicking File/Virtual TNC Setup"
+        '
+        'chkShowARDOP
+        '
+        Me.chkShowARDOP.AutoSize = True
+        Me.chkShowARDOP.Location = New System.Drawing.Point(95, 194)
+        Me.chkShowARDOP.Name = "chkShowARDOP"
+        Me.chkShowARDOP.Size = New System.Drawing.Size(245, 17)
+        Me.chkShowARDOP.TabIndex = 309
+        Me.chkShowARDOP.Text = "Show ARDOP TNC screen when it's launched"
+        Me.chkShowARDOP.UseVisualStyleBackColor = True
+        '
+        'nudNumCallTries
+        '
+        Me.nudNumCallTries.Location = New System.Drawing.Point(176, 161)
+        Me.nudNumCallTries.Maximum = New Decimal(New Integer() {15, 0, 0, 0})
+        Me.nudNumCallTries.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
+        Me.nudNumCallTries.Name = "nudNumCallTries"
+        Me.nudNumCallTries.Size = New System.Drawing.Size(48, 20)
+        Me.nudNumCallTries.TabIndex = 310
+        Me.nudNumCallTries.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
+        Me.nudNumCallTries.Value = New Decimal(New Integer() {15, 0, 0, 0})
+        '
+        'Label4
+        '
+        Me.Label4.AutoSize = True
+        Me.Label4.Location = New System.Drawing.Point(46, 163)
+        Me.Label4.Name = "Label4"
+        Me.Label4.Size = New System.Drawing.Size(126, 13)
+        Me.Label4.TabIndex = 311
+        Me.Label4.Text = "Connect request repeats:"
+        '
+        'ArdopSetup
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoSize = True
+        Me.ClientSize = New System.Drawing.Size(434, 278)
+        Me.Controls.Add(Me.Label4)
+        Me.Controls.Add(Me.nudNumCallTries)
+        Me.Controls.Add(Me.chkShowARDOP)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.txtTNCAddress)
+        Me.Controls.Add(Me.Label12)
+        Me.Controls.Add(Me.nudDriveLevel)
+        Me.Controls.Add(Me.cmbBandwidth)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.chkMorseCodeId)
+        Me.Controls.Add(Me.btnCancel)
+        Me.Controls.Add(Me.btnUpdate)
+        Me.Controls.Add(Me.txtDataPort)
+        Me.Controls.Add(Me.Label16)
+        Me.Controls.Add(Me.Label15)
+        Me.Controls.Add(Me.nudCommandPort)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "ArdopSetup"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = " Ardop Setup"
+        CType(Me.nudCommandPort, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.nudDriveLevel, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.nudNumCallTries, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents txtDataPort As System.Windows.Forms.TextBox
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents nudCommandPort As System.Windows.Forms.NumericUpDown
+    Friend WithEvents chkMorseCodeId As System.Windows.Forms.CheckBox
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents btnUpdate As System.Windows.Forms.Button
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents nudDriveLevel As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents cmbBandwidth As System.Windows.Forms.ComboBox
+    Friend WithEvents txtTNCAddress As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents chkShowARDOP As System.Windows.Forms.CheckBox
+    Friend WithEvents nudNumCallTries As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label4 As Label
+End Class

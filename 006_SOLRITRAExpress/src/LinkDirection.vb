@@ -1,0 +1,9 @@
+''' <summary>
+''' Disconnected is zero and is the default for an unset field.
+''' </summary>
+Public Enum LinkDirection
+    Disconnected
+    Calling
+    Receiving
+    Sending
+End Enum

@@ -1,0 +1,53 @@
+Partial Class Main
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents mnuMain As System.Windows.Forms.MenuStrip
+    Friend WithEvents mnuFiles As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuExit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents barStatus As System.Windows.Forms.StatusStrip
+    Friend WithEvents splFolders As System.Windows.Forms.SplitContainer
+    Friend WithEvents splMessages As System.Windows.Forms.SplitContainer
+    Friend WithEvents txtMessage As System.Windows.Forms.TextBox
+    Friend WithEvents mnuStartSession As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuProperties As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMessage As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuNewMessage As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuReply As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuReplyAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuForward As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lblStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tmrStart As System.Windows.Forms.Timer
+    Friend WithEvents grdMessageList As System.Windows.Forms.DataGridView
+    Friend WithEvents tmrGetMessage As System.Windows.Forms.Timer
+    Friend WithEvents mnuMessageAction As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnuCopy As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSelectAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMessageReply As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMessageReplyAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMessageForward As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuViewAttachments As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuRemove As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMessageNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lblAdvice As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuEdit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuHelp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuHelpContents As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmbSessionType As SOLRITRA_Express.ToolStripSessionTree
+    Friend WithEvents mnuPrint As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuExportMessage As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tmrPoll As System.Windows.Forms.Timer
+    Friend WithEvents mnuUserOptions As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuHelpIndex As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMessageEdit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tmrNewMessage As System.Windows.Forms.Timer
+    Friend WithEvents lblFixed As System.Windows.Forms.Label
+    Friend WithEvents lstFixedFolders As System.Windows.Forms.ListBox
+    Friend WithEvents lstPersonalFolders As System.Windows.Forms.ListBox
+    Friend WithEvents lblPersonal As System.Windows.Forms.Label
+    Friend WithEvents mnuMove As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmbFolders As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents tmrMessageRead As System.Windows.Forms.Timer
+End Class

@@ -1,0 +1,321 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class PacketP2PSession
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(PacketP2PSession))
+        Me.mnuPacket = New System.Windows.Forms.MenuStrip()
+        Me.mnuExit = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuSetup = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuChannelSelection = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuBaud = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuStart = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuStop = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuChannel = New System.Windows.Forms.MenuStrip()
+        Me.lblConnectionType = New System.Windows.Forms.ToolStripTextBox()
+        Me.cmbConnectionType = New System.Windows.Forms.ToolStripComboBox()
+        Me.mnuSpace1 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.txtRemoteCallsign = New System.Windows.Forms.ToolStripTextBox()
+        Me.lblVia = New System.Windows.Forms.ToolStripMenuItem()
+        Me.txtRelayOne = New System.Windows.Forms.ToolStripTextBox()
+        Me.lblComma = New System.Windows.Forms.ToolStripMenuItem()
+        Me.txtRelayTwo = New System.Windows.Forms.ToolStripTextBox()
+        Me.lblFrequency = New System.Windows.Forms.ToolStripTextBox()
+        Me.txtFrequency = New System.Windows.Forms.ToolStripTextBox()
+        Me.txtPacketSession = New System.Windows.Forms.TextBox()
+        Me.barStatus = New System.Windows.Forms.StatusStrip()
+        Me.lblStatus = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.tsAutoconnect = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.tmrPoll = New System.Windows.Forms.Timer(Me.components)
+        Me.tmrAutoConnect = New System.Windows.Forms.Timer(Me.components)
+        Me.pbTransfer = New System.Windows.Forms.ProgressBar()
+        Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
+        Me.lblConnectScript = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.cmbConnectScript = New System.Windows.Forms.ToolStripComboBox()
+        Me.mnuSpace2 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.btnEditScript = New System.Windows.Forms.ToolStripMenuItem()
+        Me.btnAddScript = New System.Windows.Forms.ToolStripMenuItem()
+        Me.btnRemoveScript = New System.Windows.Forms.ToolStripMenuItem()
+        Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
+        Me.tmrStartup = New System.Windows.Forms.Timer(Me.components)
+        Me.mnuPacket.SuspendLayout()
+        Me.mnuChannel.SuspendLayout()
+        Me.barStatus.SuspendLayout()
+        Me.MenuStrip1.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'mnuPacket
+        '
+        Me.mnuPacket.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuExit, Me.mnuSetup, Me.mnuChannelSelection, Me.mnuBaud, Me.mnuStart, Me.mnuStop})
+        Me.mnuPacket.LayoutStyle = System.Windows.Forms.ToolStripLayoutStyle.Flow
+        Me.mnuPacket.Location = New System.Drawing.Point(0, 0)
+        Me.mnuPacket.Name = "mnuPacket"
+        Me.mnuPacket.Size = New System.Drawing.Size(751, 23)
+        Me.mnuPacket.TabIndex = 4
+        '
+        'mnuExit
+        '
+        Me.mnuExit.Name = "mnuExit"
+        Me.mnuExit.Size = New System.Drawing.Size(38, 19)
+        Me.mnuExit.Text = "Exit"
+        '
+        'mnuSetup
+        '
+        Me.mnuSetup.Name = "mnuSetup"
+        Me.mnuSetup.Size = New System.Drawing.Size(61, 19)
+        Me.mnuSetup.Text = "Settings"
+        '
+        'mnuChannelSelection
+        '
+        Me.mnuChannelSelection.Name = "mnuChannelSelection"
+        Me.mnuChannelSelection.Size = New System.Drawing.Size(106, 19)
+        Me.mnuChannelSelection.Text = "Favorite Stations"
+        '
+        'mnuBaud
+        '
+        Me.mnuBaud.Name = "mnuBaud"
+        Me.mnuBaud.Size = New System.Drawing.Size(69, 19)
+        Me.mnuBaud.Text = "---- Baud"
+        '
+        'mnuStart
+        '
+        Me.mnuStart.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
+        Me.mnuStart.Name = "mnuStart"
+        Me.mnuStart.ShortcutKeys = System.Windows.Forms.Keys.F12
+        Me.mnuStart.Size = New System.Drawing.Size(48, 17)
+        Me.mnuStart.Text = "Start"
+        '
+        'mnuStop
+        '
+        Me.mnuStop.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
+        Me.mnuStop.Name = "mnuStop"
+        Me.mnuStop.Size = New System.Drawing.Size(45, 17)
+        Me.mnuStop.Text = "Stop"
+        '
+        'mnuChannel
+        '
+        Me.mnuChannel.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.lblConnectionType, Me.cmbConnectionType, Me.mnuSpace1, Me.txtRemoteCallsign, Me.lblVia, Me.txtRelayOne, Me.lblComma, Me.txtRelayTwo, Me.lblFrequency, Me.txtFrequency})
+        Me.mnuChannel.Location = New System.Drawing.Point(0, 23)
+        Me.mnuChannel.Name = "mnuChannel"
+        Me.mnuChannel.Size = New System.Drawing.Size(751, 27)
+        Me.mnuChannel.TabIndex = 5
+        Me.mnuChannel.Text = "145.090"
+        '
+        'lblConnectionType
+        '
+        Me.lblConnectionType.Name = "lblConnectionType"
+        Me.lblConnectionType.ReadOnly = True
+        Me.lblConnectionType.Size = New System.Drawing.Size(100, 23)
+        Me.lblConnectionType.Text = "Connection type:"
+        '
+        'cmbConnectionType
+        '
+        Me.cmbConnectionType.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbConnectionType.Items.AddRange(New Object() {"Direct", "Digipeater", "Script"})
+        Me.cmbConnectionType.Name = "cmbConnectionType"
+        Me.cmbConnectionType.Size = New System.Drawing.Size(80, 23)
+        '
+        'mnuSpace1
+        '
+        Me.mnuSpace1.Name = "mnuSpace1"
+        Me.mnuSpace1.Size = New System.Drawing.Size(12, 23)
+        '
+        'txtRemoteCallsign
+        '
+        Me.txtRemoteCallsign.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.txtRemoteCallsign.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
+        Me.txtRemoteCallsign.Name = "txtRemoteCallsign"
+        Me.txtRemoteCallsign.Size = New System.Drawing.Size(82, 23)
+        '
+        'lblVia
+        '
+        Me.lblVia.Name = "lblVia"
+        Me.lblVia.Size = New System.Drawing.Size(35, 23)
+        Me.lblVia.Text = "Via"
+        '
+        'txtRelayOne
+        '
+        Me.txtRelayOne.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.txtRelayOne.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
+        Me.txtRelayOne.Name = "txtRelayOne"
+        Me.txtRelayOne.Size = New System.Drawing.Size(82, 23)
+        '
+        'lblComma
+        '
+        Me.lblComma.Name = "lblComma"
+        Me.lblComma.Size = New System.Drawing.Size(22, 23)
+        Me.lblComma.Text = ","
+        '
+        'txtRelayTwo
+        '
+        Me.txtRelayTwo.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.txtRelayTwo.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
+        Me.txtRelayTwo.Name = "txtRelayTwo"
+        Me.txtRelayTwo.Size = New System.Drawing.Size(82, 23)
+        '
+        'lblFrequency
+        '
+        Me.lblFrequency.Name = "lblFrequency"
+        Me.lblFrequency.ReadOnly = True
+        Me.lblFrequency.Size = New System.Drawing.Size(65, 23)
+        Me.lblFrequency.Text = " Frequency"
+        '
+        'txtFrequency
+        '
+        Me.txtFrequency.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.txtFrequency.Name = "txtFrequency"
+        Me.txtFrequency.Size = New System.Drawing.Size(50, 23)
+        '
+        'txtPacketSession
+        '
+        Me.txtPacketSession.BackColor = System.Drawing.SystemColors.Window
+        Me.txtPacketSession.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.txtPacketSession.Location = New System.Drawing.Point(0, 109)
+        Me.txtPacketSession.Multiline = True
+        Me.txtPacketSession.Name = "txtPacketSession"
+        Me.txtPacketSession.ReadOnly = True
+        Me.txtPacketSession.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
+        Me.txtPacketSession.Size = New System.Drawing.Size(751, 283)
+        Me.txtPacketSession.TabIndex = 8
+        Me.txtPacketSession.TabStop = False
+        '
+        'barStatus
+        '
+        Me.barStatus.Dock = System.Windows.Forms.DockStyle.Top
+        Me.barStatus.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.lblStatus, Me.tsAutoconnect})
+        Me.barStatus.Location = New System.Drawing.Point(0, 77)
+        Me.barStatus.Name = "barStatus"
+        Me.barStatus.Size = New System.Drawing.Size(751, 22)
+        Me.barStatus.SizingGrip = False
+        Me.barStatus.TabIndex = 7
+        '
+        'lblStatus
+        '
+        Me.lblStatus.Name = "lblStatus"
+        Me.lblStatus.Size = New System.Drawing.Size(32, 17)
+        Me.lblStatus.Text = "-----"
+        '
+        'tsAutoconnect
+        '
+        Me.tsAutoconnect.Name = "tsAutoconnect"
+        Me.tsAutoconnect.Size = New System.Drawing.Size(145, 17)
+        Me.tsAutoconnect.Text = "Time to next Autoconnect"
+        '
+        'tmrPoll
+        '
+        '
+        'tmrAutoConnect
+        '
+        Me.tmrAutoConnect.Interval = 1000
+        '
+        'pbTransfer
+        '
+        Me.pbTransfer.Dock = System.Windows.Forms.DockStyle.Top
+        Me.pbTransfer.Location = New System.Drawing.Point(0, 99)
+        Me.pbTransfer.Name = "pbTransfer"
+        Me.pbTransfer.Size = New System.Drawing.Size(751, 10)
+        Me.pbTransfer.TabIndex = 9
+        '
+        'MenuStrip1
+        '
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.lblConnectScript, Me.ToolStripMenuItem1, Me.cmbConnectScript, Me.mnuSpace2, Me.btnEditScript, Me.btnAddScript, Me.btnRemoveScript})
+        Me.MenuStrip1.Location = New System.Drawing.Point(0, 50)
+        Me.MenuStrip1.Name = "MenuStrip1"
+        Me.MenuStrip1.Size = New System.Drawing.Size(751, 27)
+        Me.MenuStrip1.TabIndex = 10
+        Me.MenuStrip1.Text = "MenuStrip1"
+        '
+        'lblConnectScript
+        '
+        Me.lblConnectScript.Name = "lblConnectScript"
+        Me.lblConnectScript.Size = New System.Drawing.Size(116, 23)
+        Me.lblConnectScript.Text = "Connection script:"
+        '
+        'ToolStripMenuItem1
+        '
+        Me.ToolStripMenuItem1.Name = "ToolStripMenuItem1"
+        Me.ToolStripMenuItem1.Size = New System.Drawing.Size(12, 23)
+        '
+        'cmbConnectScript
+        '
+        Me.cmbConnectScript.Name = "cmbConnectScript"
+        Me.cmbConnectScript.Size = New System.Drawing.Size(180, 23)
+        '
+        'mnuSpace2
+        '
+        Me.mnuSpace2.Name = "mnuSpace2"
+        Me.mnuSpace2.Size = New System.Drawing.Size(12, 23)
+        '
+        'btnEditScript
+        '
+        Me.btnEditScript.Name = "btnEditScript"
+        Me.btnEditScript.Size = New System.Drawing.Size(71, 23)
+        Me.btnEditScript.Text = "Edit script"
+        '
+        'btnAddScript
+        '
+        Me.btnAddScript.Name = "btnAddScript"
+        Me.btnAddScript.Size = New System.Drawing.Size(73, 23)
+        Me.btnAddScript.Text = "Add script"
+        '
+        'btnRemoveScript
+        '
+        Me.btnRemoveScript.Name = "btnRemoveScript"
+        Me.btnRemoveScript.Size = New System.Drawing.Size(94, 23)
+        Me.btnRemoveScript.Text = "Remove script"
+        '
+        'Timer1
+        '
+        Me.Timer1.Enabled = True
+        '
+        'tmrStartup
+        '
+        '
+        'PacketP2PSession
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(751, 392)
+        Me.Controls.Add(Me.txtPacketSession)
+        Me.Controls.Add(Me.pbTransfer)
+        Me.Controls.Add(Me.barStatus)
+        Me.Controls.Add(Me.MenuStrip1)
+        Me.Controls.Add(Me.mnuChannel)
+        Me.Controls.Add(Me.mnuPacket)
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.MainMenuStrip = Me.MenuStrip1
+        Me.Name = "PacketP2PSession"
+        Me.Text = "Packet P2P Session"
+        Me.mnuPacket.ResumeLayout(False)
+        Me.mnuPacket.PerformLayout()
+        Me.mnuChannel.ResumeLayout(False)
+        Me.mnuChannel.PerformLayout()
+        Me.barStatus.ResumeLayout(False)
+        Me.barStatus.PerformLayout()
+        Me.MenuStrip1.ResumeLayout(False)
+        Me.MenuStrip1.PerformLayout()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+End Class

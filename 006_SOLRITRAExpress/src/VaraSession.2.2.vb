@@ -1,0 +1,10 @@
+Imports nsoftware.IPWorks
+
+Partial Public Class VaraSession
+    Inherits Form
+
+#Region "Common Code"
+
+#End Region
+
+End Class
