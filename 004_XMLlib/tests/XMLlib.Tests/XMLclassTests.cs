@@ -1,0 +1,36 @@
+using XMLlib;
+using Xunit;
+
+public class XMLclassTests
+{
+    [Fact]
+    public void ReadsBackTheRecordItWrites()
+    {
+        var objXml = new XMLclass();
+        objXml.BeginRecord();
+        objXml.BeginBlock("message_list");
+        objXml.BeginBlock("message", "id", "A1");
+        objXml.AddElement("subject", "Fish & chips");
+        objXml.AddOptionalElement("cc", "");
+        objXml.EndBlock();
+        objXml.AddElement("count", "1");
+        objXml.EndBlock();
+
+        XMLelement objList = new XMLclass().Parse(objXml.EndRecord());
+        Assert.Equal("message_list", objList.strName);
+        Assert.Single(objList.Elements("message"));
+        Assert.Equal("A1", objList.AttributeOf("message", "id"));
+        Assert.Equal("Fish &amp; chips", objList.Find("message").ValueOf("subject"));
+        Assert.Equal("", objList.Find("message").ValueOf("cc", ""));
+        Assert.Equal(1, objList.intValueOf("count"));
+    }
+
+    [Fact]
+    public void MissingValuesFallBackToTheDefault()
+    {
+        XMLelement objRoot = new XMLclass().Parse("<?xml version=\"1.0\"?><a><n>x</n></a>");
+        Assert.Equal(7, objRoot.intValueOf("n", 7));
+        Assert.Equal("d", objRoot.ValueOf("b", "d"));
+        Assert.Null(objRoot.Find("b"));
+    }
+}
