@@ -130,7 +130,7 @@ Module CMedia
 
                 ' The device path starts right after the 4-byte size field and is read as a
                 ' terminated string in the system character width.
-                DevPathName = Marshal.PtrToStringAuto(New IntPtr(ptrDetailData.ToInt32 + 4))
+                DevPathName = Marshal.PtrToStringAuto(New IntPtr(ptrDetailData.ToInt64 + 4))
                 ' The path has already been copied into a managed string, so the unmanaged buffer
                 ' can be freed before the path is used.
                 Marshal.FreeHGlobal(ptrDetailData)
@@ -234,7 +234,7 @@ Module CMedia
 
                 Dim DevPathName As String
 
-                DevPathName = Marshal.PtrToStringAuto(New IntPtr(ptrDetailData.ToInt32 + 4))
+                DevPathName = Marshal.PtrToStringAuto(New IntPtr(ptrDetailData.ToInt64 + 4))
                 Marshal.FreeHGlobal(ptrDetailData)
                 If InStr(DevPathName, "hid#vid_0d8c&pid") > 0 Then
                     HIDHandle = CreateFile(DevPathName, GENERIC_READ Or GENERIC_WRITE, FILE_SHARE_READ Or FILE_SHARE_WRITE, Security1, OPEN_EXISTING, 0, 0)
@@ -335,7 +335,7 @@ Module CMedia
 
                 Dim DevPathName As String
 
-                DevPathName = Marshal.PtrToStringAuto(New IntPtr(ptrDetailData.ToInt32 + 4))
+                DevPathName = Marshal.PtrToStringAuto(New IntPtr(ptrDetailData.ToInt64 + 4))
                 Marshal.FreeHGlobal(ptrDetailData)
 
                 If InStr(DevPathName, "hid#vid_0d8c&pid") > 0 Then 'CMedia set to only VendorID - Possibility that more than one device is identified by this routine.
