@@ -263,6 +263,8 @@ Public Class TortatraInterop
                 Dim objPort As New nsoftware.IPWorks.Ipport
                 objConnection.objIPPort = objPort
                 objPort.Timeout = intTimeout
+                ' The caller turns data input on once its handlers are attached.
+                objPort.AcceptData = False
                 objPort.Connect(objConnection.strCMSIP, intPort)
             End If
             Return objConnection
