@@ -28,7 +28,7 @@ Public Class Autoupdate
     Private strAutoupdatePath As String = Path.Combine(strExecutionDirectory, "Autoupdate\") ' Path of autoupdate files
     Private strLogPath As String = strLogsDirectory        ' Path to Autoupdate log file
 
-    Private objAutoupdateProgress As AutoupdateProgress = Nothing    ' AutoUpdate progress window
+    Private objAutoupdateProgress As FormsUpdateProgress = Nothing    ' AutoUpdate progress window
 
     Private intAutoupdateTimerInteval As Integer = 5    ' Autoupdate timer interval in seconds
     Private intAutoupdateTestInterval As Integer = 28800 ' Autoupdate Test interval (How often to check if an autoupdate is available in seconds)
@@ -192,7 +192,7 @@ Public Class Autoupdate
                                        ' instantiate Autoupdate progress window
                                        If objAutoupdateProgress Is Nothing OrElse
                                        objAutoupdateProgress.IsDisposed Then
-                                           objAutoupdateProgress = New AutoupdateProgress
+                                           objAutoupdateProgress = New FormsUpdateProgress
                                        End If
 
                                        ' Show progress form

@@ -11,7 +11,7 @@ Public Class ChannelsSelector
     Dim intUpperMode As Integer
     Dim objPropagation As New Propagation
     Dim objRadio As Radio
-    Dim stcChannel As Channel
+    Dim stcChannel As HFChannel
 
     ''' <summary>
     ''' Returns True when the channel is open at the current UTC hour, or always when hourly
@@ -183,7 +183,7 @@ Public Class ChannelsSelector
     ''' Modal. If the dialog closes without a successful selection, the return value is whatever
     ''' stcChannel already held.
     ''' </summary>
-    Public Function ShowSelector(ByVal intLowerMode As Integer, ByVal intUpperMode As Integer, ByVal objRadio As Radio) As Channel
+    Public Function ShowSelector(ByVal intLowerMode As Integer, ByVal intUpperMode As Integer, ByVal objRadio As Radio) As HFChannel
         Me.dttLastUpdate = Me.dttLastUpdate
         Me.intLowerMode = intLowerMode
         Me.intUpperMode = intUpperMode

@@ -226,7 +226,7 @@ Public Class Contacts
                         Dim objFileType As GetFileName.ImportFileType = objGetFileName.CurrentFileType
                         strColumnDelimiter = objGetFileName.ColumnDelimiter
                         Select Case objFileType
-                            Case GetFileName.ImportFileType.eCsvFile
+                            Case GetFileName.ImportFileType.CSVfile
                                 If objCsvFile.ReadFile(strFileName, strColumnDelimiter) Then
                                     strColumnDelimiter = objCsvFile.ColumnDelimiter
                                     objImportState = FileImportState.GetEmailColumn

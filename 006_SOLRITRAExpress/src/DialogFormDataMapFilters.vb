@@ -53,7 +53,7 @@ Public Class DialogFormDataMapFilters
         cmbFilterSet.Items.Clear()
         cmbFilterSet.Items.Add("(none)")
         Dim blnSelectedSetFound As Boolean = False
-        For Each filter In objFormSet.lstFilterSet
+        For Each filter As FilterSet In objFormSet.lstFilterSet
             cmbFilterSet.Items.Add(filter.strFilterName)
             If filter.strFilterName = objFormSet.strCurrentFilter Then blnSelectedSetFound = True
         Next

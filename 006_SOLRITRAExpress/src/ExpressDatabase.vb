@@ -3838,7 +3838,7 @@ Public Class ExpressDatabase
                     ' case-sensitively with the register MIDs. Files whose name matches no MID are
                     ' deleted, and per-file errors are ignored.
                     strFile = strFile.Replace(".mime", "")
-                    Dim strFields() As String = strFile.Split("\")
+                    Dim strFields() As String = strFile.Split("\"c, "/"c)
                     If Not dicMids.ContainsKey(strFields(strFields.GetUpperBound(0))) Then
                         File.Delete(strFile + ".mime")
                     End If

@@ -6,12 +6,6 @@ Imports TortatraInterop.Enumerations
 
 Partial Public Module Globals
     ''' <summary>
-    ''' 16 * 1024 * 1024 = 16,777,216. Both catalog cleaners compare this against the UTF-8 byte
-    ''' count of the whole text, not its character count.
-    ''' </summary>
-    Public Const intMaximumCatalogUpdateBytes As Integer = 16 * 1024 * 1024
-
-    ''' <summary>
     ''' Splits a pipe-delimited statistics line. It needs at least 8 fields: callsign, frequency,
     ''' successes, failures, three dates and a speed. The SNR count and total in fields 8 and 9 are
     ''' read only when 10 or more fields exist. Returns False, with the output left Nothing, if any

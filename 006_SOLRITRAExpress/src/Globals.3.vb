@@ -895,7 +895,7 @@ Partial Public Module Globals
             Dim dttDate As Date
             ' A Nothing provider means the current culture, so the month abbreviation must match
             ' that culture's names. A successful parse returns a value of Unspecified kind.
-            If Date.TryParseExact(strDate, "ddHHmmZ MMM yyyy", Nothing, Globalization.DateTimeStyles.None, dttDate) Then Return dttDate
+            If Date.TryParseExact(strDate, "ddHHmmZ MMM yyyy", Nothing, DateTimeStyles.None, dttDate) Then Return dttDate
         Catch
         End Try
 

@@ -551,9 +551,6 @@ Partial Public Module Globals
 
     End Function
 
-    Public strDataDirectory As String, objSELSALORInterop As TortatraInterop.TortatraInterop,
-        strMyCallsign As String, strMyGridSquare As String, strCallSigns As String, strSessionType As String, strPacketType As String
-
     ' Compact telemetry for unexpected Serial Port IO exceptions.
     ' Keep this to a few events before the exception; later COM events can be unrelated background traffic.
 

@@ -16,6 +16,7 @@ Public Interface IPactorTNC
     Event TNCBytesSent(intBytes As Int32)
     Event TNCReadyState(enmReadyState As ReadyState)
     Event TNCBytesReceived(intBytes As Int32)
+    Event RadioDataReceived(bytRadioResponse() As Byte)
 
     Sub Abort()
     Sub Break()
@@ -54,6 +55,9 @@ Public Interface IPactorTNC
     ReadOnly Property TNCLinkOffset() As Int32
     ReadOnly Property TNCLinkRate() As Int32
     ReadOnly Property TNCLinkLevel() As Int32
+    ReadOnly Property TNCLinkSpeedLevel() As Int32
+    Sub FECCallsign()
+    Sub PollRadioResponse()
     ReadOnly Property TNCLinkState() As LinkState
     ReadOnly Property TNCLinkStatus() As LinkStatus
 

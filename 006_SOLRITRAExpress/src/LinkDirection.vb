@@ -6,4 +6,5 @@ Public Enum LinkDirection
     Calling
     Receiving
     Sending
+    Unknown
 End Enum

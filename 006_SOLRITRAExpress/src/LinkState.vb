@@ -10,4 +10,5 @@ Public Enum LinkState
     Phasing
     Linking
     Calling
+    Unknown
 End Enum

@@ -24,7 +24,7 @@ Partial Public Class Main
     ''' <summary>
     ''' Opens the background-tasks viewer as a modal dialog.
     ''' </summary>
-    Private Sub mnuViewBackgroundTasks_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuViewBackgroundTasks_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuViewBackgroundTasks.Click
         Dim dlgView As New DialogViewBackgroundTasks
         dlgView.ShowDialog()
     End Sub
@@ -32,7 +32,7 @@ Partial Public Class Main
     ''' <summary>
     ''' Opens the usage-statistics viewer as a modal dialog.
     ''' </summary>
-    Private Sub mnuViewUsageStatistics_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuViewUsageStatistics_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuViewUsageStatistics.Click
         Dim dlgView As New ViewUsageStats
         dlgView.ShowDialog()
 
@@ -41,16 +41,16 @@ Partial Public Class Main
     ''' <summary>
     ''' Opens DialogGenerate309 as a modal dialog.
     ''' </summary>
-    Private Sub mnuGenerate309_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuGenerate309_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGenerate309.Click
         Dim dlgGenerate As New DialogGenerate309
         dlgGenerate.ShowDialog()
     End Sub
 
-    Private Sub mnuSaveMessageAs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSaveMessageAs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSaveMessageAs.Click
         SaveMessageAs()
     End Sub
 
-    Private Sub mnuRightSaveMessageAs_Click(sender As Object, e As EventArgs)
+    Private Sub mnuRightSaveMessageAs_Click(sender As Object, e As EventArgs) Handles mnuRightSaveMessageAs.Click
         SaveMessageAs()
     End Sub
 
@@ -93,7 +93,7 @@ Partial Public Class Main
     ''' from strDisplayFolder: the global database is tested first, then personal folders, and
     ''' anything else counts as Fixed.
     ''' </summary>
-    Private Sub mnuExportMessages_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuExportMessages_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExportMessages.Click
         Dim strFolderType As String
         Dim strMessageId As String
         Dim strDate As String
@@ -141,7 +141,7 @@ Partial Public Class Main
         objExport.Export(lstSelectedMessages, False, False)
     End Sub
 
-    Private Sub mnuImportMessages_Click(sender As Object, e As EventArgs)
+    Private Sub mnuImportMessages_Click(sender As Object, e As EventArgs) Handles mnuImportMessages.Click
         Dim objImport As New ImportMessages
         objImport.Import()
     End Sub
@@ -152,7 +152,7 @@ Partial Public Class Main
     ''' returns OK. Then every message in the local and global registers that passes the filters is
     ''' collected and handed to ExportMessages in archive mode.
     ''' </summary>
-    Private Sub mnuArchiveMessages_Click(sender As Object, e As EventArgs)
+    Private Sub mnuArchiveMessages_Click(sender As Object, e As EventArgs) Handles mnuArchiveMessages.Click
         Dim objArchive As New ArchiveControl
         objArchive.dttOldDate = objINIFile.GetDateTime(CallsignAndQualifier, "Archive Old Date", System.DateTime.Now.AddDays(-30))
         objArchive.dttNewDate = objINIFile.GetDateTime(CallsignAndQualifier, "Archive New Date", System.DateTime.Now.AddDays(-30))
@@ -222,7 +222,7 @@ Partial Public Class Main
 
     End Sub
 
-    Private Sub mnuAutoSessionOpen_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuAutoSessionOpen_Click(sender As System.Object, e As System.EventArgs) Handles mnuAutoSessionOpen.Click
         Dim plgAutoOpen As New DialogAutoSessionOpen
         plgAutoOpen.ShowDialog()
     End Sub
@@ -267,7 +267,7 @@ Partial Public Class Main
     ''' (an empty string). It is stored as "name|size|style", with the style as its FontStyle
     ''' integer; for example, bold 10-point Consolas is stored as "Consolas|10|1".
     ''' </summary>
-    Private Sub mnuFont_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuFont_Click(sender As System.Object, e As System.EventArgs) Handles mnuFont.Click
 
         Try
             Using objFontDialog As New FontDialog()
@@ -301,7 +301,7 @@ Partial Public Class Main
     ''' Same sequence as the message-text font, but it starts from the grid's cell font and sets and
     ''' saves fntLists under "Font lists". Exceptions here are also written to the exception log.
     ''' </summary>
-    Private Sub mnuFontLists_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuFontLists_Click(sender As System.Object, e As System.EventArgs) Handles mnuFontLists.Click
         Try
             Using objFontDialog As New FontDialog()
                 objFontDialog.FontMustExist = True
@@ -335,12 +335,12 @@ Partial Public Class Main
     ''' <summary>
     ''' The menu item and the toolbar button below open the same form-data report dialog.
     ''' </summary>
-    Private Sub mnuFormData_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuFormData_Click(sender As System.Object, e As System.EventArgs) Handles mnuFormData.Click
         Dim dlgReport As New DialogFormDataReport
         dlgReport.ShowDialog()
     End Sub
 
-    Private Sub tsbFormMap_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub tsbFormMap_Click(sender As System.Object, e As System.EventArgs) Handles tsbFormMap.Click
         Dim dlgReport As New DialogFormDataReport
         dlgReport.ShowDialog()
     End Sub
@@ -351,7 +351,7 @@ Partial Public Class Main
     ''' removes. D goes through mnuRemove.PerformClick, so it follows the same path as the menu,
     ''' including any checks there.
     ''' </summary>
-    Private Sub Main_KeyPress(sender As Object, e As KeyPressEventArgs)
+    Private Sub Main_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
         Select Case Char.ToUpper(e.KeyChar)
             Case "N"
                 Dim dlgMessage As New MessageEditor
@@ -378,7 +378,7 @@ Partial Public Class Main
     ''' contents (by redisplaying the folder) and the list colors are reset, and each folder and
     ''' contact list is redrawn.
     ''' </summary>
-    Private Sub mnuSetColors_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuSetColors_Click(sender As System.Object, e As System.EventArgs) Handles mnuSetColors.Click
         Dim objSetColors As New SetColors
         If objSetColors.ShowDialog() <> Windows.Forms.DialogResult.OK Then Exit Sub
         SetTextFontAndColors(txtMessage, True)
@@ -395,7 +395,7 @@ Partial Public Class Main
     ''' saves it into the Inbox. Missing sender, subject and body are filled with defaults that name
     ''' the files. Each file is added as an attachment under its short name.
     ''' </summary>
-    Private Sub mnuImportFormXmlFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuImportFormXmlFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuImportFormXmlFile.Click
         Dim dlgGetFile As New GetXmlFileName
 
         If dlgGetFile.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
@@ -518,7 +518,7 @@ Partial Public Class Main
 
     End Sub
 
-    Private Sub tsbShowMessageMap_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub tsbShowMessageMap_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbShowMessageMap.Click
         MapMessageOrigin()
     End Sub
 

@@ -1080,16 +1080,16 @@ Public Class Message
                 AcknowledgeID = lncurrent.Substring(16).Trim()
 
             ElseIf lncurrent.StartsWith("X-SOLRITRA-Originator:") Then
-                SOLRITRAOriginator = Trim(lncurrent.Substring(17))
+                SOLRITRAOriginator = Trim(lncurrent.Substring(22))
 
             ElseIf lncurrent.StartsWith("X-SOLRITRA-Destination:") Then
-                SOLRITRADestination = Trim(lncurrent.Substring(18))
+                SOLRITRADestination = Trim(lncurrent.Substring(23))
 
             ElseIf lncurrent.StartsWith("X-SOLRITRA-Routing:") Then
-                RoutingFlag = Trim(lncurrent.Substring(14))
+                RoutingFlag = Trim(lncurrent.Substring(19))
 
             ElseIf lncurrent.StartsWith("X-SOLRITRA-Path:") Then
-                SOLRITRAPath = Trim(RemoveControl(lncurrent.Substring(11)))
+                SOLRITRAPath = Trim(RemoveControl(lncurrent.Substring(16)))
 
             ElseIf lncurrent.StartsWith("X-Location:") Then
                 Location = RemoveControl(lncurrent.Substring(12))

@@ -31,7 +31,7 @@ Public Class PacketSession
 
 		' The text box needs CRLF line breaks. The event log gets the text unchanged.
 		txtPacketSession.AppendText(strEntry.Replace(vbCr, vbCrLf))
-		EventLog("PAC " & strEntry)
+		EventsLog("PAC " & strEntry)
 
 	End Sub
 
@@ -71,7 +71,7 @@ Public Class PacketSession
 		If txtRemoteCallsign.Text <> "" AndAlso _
 			IsValidCallsign(txtRemoteCallsign.Text) Then
 
-			EventLog("")
+			EventsLog("")
 
 		Else
 
@@ -170,7 +170,7 @@ Public Class PacketSession
 
 			objPacketKISS = New PacketKISS
 
-			If objPacketKISS.Open = False Then
+			If objPacketKISS.Open(strPacketTNCSerialPort, intPacketSerialPortBaud) = False Then
 
 				quePacketTNCEvents.Enqueue("*** The packet TNC failed to open - see the Exceptions log" & vbCr)
 
@@ -220,9 +220,9 @@ Public Class PacketSession
 		If objPacketKISS IsNot Nothing Then
 
 			' Received KISS data is read until none is left and thrown away before disconnecting.
-			Do While objPacketKISS.PacketDataReceived IsNot Nothing
+			Do While objPacketKISS.DataReceived IsNot Nothing
 
-				objPacketKISS.PacketDataReceived()
+				objPacketKISS.DataReceived()
 
 			Loop
 
@@ -241,7 +241,7 @@ Public Class PacketSession
 	Private Sub OnB2DataToSend(ByVal bytData() As Byte) Handles objB2Protocol.B2DataToSend
 
 		If objPacketHost IsNot Nothing Then objPacketHost.PacketDataToSend(bytData)
-		If objPacketKISS IsNot Nothing Then objPacketKISS.PacketDataToSend(bytData)
+		If objPacketKISS IsNot Nothing Then objPacketKISS.DataToSend(bytData)
 
 		' B2SendingBinary turns this off so binary transfers are not echoed into the window.
 		If blnSuppressEcho = False Then
@@ -462,7 +462,7 @@ Public Class PacketSession
 
 		' Only one of the two links exists after Start. If both existed, the host-mode data would
 		' overwrite the KISS data.
-		If objPacketKISS IsNot Nothing Then bytIncomingData = objPacketKISS.PacketDataReceived
+		If objPacketKISS IsNot Nothing Then bytIncomingData = objPacketKISS.DataReceived
 		If objPacketHost IsNot Nothing Then bytIncomingData = objPacketHost.PacketDataReceived
 
 		If bytIncomingData IsNot Nothing Then

@@ -185,7 +185,7 @@ Public Class PactorP2PSession
 
     End Sub
 
-    Public Function TNCCommandToSend(strCommand As String) As Boolean
+    Public Function TNCCommandToSend(strCommand As String) As Boolean Implements Session.TNCCommandToSend
     End Function
 
     ''' <summary>

@@ -591,7 +591,7 @@ Public Class PactorSCS
         Next
     End Sub
 
-    Public Sub Break()
+    Public Sub Break() Implements IPactorTNC.Break
         DebugLog("ISS command to TNC")
         CommandImmediate("%I", 31)
     End Sub

@@ -18,6 +18,7 @@ Public Class PactorSession
     Dim blnActive As Boolean 'We seem to be created but not active or running
     Dim blnConnected As Boolean
     Dim blnCloseSession As Boolean
+    Dim blnPactorFECId As Boolean
 
     Dim blnEnableMenu As Boolean
     Dim blnNewConnection As Boolean
@@ -53,13 +54,13 @@ Public Class PactorSession
     ''' </summary>
     Private Sub Log(ByVal strEntry As String)
         txtPactorSession.AppendText(strEntry.Replace(vbCr, vbCrLf))
-        EventLog("PTC " & strEntry)
+        EventsLog("PTC " & strEntry)
     End Sub
 
     Private Sub mnuChannelSelection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuChannelSelection.Click
         If My.Computer.FileSystem.FileExists(strDataDirectory & "SOLRITRA Channels.dat") = True Then
             Dim objChannels As New ChannelsSelector
-            Dim selectedChannel As Channel
+            Dim selectedChannel As HFChannel
             selectedChannel = objChannels.ShowSelector(10, 19, objRadio)
             ' Only a channel above 1800000 Hz replaces the callsign and frequencies. Otherwise the
             ' boxes keep their current values.
@@ -93,7 +94,7 @@ Public Class PactorSession
         If Not blnConnected Then
             ' Setup is offered only while no call is connected. OK restarts the session with the
             ' new settings.
-            Dim objSetup As New PactorSetup
+            Dim objSetup As New PactorSetup("Tortatra")
             If objSetup.ShowDialog = Windows.Forms.DialogResult.OK Then RestartSession()
         Else
             MsgBox("Not while connected...", MsgBoxStyle.Information)
@@ -104,14 +105,14 @@ Public Class PactorSession
     Private Sub mnuStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuStart.Click
 
         '  Validate the remote callsign
-        If blnMARS Then
-            If Not IsValidMARSCallsign(txtRemoteCallsign.Text) Then
+        If objSELSALORInterop.IsSHARESorMARScallsign(strMyCallsign) Then
+            If Not objSELSALORInterop.IsSHARESorMARScallsign(txtRemoteCallsign.Text) Then
                 MsgBox("A valid MARS callsign is required...", MsgBoxStyle.Information)
                 txtRemoteCallsign.Focus()
                 Exit Sub
             End If
         Else
-            If Not IsValidHamCallsign(txtRemoteCallsign.Text) Then
+            If Not IsValidCallsign(txtRemoteCallsign.Text) Then
                 MsgBox("A valid amateur callsign is required...", MsgBoxStyle.Information)
                 txtRemoteCallsign.Focus()
                 Exit Sub
@@ -247,7 +248,7 @@ Public Class PactorSession
 
     Private Sub OnConnected(ByVal strRemoteCallsign As String) Handles objTNC.OnConnected
         '  We have connected to the SOLRITRA Gateway station
-        EventLog("")
+        EventsLog("")
         ' Resetting the activity time here makes the 90 second timeout count from the moment of
         ' connection.
         dttActivity = Now
@@ -287,7 +288,7 @@ Public Class PactorSession
 
             '  Ask for setup if serial port or TNC type is not assigned
             If strPactorSerialPort = "" Or strPactorTNCType = "" Then
-                Dim objSetup As New PactorSetup
+                Dim objSetup As New PactorSetup("Tortatra")
                 If objSetup.ShowDialog = Windows.Forms.DialogResult.OK Then RestartSession()
 
             End If
@@ -303,7 +304,7 @@ Public Class PactorSession
 
             '  Create a new TNC object according to the type specified
             If strPactorTNCType.StartsWith("PTC-II") Then
-                objTNC = New PactorSCS
+                objTNC = New PactorSCS(False)
 
                 '  Enable the Start menu
                 mnuStart.Enabled = True

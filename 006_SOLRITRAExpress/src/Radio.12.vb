@@ -661,7 +661,7 @@ Partial Public Class Radio
     ''' or a value over FF fails.
     ''' </summary>
     Private Function TryParseIcomHexByte(strValue As String, ByRef bytValue As Byte) As Boolean
-        Return Byte.TryParse(strValue, Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, bytValue)
+        Return Byte.TryParse(strValue, NumberStyles.HexNumber, CultureInfo.InvariantCulture, bytValue)
     End Function
 
     ''' <summary>

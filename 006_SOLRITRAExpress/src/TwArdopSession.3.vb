@@ -603,7 +603,7 @@ Errexit:
     ''' failure or a timeout restarts the session and returns False. CLOSE and JHOST0 never cause a
     ''' restart.
     ''' </summary>
-    Public Function TNCCommandToSend(strCommand As String) As Boolean
+    Public Function TNCCommandToSend(strCommand As String) As Boolean Implements Session.TNCCommandToSend
 
         ' Send a command to the TNC and wait for its response
 

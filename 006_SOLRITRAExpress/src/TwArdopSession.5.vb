@@ -801,7 +801,7 @@ Partial Public Class TwArdopSession
     ''' on a later Poll. Otherwise the command is written straight to the port as text, with short
     ''' pauses. In both cases the link end is stamped and wrap-up is flagged.
     ''' </summary>
-    Public Sub Disconnect(Optional blnHardDisconnect As Boolean = False) Implements Session.Disconnect
+    Public Sub Disconnect(Optional blnHardDisconnect As Boolean = False)
 
         Globals.DebugLog("Disconnect called")
 

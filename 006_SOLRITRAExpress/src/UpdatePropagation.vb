@@ -89,7 +89,7 @@ Public Class UpdatePropagation
         ' This gets the complete list of HF Gateway data from the Tortatra 2000 server and saves it in
         ' the file "SOLRITRA Channels.dat"
 
-        Dim lstChannels = GetChannelsList(intFrequencyMinHF, intFrequencyMaxHF, strServiceCodes, strModesHF)
+        Dim lstChannels = GetChannelsList(TortatraInterop.Enumerations.intFrequencyMinHF, TortatraInterop.Enumerations.intFrequencyMaxHF, strServiceCodes, TortatraInterop.Enumerations.strModesHF)
 
         If lstChannels Is Nothing Then
             Return "Unable to download channel information from Tortatra server."

@@ -180,7 +180,7 @@ Partial Public Class VaraSession
     ''' connection is available.
     ''' </summary>
     Private Function DoAutoPolling() As Boolean
-        If enmEnablePolling = Globals.HFAutoPolling.DisabledAlways Then Return False
+        If enmEnablePolling = Globals.HFAutoPolling.Disabled Then Return False
         If enmEnablePolling = Globals.HFAutoPolling.EnabledAlways Then Return True
 
         'If we have an internet connection available, then we're not autopolling:
@@ -293,7 +293,7 @@ Partial Public Class VaraSession
     ''' Returns whether a click was actually performed. A disabled menu, meaning a session is busy,
     ''' gives False.
     ''' </summary>
-    Public Function StartAutoSend() As Boolean
+    Public Function StartAutoSend() As Boolean Implements Session.StartAutoSend
         'Called from frmMain
 
         If blnPeerToPeer Then
@@ -320,7 +320,7 @@ Partial Public Class VaraSession
     ''' commands this method only clears the flag, so it must be set by the code handling TNC
     ''' replies. With no command port the command is skipped and True is returned.
     ''' </summary>
-    Public Function TNCCommandToSend(ByVal strCommand As String) As Boolean
+    Public Function TNCCommandToSend(ByVal strCommand As String) As Boolean Implements Session.TNCCommandToSend
         'used to send immediate commands to the Vara TNC while avoiding any locks
         'the hang if we send while in the middle of a large data transfer
         'used only during session initialization now.  Other commands

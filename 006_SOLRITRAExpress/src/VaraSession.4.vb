@@ -369,7 +369,7 @@ Partial Public Class VaraSession
         ' Vara not found.
         ' Allow the user to point us to it.
         '
-        Dim dlgDownloadVara As New DialogDownloadVara(objINIFile.GetString("Vara TNC", "Vara Program File", "C:\VARA\Vara.exe"))
+        Dim dlgDownloadVara As New DialogDownloadVara
 
         ' The user's choice is saved only when the dialog returns OK with a non-empty path.
         ' Otherwise an empty string is returned and the INI entry is left unchanged.

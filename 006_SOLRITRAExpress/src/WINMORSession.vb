@@ -11,6 +11,7 @@ Imports System.Text
 Public Class WINMORSession
 
 	Dim blnActive As Boolean
+	Dim blnRestarting As Boolean
 	Dim blnBusy As Boolean
 	Dim blnCmd As Boolean
 	Dim blnConnecting As Boolean
@@ -106,10 +107,10 @@ Public Class WINMORSession
 
 		Dim dblFrequency As Double
 		Dim strCallsign As String = txtRemoteCallsign.Text.Trim.ToUpper
-		If blnMARS Then
-			If Not IsValidMARSCallsign(strCallsign) Then Return
+		If objSELSALORInterop.IsSHARESorMARScallsign(strMyCallsign) Then
+			If Not objSELSALORInterop.IsSHARESorMARScallsign(strCallsign) Then Return
 		Else
-			If Not IsValidHamCallsign(strCallsign) Then Return
+			If Not IsValidCallsign(strCallsign) Then Return
 		End If
 		If Not IsNumeric(txtCenterFrequency.Text) Then Return
 		dblFrequency = txtCenterFrequency.Text
@@ -164,9 +165,9 @@ Public Class WINMORSession
 		txtWINMORSession.AppendText(strEntry.Replace(Chr(13), vbCrLf))
 
 		If Not blnPeerToPeer Then
-			EventLog("WM SELSALOR " & strEntry)
+			EventsLog("WM SELSALOR " & strEntry)
 		Else
-			EventLog("WM P2P " & strEntry)
+			EventsLog("WM P2P " & strEntry)
 		End If
 
 
@@ -181,7 +182,7 @@ Public Class WINMORSession
 		If Not blnPeerToPeer Then
 			If My.Computer.FileSystem.FileExists(strDataDirectory & "SOLRITRA Channels.dat") Then
 				Dim objChannelSelector As New ChannelsSelector
-				Dim selectedChannel As Channel
+				Dim selectedChannel As HFChannel
 
 				selectedChannel = objChannelSelector.ShowSelector(21, 22, objRadio)
 				' Only the 500 and 1600 bandwidths are sent to the TNC.
@@ -274,14 +275,14 @@ Public Class WINMORSession
 
 	Private Sub mnuStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuStart.Click
 
-		If blnMARS Then
-			If Not IsValidMARSCallsign(txtRemoteCallsign.Text) Then
+		If objSELSALORInterop.IsSHARESorMARScallsign(strMyCallsign) Then
+			If Not objSELSALORInterop.IsSHARESorMARScallsign(txtRemoteCallsign.Text) Then
 				MsgBox("A valid MARS callsign is required...", MsgBoxStyle.Information)
 				txtRemoteCallsign.Focus()
 				Exit Sub
 			End If
 		Else
-			If Not IsValidHamCallsign(txtRemoteCallsign.Text) Then
+			If Not IsValidCallsign(txtRemoteCallsign.Text) Then
 				MsgBox("A valid amateur callsign is required...", MsgBoxStyle.Information)
 				txtRemoteCallsign.Focus()
 				Exit Sub
@@ -398,7 +399,7 @@ Public Class WINMORSession
 		mnuSessionType.Enabled = False
 		mnuChannelSelection.Enabled = False
 
-		EventLog(Chr(13))
+		EventsLog(Chr(13))
 		txtWINMORSession.Clear()
 
 		If blnPeerToPeer Then
@@ -800,7 +801,7 @@ Public Class WINMORSession
 			GoTo InitDone
 		End If
 
-		If blnEnableTraceFiles Then
+		If blnDoIoTrace Then
 			If Not TNCCommandToSend("Log True") Then GoTo InitDone
 			If Not TNCCommandToSend("DebugLog True") Then GoTo InitDone
 		Else
@@ -816,7 +817,7 @@ Public Class WINMORSession
 		If Not TNCCommandToSend("Capture " & strWMCaptureDevice) Then GoTo InitDone
 		If Not TNCCommandToSend("Playback " & strWMPlaybackDevice) Then GoTo InitDone
 		If Not TNCCommandToSend("GridSquare " & strMyGridSquare.ToUpper) Then GoTo InitDone
-		If blnWMMorseId Then
+		If blnWMMorseIdEnabled Then
 			If Not TNCCommandToSend("CWID True") Then GoTo InitDone
 		Else
 			If Not TNCCommandToSend("CWID False") Then GoTo InitDone
@@ -1005,7 +1006,7 @@ InitDone:
 		End If
 
 		blnWMShowTNC = objINIFile.GetBoolean("WINMOR TNC", "Show TNC", True)
-		blnWMMorseId = objINIFile.GetBoolean("WINMOR TNC", "Morse ID", True)
+		blnWMMorseIdEnabled = objINIFile.GetBoolean("WINMOR TNC", "Morse ID", True)
 		blnWMShowTNC = objINIFile.GetBoolean("WINMOR TNC", "Show TNC", True)
 		intWMBandwidth = objINIFile.GetInteger("WINMOR TNC", "Bandwidth", 500)
 		intWMDriveLevel = objINIFile.GetInteger("WINMOR TNC", "Drive Level", 90)

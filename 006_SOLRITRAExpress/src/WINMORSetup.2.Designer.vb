@@ -15,6 +15,7 @@ Partial Class WINMORSetup
     End Sub
 
     'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
@@ -291,4 +292,21 @@ Partial Class WINMORSetup
     Friend WithEvents btnHelp As System.Windows.Forms.Button
     Friend WithEvents btnDSPTest As System.Windows.Forms.Button
     Friend WithEvents btnRadio As System.Windows.Forms.Button
+    Friend WithEvents txtDataPort As System.Windows.Forms.TextBox
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents nudCommandPort As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents cmbPlayback As System.Windows.Forms.ComboBox
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents cmbCapture As System.Windows.Forms.ComboBox
+    Friend WithEvents chkMorseCodeId As System.Windows.Forms.CheckBox
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents btnUpdate As System.Windows.Forms.Button
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents nudDriveLevel As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents cmbBandwidth As System.Windows.Forms.ComboBox
+    Friend WithEvents txtTNCAddress As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
 End Class

@@ -4,6 +4,8 @@ Imports Microsoft.DirectX.DirectSound
 
 Public Class WINMORSetup
 
+    Private objWINMOR As WINMORSession = TryCast(Globals.objSession, WINMORSession)
+
     ''' <summary>
     ''' Wraps DeviceInformation so ToString yields the trimmed description.
     ''' </summary>
@@ -70,7 +72,7 @@ Public Class WINMORSetup
 
     Private Sub btnUpdate_Click(sender As System.Object, e As System.EventArgs) Handles btnUpdate.Click
 
-        blnMorseId = chkMorseCodeId.Checked
+        blnWMMorseIdEnabled = chkMorseCodeId.Checked
 
         strWMCaptureDevice = cmbCapture.Text
         strWMPlaybackDevice = cmbPlayback.Text
@@ -150,7 +152,7 @@ Public Class WINMORSetup
         Next objDeviceInformation
 
 
-        chkMorseCodeId.Checked = blnWMMorseId
+        chkMorseCodeId.Checked = blnWMMorseIdEnabled
         cmbBandwidth.Text = intWMBandwidth.ToString
         ' Under DropDownList the saved name is selected only when it matches a listed entry.
         cmbCapture.Text = strWMCaptureDevice

@@ -1,0 +1,65 @@
+Imports System
+Imports System.ComponentModel
+Imports System.Diagnostics
+Imports System.Xml.Schema
+Imports System.Xml.Serialization
+
+Namespace IridiumGo
+
+    ''' <summary>
+    ''' One named option of a task or status request, with its value and data type as text.
+    ''' </summary>
+    <Serializable>
+    <DebuggerStepThrough()>
+    <DesignerCategory("code")>
+    <XmlType(Namespace:="http://iridiumgo.lan/sdk/")>
+    Public Class sdk_generic_option_t
+        Implements INotifyPropertyChanged
+
+        Private nameField As String
+
+        Private valueField As String
+
+        Private dataTypeField As String
+
+        <XmlElement(Form:=XmlSchemaForm.Unqualified, Order:=0)>
+        Public Property name As String
+            Get
+                Return Me.nameField
+            End Get
+            Set(value As String)
+                Me.nameField = value
+                Me.RaisePropertyChanged("name")
+            End Set
+        End Property
+
+        <XmlElement(Form:=XmlSchemaForm.Unqualified, Order:=1)>
+        Public Property value As String
+            Get
+                Return Me.valueField
+            End Get
+            Set(value As String)
+                Me.valueField = value
+                Me.RaisePropertyChanged("value")
+            End Set
+        End Property
+
+        <XmlElement(Form:=XmlSchemaForm.Unqualified, Order:=2)>
+        Public Property dataType As String
+            Get
+                Return Me.dataTypeField
+            End Get
+            Set(value As String)
+                Me.dataTypeField = value
+                Me.RaisePropertyChanged("dataType")
+            End Set
+        End Property
+
+        Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+
+        Protected Sub RaisePropertyChanged(ByVal propertyName As String)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+        End Sub
+
+    End Class
+End Namespace
