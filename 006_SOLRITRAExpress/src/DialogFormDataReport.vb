@@ -38,7 +38,7 @@ Public Class DialogFormDataReport
         For Each filename As String In fils
             ' The directory is cut at the last backslash and the extension at the last dot, so
             ' "C:\Data\Wx.Report.txt" gives "Wx.Report". A name starting with a dot is skipped.
-            Dim ix As Integer = filename.LastIndexOf("\"c)
+            Dim ix As Integer = filename.LastIndexOfAny({"\"c, "/"c})
             If ix >= 0 Then
                 Dim fn As String = filename.Substring(ix + 1)
                 Dim ix2 As Integer = fn.LastIndexOf("."c)

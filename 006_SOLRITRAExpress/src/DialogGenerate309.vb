@@ -232,7 +232,7 @@ Public Class DialogGenerate309
 
         ' Requires both a colon and a backslash somewhere in the text. "C:\Logs\log.pdf" passes,
         ' and a path without a drive letter is rejected.
-        If Not txtOutputPdfFile.Text.Contains(":") Or Not txtOutputPdfFile.Text.Contains("\") Then
+        If (Not txtOutputPdfFile.Text.Contains(":") Or Not txtOutputPdfFile.Text.Contains("\")) And Not txtOutputPdfFile.Text.Trim.StartsWith("/") Then
             MsgBox("You must specify the drive letter and folder where the pdf will be written", MsgBoxStyle.Exclamation)
             txtOutputPdfFile.Focus()
             Exit Sub

@@ -89,7 +89,7 @@ Public Class DialogGenerate309CSV
         End If
         ' Both a colon and a backslash must appear somewhere, so a relative name or a path such as
         ' \\host\share\a.csv is rejected.
-        If txtCSVFile.Text.Contains(":") = False Or txtCSVFile.Text.Contains("\") = False Then
+        If (txtCSVFile.Text.Contains(":") = False Or txtCSVFile.Text.Contains("\") = False) And Not txtCSVFile.Text.Trim.StartsWith("/") Then
 
             MsgBox("You must specify the drive letter and folder where the CSV file will be written", vbExclamation)
             txtCSVFile.Focus()

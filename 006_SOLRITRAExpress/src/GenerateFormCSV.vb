@@ -75,7 +75,7 @@ Public Class GenerateFormCSV
 
         ' Both a colon and a backslash are required, so relative names and UNC paths such as
         ' \\host\share\a.csv are rejected.
-        If txtCSVFile.Text.Contains(":") = False Or txtCSVFile.Text.Contains("\") = False Then
+        If (txtCSVFile.Text.Contains(":") = False Or txtCSVFile.Text.Contains("\") = False) And Not txtCSVFile.Text.Trim.StartsWith("/") Then
             MsgBox("You must specify the drive letter and folder where the CSV file will be written", MsgBoxStyle.Exclamation)
             txtCSVFile.Focus()
             Exit Sub

@@ -69,7 +69,7 @@ Public Class GenerateFormKML
         End If
         ' Both a colon and a backslash must appear, so a bare file name is rejected, and so is a
         ' network path with no drive letter.
-        If Not Me.txtKMLFile.Text.Contains(":") Or Not Me.txtKMLFile.Text.Contains("\") Then
+        If (Not Me.txtKMLFile.Text.Contains(":") Or Not Me.txtKMLFile.Text.Contains("\")) And Not Me.txtKMLFile.Text.Trim.StartsWith("/") Then
             MsgBox("You must specify the drive letter and folder where the KML file will be written", MsgBoxStyle.Exclamation)
             Me.txtKMLFile.Focus()
             Exit Sub

@@ -1,6 +1,5 @@
 Option Compare Text
 
-Imports System.IO
 Imports System.Threading
 
 Partial Public Class Main
@@ -70,7 +69,6 @@ Partial Public Class Main
         cmbSessionType.AddSection("Post Office", {"Telnet Post Office"})
         cmbSessionType.RestoreExpandedSections(objINIFile.GetString("Properties", "Session Sections", ""))
         cmbSessionType.Text = objINIFile.GetString("Properties", "Session Type", "Telnet Tortatra")
-        strServiceCodes = objINIFile.GetString("Properties", "Service Codes", strHamServiceCode)
 
         strCallSigns = objINIFile.GetString("Properties", "Call signs", "")
         Dim strCallsign As String = objINIFile.GetString("Properties", "Callsign", "")
@@ -1040,6 +1038,16 @@ Partial Public Class Main
 
     Private Sub mnuHelpIndex_Click(sender As Object, e As EventArgs) Handles mnuHelpIndex.Click
         ShowHelp(HelpNavigator.Index)
+    End Sub
+
+    Private Sub mnuAbout_Click(sender As Object, e As EventArgs) Handles mnuAbout.Click
+        Dim dlgAbout As New About
+        dlgAbout.ShowDialog()
+    End Sub
+
+    Private Sub mnuBackup_Click(sender As Object, e As EventArgs) Handles mnuBackup.Click
+        Dim dlgBackup As New DialogBackup
+        dlgBackup.ShowDialog()
     End Sub
 
     Private Sub mnuExit_Click(sender As Object, e As EventArgs) Handles mnuExit.Click

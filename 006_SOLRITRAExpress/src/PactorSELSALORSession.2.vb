@@ -663,7 +663,7 @@ Partial Public Class PactorSELSALORSession
         Log(strText)
     End Sub
 
-    Private Sub OnCheckTNCLinkDirection()
+    Private Sub OnCheckTNCLinkDirection() Handles objTNC.CheckTNCLinkDirection
         If Me.InvokeRequired Then
             RunOnUiThread(New MethodInvoker(AddressOf OnCheckTNCLinkDirection))
             Exit Sub
@@ -677,10 +677,10 @@ Partial Public Class PactorSELSALORSession
         End If
     End Sub
 
-    Private Sub OnCheckTNCLinkOffset()
+    Private Sub OnCheckTNCLinkOffset() Handles objTNC.CheckTNCLinkOffset
     End Sub
 
-    Private Sub OnCheckTNCLinkLevel()
+    Private Sub OnCheckTNCLinkLevel() Handles objTNC.CheckTNCLinkLevel
         If Me.InvokeRequired Then
             RunOnUiThread(New MethodInvoker(AddressOf OnCheckTNCLinkLevel))
             Exit Sub
@@ -724,7 +724,7 @@ Partial Public Class PactorSELSALORSession
         UpdatePactorSpeedDisplay()
     End Sub
 
-    Private Sub OnCheckTNCLinkRate()
+    Private Sub OnCheckTNCLinkRate() Handles objTNC.CheckTNCLinkRate
         If Me.InvokeRequired Then
             RunOnUiThread(New MethodInvoker(AddressOf OnCheckTNCLinkRate))
             Exit Sub
@@ -740,7 +740,7 @@ Partial Public Class PactorSELSALORSession
         End Try
     End Sub
 
-    Private Sub OnCheckTNCLinkState()
+    Private Sub OnCheckTNCLinkState() Handles objTNC.CheckTNCLinkState
         If Me.InvokeRequired Then
             RunOnUiThread(New MethodInvoker(AddressOf OnCheckTNCLinkState))
             Exit Sub
@@ -754,7 +754,7 @@ Partial Public Class PactorSELSALORSession
     End Sub
 
 
-    Private Sub OnCheckTNCLinkStatus()
+    Private Sub OnCheckTNCLinkStatus() Handles objTNC.CheckTNCLinkStatus
         If Me.InvokeRequired Then
             RunOnUiThread(New MethodInvoker(AddressOf OnCheckTNCLinkStatus))
             Exit Sub
@@ -781,7 +781,7 @@ Partial Public Class PactorSELSALORSession
         UpdatePactorSpeedDisplay()
     End Sub
 
-    Private Sub OnConnected(strRemoteCallsign As String)
+    Private Sub OnConnected(strRemoteCallsign As String) Handles objTNC.OnConnected
         If Me.InvokeRequired Then
             ' A lambda is used instead of a MethodInvoker so the remote callsign travels with the
             ' call to the UI thread.
@@ -842,7 +842,7 @@ Partial Public Class PactorSELSALORSession
         objB2Protocol.B2OnConnected(strRemoteCallsign, blnListening)
     End Sub
 
-    Private Sub OnEncrypted(blnIsEncrypted As Boolean)
+    Private Sub OnEncrypted(blnIsEncrypted As Boolean) Handles objTNC.OnEncrypted
         ' No thread marshalling here; only the flag and log lines change. Labels pick up the AES
         ' marker on the next OnCheckTNCLinkLevel or on connect.
         blnEncryptedConnection = blnIsEncrypted
@@ -874,7 +874,7 @@ Partial Public Class PactorSELSALORSession
         End If
     End Function
 
-    Private Sub OnDisconnected()
+    Private Sub OnDisconnected() Handles objTNC.OnDisconnected
         If Me.InvokeRequired Then
             RunOnUiThread(New MethodInvoker(AddressOf OnDisconnected))
             Exit Sub

@@ -1,5 +1,6 @@
 ' PactorSELSALORSession members that no numbered piece holds: the Session interface, the form's
-' component container, the Start/Stop menu state, the log, and starting and stopping auto-connect.
+' component container, Load, the start-up tick and closing, the Start/Stop menu state, the log, and
+' starting and stopping auto-connect.
 Partial Public Class PactorSELSALORSession
 
     Private components As System.ComponentModel.IContainer
@@ -25,7 +26,9 @@ Partial Public Class PactorSELSALORSession
     Private blnShowChannelModes As Boolean = True
 
     Public Sub New()
+        blnIgnoreAESchange = True       ' The designer's "AES Off" text is no operator's choice
         InitializeComponent()
+        blnIgnoreAESchange = False
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -35,6 +38,205 @@ Partial Public Class PactorSELSALORSession
             End If
         Finally
             MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Reads the Pactor settings, resolves the level and AES state and disables the session
+    ''' controls; tmrStartup then creates B2Protocol, the TNC and the radio, as in the P2P form.
+    ''' </summary>
+    Private Sub PactorSELSALOR_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        blnActive = True
+        blnFormClosing = False
+
+        mnuAbort.Enabled = False
+        mnuStart.Enabled = False
+        mnuStop.Enabled = False
+        mnuChannelSelection.Enabled = False
+        lblFavoriteChannels.Enabled = False
+        cmbFavoriteChannels.Enabled = False
+        btnSelectFavorite.Enabled = False
+        btnAddToFavorites.Enabled = False
+        btnRemoveFromFavorites.Enabled = False
+
+        If blnDistanceMiles Then
+            mnuRange.Text = "Range (mi)"
+        Else
+            mnuRange.Text = "Range (km)"
+        End If
+
+        SetSessionWindow(Me, "Pactor SELSALOR", 640, 400)
+        SetTextFontAndColors(txtPactorSession, True)
+
+        strPactorAESkey = objINIFile.GetString("Pactor", "AES Firmware Key", "")
+        strPactorTNCType = objINIFile.GetString("Pactor TNC", "Type", "")
+        strPactorSerialPort = objINIFile.GetString("Pactor TNC", "Port", "")
+        strPactorIPaddress = objINIFile.GetString("Pactor TNC", "IP Address", "")
+        strPactorIPport = objINIFile.GetString("Pactor TNC", "IP Port", "3000")
+        intPactorFSKLevel = GetBoundedINIInteger("Pactor TNC", "FSKA", 150, 0, 4000)
+        intPactorPSKLevel = GetBoundedINIInteger("Pactor TNC", "PSKA", 150, 0, 4000)
+        intPactorTxDelay = GetBoundedINIInteger("Pactor TNC", "TX Delay", 30, 0, 80)
+        intPactorCsDelay = GetBoundedINIInteger("Pactor TNC", "CS Delay", 50, 1, 155)
+        intPactorSerialBaud = objINIFile.GetInteger("Pactor TNC", "Baud", 57600)
+        blnPactorBusy = objINIFile.GetBoolean("Pactor TNC", "Pactory Busy Detection", False)
+        blnPactorLongpath = objINIFile.GetBoolean("Pactor TNC", "Pactor Longpath", False)
+        blnPactorFecIdEnabled = objINIFile.GetBoolean(CallsignAndQualifier(), "Pactor FEC ID", False)
+        blnPactorAES = objINIFile.GetBoolean(CallsignAndQualifier(), "Pactor AES", False)
+        intPactorCallTries = GetBoundedINIInteger("Pactor TNC", "Pactor Call Tries", 35, 30, 255)
+        intPactorRetries = objINIFile.GetInteger("Pactor TNC", "Pactor Retries", 35)
+
+        strMaxPactorLevel = objINIFile.GetString(CallsignAndQualifier(), "Max Pactor Level", "")
+        If strMaxPactorLevel = "" Then strMaxPactorLevel = objINIFile.GetString("Pactor TNC", "Max Level", "3")
+        If Not P4modem(strPactorTNCType) And strMaxPactorLevel = "4" Then strMaxPactorLevel = "3"
+        If Not P4modem(strPactorTNCType) Then blnPactorAES = False
+        If HamUser() Then            ' No busy override, FEC ID or encryption for hams
+            blnPactorBusy = False
+            blnPactorFecIdEnabled = False
+            blnPactorAES = False
+            mnuAES.Enabled = False
+        Else
+            mnuAES.Enabled = True
+        End If
+        SetAES()
+        If blnPactorAES Then strMaxPactorLevel = "4"
+        If strMaxPactorLevel = "4" Then tmrPoll.Interval = 80 Else tmrPoll.Interval = 100
+        UpdatePactorLevelDisplay()
+
+        intAutoConnectInterval = objINIFile.GetInteger(CallsignAndQualifier(), "Pactor Auto-connect Interval", 0)
+        blnAllowHFAutoConnect = AllowHFAutoConnect()
+        If blnAllowHFAutoConnect Then enmEnablePolling = objINIFile.GetInteger(CallsignAndQualifier(), "EnableHFPolling", HFAutoPolling.Disabled) Else enmEnablePolling = HFAutoPolling.Disabled
+        mnuAutoPolling.Visible = blnAllowHFAutoConnect
+        mnuAutoPollingSeparator.Visible = blnAllowHFAutoConnect
+        mnuAutomaticConnection.Enabled = blnAllowHFAutoConnect And Not blnPostOfficeSession
+        aryPolling = LoadPactorPollEntries("Pactor")
+
+        tmrStartup.Enabled = True
+    End Sub
+
+    ''' <summary>
+    ''' One-shot start-up: checks the TNC settings (offering the setup dialog once), creates
+    ''' B2Protocol through SetRadioOnly and the SCS TNC, starts the TNC and the radio, loads the
+    ''' favorites and restores the last channel. strTrace names the step for the exception report.
+    ''' </summary>
+    Private Sub tmrStartup_Tick(sender As Object, e As EventArgs) Handles tmrStartup.Tick
+        tmrStartup.Enabled = False
+        Static blnFirstTime As Boolean
+        Dim strTrace As String = "Checking the TNC settings"
+        Application.DoEvents()
+        Try
+            If blnFirstTime Then Exit Sub
+            blnFirstTime = True
+
+            txtPactorSession.Clear()
+            Dim strPortInUse As String = "Port " & strPactorSerialPort & ", " & intPactorSerialBaud.ToString & " baud"
+            If strPactorSerialPort = "(TCP/IP)" Then strPortInUse = "IP address " & strPactorIPaddress & ":" & strPactorIPport
+            Log("*** Initializing the " & strPactorTNCType & " TNC,  Pactor " & strMaxPactorLevel & ", " & strPortInUse & vbCr)
+
+            If strPactorSerialPort = "" Or strPactorTNCType = "" Then
+                Dim strMode As String = "Tortatra"
+                If blnRadioOnlySession Then strMode = "Radio-only"
+                If New PactorSetup(strMode).ShowDialog = DialogResult.OK Then
+                    RestartSession(True)
+                    Exit Sub
+                End If
+                Close()
+                Exit Sub
+            End If
+
+            strTrace = "Creating B2Protocol"
+            SetRadioOnly(blnRadioOnlySession)
+
+            strTrace = "Creating the TNC"
+            If strPactorTNCType.StartsWith("PTC-") Then
+                objTNC = New PactorSCS(False)
+                SetStart(True)
+            Else
+                MsgBox("Pactor TNC type not recognized.", MsgBoxStyle.Information)
+                Exit Sub
+            End If
+            objTNC.SetCallsignHost(strMyCallsign)
+
+            If strMyCallsign.Length > 8 Then
+                MessageBox.Show("Your callsign, " & strMyCallsign & ", is " & strMyCallsign.Length.ToString & " characters long which exceeds the Pactor modem limit of 8 characters.", "Callsign too long", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            ElseIf strMyCallsign.Length = 8 And blnRadioOnlySession Then
+                MessageBox.Show("Your callsign, " & strMyCallsign & ", is 8 characters long which exceeds the limit of 7 characters for radio-only calls.", "Callsign too long", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
+
+            strTrace = "Starting TNC"
+            objTNC.NewStart()
+
+            strTrace = "Allocating radio object"
+            Dim strRadioDescriptor As String = GetRadioDescription()
+            If strRadioDescriptor <> "" Then
+                Log("*** Using " & strRadioDescriptor & vbCr)
+            Else
+                Log("*** No radio has been selected." & vbCr)
+            End If
+            If objRadio Is Nothing Then objRadio = New Radio(strPactorTNCType, 1500)
+
+            strTrace = "Setting up list of favorite channels"
+            SetupFavoriteChannelList()
+            If blnAllowHFAutoConnect Then LoadBestChannels()
+
+            strTrace = "Setting screen field values"
+            If blnRememberFrequency Then
+                txtRemoteCallsign.Text = objINIFile.GetString(CallsignAndQualifier(), "Pactor SELSALOR Remote Callsign", "")
+                txtCenterFrequency.Text = objINIFile.GetString(CallsignAndQualifier(), "Pactor SELSALOR Center Frequency", "0.000")
+                If KHzToHz(txtCenterFrequency.Text) > 1800000 Then
+                    txtDialFrequency.Text = Format((ConvertStringToDouble(txtCenterFrequency.Text, "PactorSELSALOR 3") - objRadio.GetOffset() / 1000), "0.000")
+                    objB2Protocol.SetFrequency(txtCenterFrequency.Text)
+                    objRadio.SetFrequency(KHzToHz(txtCenterFrequency.Text), "", True, 0)
+                    objRadio.USBMod = False
+                End If
+                txtBearing.Text = LookupChannelBearing(txtRemoteCallsign.Text)
+                txtRange.Text = LookupChannelDistance(txtRemoteCallsign.Text)
+            End If
+
+            If objTNC.ReadyState = ReadyState.Failed Then Log("*** " & objTNC.ErrorDescription & vbCr) Else Log("*** Ready" & vbCr)
+        Catch ex As Exception
+            Exceptions("PactorSELSALORSession.tmrStartup_Tick " & strTrace & ": " & Err.Description, True)
+        End Try
+        BringToFront()
+    End Sub
+
+    ''' <summary>
+    ''' Closing is refused while Stop is enabled, that is during a call or a link.
+    ''' </summary>
+    Private Sub PactorSELSALOR_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+        If mnuStop.Enabled Then
+            MsgBox("Not during an active link.", MsgBoxStyle.Exclamation)
+            e.Cancel = True
+            Exit Sub
+        End If
+        blnFormClosing = True
+        Cursor = Cursors.WaitCursor
+        tmrStartAutoConnect.Enabled = False
+        objMain.UpdateMainStatusBar("No active session.", "", False)
+    End Sub
+
+    ''' <summary>
+    ''' Releases B2Protocol, the radio and the TNC, saves the channel fields and the window
+    ''' position, then opens the session type switched to or brings the main window forward.
+    ''' </summary>
+    Private Sub PactorSELSALOR_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+        If objB2Protocol IsNot Nothing Then objB2Protocol.Close()
+        If objRadio IsNot Nothing Then objRadio.CloseRadio()
+        If objTNC IsNot Nothing Then objTNC.Close()
+        Try
+            If objBestChannel IsNot Nothing Then objBestChannel.SaveChannelStats()
+            objINIFile.WriteString(CallsignAndQualifier(), "Pactor SELSALOR Remote Callsign", txtRemoteCallsign.Text.Trim)
+            objINIFile.WriteString(CallsignAndQualifier(), "Pactor SELSALOR Center Frequency", txtCenterFrequency.Text.Trim)
+            If WindowState = FormWindowState.Normal Then SaveSessionWindow(Me, "Pactor SELSALOR")
+            blnActive = False
+            If blnSwitchSessionType Then
+                objMain.mnuStartSession.PerformClick()
+            Else
+                MainForeground()
+            End If
+        Catch
+            Exceptions("PactorSELSALORSession.FormClosed exception: " & Err.Description, True)
         End Try
     End Sub
 

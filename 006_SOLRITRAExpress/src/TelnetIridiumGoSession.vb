@@ -236,7 +236,7 @@ Public Class TelnetIridiumGoSession
     ''' Activated fires every time the window regains focus; the static flag limits the startup work
     ''' to the first activation.
     ''' </summary>
-    Private Sub TelnetIridiumGoSession_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub TelnetIridiumGoSession_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated, MyBase.Shown
         'Do initialization after form is realized
         Static blnInitialized As Boolean
         Application.DoEvents()
@@ -743,6 +743,7 @@ L0:
         txtTelnetSession.Clear()
         Log("***  ---  Starting Iridium GO connection  ---" & vbCr)
         intReconnectionTryCount = 0
+        BeginConnecting()
         SetStartEnabled(True)
     End Sub
 

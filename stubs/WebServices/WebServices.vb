@@ -66,6 +66,10 @@ Public Module WebServices
             ServeUpdate(objContext, Uri.UnescapeDataString(strPath.Substring("/autoupdate/".Length)))
             Return
         End If
+        If strPath = "/gateway/channel/report" Then
+            ReportChannels(objContext)
+            Return
+        End If
         Dim strBody As String
         Using objReader As New StreamReader(objContext.Request.InputStream, Encoding.UTF8)
             strBody = objReader.ReadToEnd
@@ -180,6 +184,25 @@ Public Module WebServices
             objContext.Response.StatusCode = 404
             Return
         End If
+        objContext.Response.OutputStream.Write(bytReply, 0, bytReply.Length)
+    End Sub
+
+    ' The gateway channels listed in channels.txt of the update folder (Callsign|Grid square|Frequency Hz|Mode|Hours|Service code
+    ' a line) that lie in the asked frequency range and have one of the asked modes and service codes
+    Private Sub ReportChannels(objContext As HttpListenerContext)
+        Dim objQuery As Specialized.NameValueCollection = objContext.Request.QueryString
+        Dim strModes() As String = If(objQuery("Modes"), "").Split(","c)
+        Dim strCodes() As String = If(objQuery("ServiceCodes"), "").Split(" "c, "+"c, ","c)
+        Dim strFile As String = Path.Combine(strUpdateFolder, "channels.txt")
+        Dim lstChannels As New List(Of String)
+        For Each strLine As String In If(File.Exists(strFile), File.ReadAllLines(strFile), New String() {})
+            Dim strFields() As String = strLine.Split("|"c)
+            If strFields.Length < 6 OrElse CInt(strFields(2)) < CInt(objQuery("FrequencyMinimum")) OrElse CInt(strFields(2)) > CInt(objQuery("FrequencyMaximum")) Then Continue For
+            If Not strModes.Contains(strFields(3)) OrElse Not strCodes.Contains(strFields(5)) Then Continue For
+            lstChannels.Add(String.Format("{{""Callsign"":""{0}"",""Gridsquare"":""{1}"",""Frequency"":{2},""Mode"":{3},""Hours"":""{4}"",""ServiceCode"":""{5}""}}", strFields))
+        Next
+        Dim bytReply() As Byte = Encoding.UTF8.GetBytes("{""Channels"":[" & String.Join(",", lstChannels) & "]}")
+        objContext.Response.ContentType = "application/json"
         objContext.Response.OutputStream.Write(bytReply, 0, bytReply.Length)
     End Sub
 
