@@ -304,6 +304,11 @@ Partial Public Class Main
 
     Public Sub InitializeFolderLists(Optional strFolder As String = "")
 
+        ' Called as Main.X from another thread, the default instance is not the program's window
+        If objMain IsNot Nothing AndAlso objMain IsNot Me Then
+            objMain.InitializeFolderLists(strFolder)
+            Return
+        End If
         If InvokeRequired Then
             BeginInvoke(New MethodInvoker(Sub() InitializeFolderLists(strFolder)))
             Return
@@ -687,6 +692,10 @@ Partial Public Class Main
     ''' </summary>
     Public Sub UpdateMainStatusBar(strStatus As String, strAdvice As String, blnSessionActive As Boolean)
 
+        If objMain IsNot Nothing AndAlso objMain IsNot Me Then
+            objMain.UpdateMainStatusBar(strStatus, strAdvice, blnSessionActive)
+            Return
+        End If
         If InvokeRequired Then
             BeginInvoke(New MethodInvoker(Sub() UpdateMainStatusBar(strStatus, strAdvice, blnSessionActive)))
             Return

@@ -1,0 +1,191 @@
+''' <summary>
+''' The main window's jobs, run in a fresh program folder with callsign N0CALL. The web services
+''' setting points at a closed port of this machine, so no server is reached.
+''' </summary>
+<Collection("Globals")>
+Public Class MainJobsTests
+    Implements IDisposable
+
+    Private ReadOnly strFolder As String
+    Private ReadOnly frmMain As Main
+
+    Public Sub New()
+        strFolder = Path.Combine(Path.GetTempPath(), "MainJobs" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(strFolder)
+        strExecutionDirectory = strFolder & "\"
+        strMyCallsign = "N0CALL"
+        strMyCallsignQualifier = ""
+        strGlobalTemplatesDirectory = strExecutionDirectory & "Global Folders\Templates\"
+        strStandardTemplatesDirectory = strExecutionDirectory & "Standard Templates\"
+        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
+        objGlobalDatabase = New GlobalDatabase
+        objGlobalDatabase.Initialize()
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        frmMain = New Main
+        objMain = frmMain
+        frmMain.InitializeFolderLists()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        objExpressDatabase.Close()
+        objGlobalDatabase.Close()
+        frmMain.Dispose()
+        Try
+            Directory.Delete(strFolder, True)
+        Catch
+        End Try
+    End Sub
+
+    Private Function FindControl(Of T As System.Windows.Forms.Control)(strName As String) As T
+        Return DirectCast(frmMain.Controls.Find(strName, True)(0), T)
+    End Function
+
+    Private Function PostToOutbox(strSubject As String) As String
+        Dim objMessage As New Message
+        With objMessage
+            .MessageDate = Date.UtcNow
+            .Sender = strMyCallsign
+            .Source = strMyCallsign
+            .Subject = strSubject
+            .Body = "Test body"
+        End With
+        objMessage.AddAddress("W1AW")
+        Assert.True(objMessage.EncodeMime())
+        objExpressDatabase.SaveMessage(objMessage, "Outbox", False, False, False)
+        objExpressDatabase.SetMessageSendPending(objMessage.MessageId, True, True)
+        frmMain.MessageSent()
+        Return objMessage.MessageId
+    End Function
+
+    Private Sub SelectOnly(strMessageId As String)
+        Dim grdList As System.Windows.Forms.DataGridView = FindControl(Of System.Windows.Forms.DataGridView)("grdMessageList")
+        For Each objRow As System.Windows.Forms.DataGridViewRow In grdList.Rows
+            objRow.Selected = CStr(objRow.Cells("MessageID").Value) = strMessageId
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ComposedMessageIsPostedToOutbox()
+        Dim strId As String = PostToOutbox("Posted")
+
+        Assert.Equal(1, objExpressDatabase.CheckPendingOutboundMessages())
+        Assert.Equal("Outbox (1)", FindControl(Of System.Windows.Forms.ListBox)("lstFixedFolders").Items(2).ToString)
+        frmMain.DisplayFolder("Outbox (1)")
+        Dim grdList As System.Windows.Forms.DataGridView = FindControl(Of System.Windows.Forms.DataGridView)("grdMessageList")
+        Assert.Equal(1, grdList.Rows.Count)
+        Assert.Equal(strId, CStr(grdList.Rows(0).Cells("MessageID").Value))
+        Assert.Equal("Posted", CStr(grdList.Rows(0).Cells("Subject").Value))
+    End Sub
+
+    <Fact>
+    Public Sub MessageMovesToSavedItemsAndIsDeleted()
+        Dim strId As String = PostToOutbox("Move me")
+        frmMain.DisplayFolder("Outbox")
+        SelectOnly(strId)
+        Dim mnuSelection As System.Windows.Forms.ContextMenuStrip = FindControl(Of System.Windows.Forms.DataGridView)("grdMessageList").ContextMenuStrip
+        mnuSelection.Items("mnuMoveToSaved").PerformClick()
+
+        Assert.True(objExpressDatabase.IsMIDInFolder(strId, "Saved Items"))
+        Assert.Equal(0, objExpressDatabase.CheckPendingOutboundMessages())
+        Assert.Equal("Outbox", FindControl(Of System.Windows.Forms.ListBox)("lstFixedFolders").Items(2).ToString)
+
+        frmMain.DisplayFolder("Saved Items")
+        SelectOnly(strId)
+        mnuSelection.Items("mnuMoveToDeleted").PerformClick()
+        Assert.True(objExpressDatabase.IsMIDInFolder(strId, "Deleted Items"))
+    End Sub
+
+    <Fact>
+    Public Sub ReplyAndForwardMarkTheOriginal()
+        Dim strId As String = PostToOutbox("Original")
+
+        Dim dlgReply As New MessageEditor
+        dlgReply.ReplyToSender(strId)
+        Assert.StartsWith("Re:", dlgReply.Controls.Find("txtSubject", True)(0).Text)
+        dlgReply.Dispose()
+        Assert.True(objExpressDatabase.MessageReplied(strId))
+
+        Dim dlgForward As New MessageEditor
+        dlgForward.ForwardMessage(strId, False)
+        Assert.StartsWith("Fw:", dlgForward.Controls.Find("txtSubject", True)(0).Text, StringComparison.OrdinalIgnoreCase)
+        dlgForward.Dispose()
+        Assert.True(objExpressDatabase.MessageForwarded(strId))
+    End Sub
+
+    <Fact>
+    Public Sub ContactsAndGroupAddressesAreSavedAndReadBack()
+        objExpressDatabase.AddContact(New ContactEntry With {.strContact = "w1aw", .strName = "Club"})
+        objExpressDatabase.SaveContacts()
+        File.WriteAllText(strDataDirectory & "Group Addresses.txt", "NET1 W1AW K1ABC" & vbCrLf)
+        objExpressDatabase.Close()
+
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        Assert.NotNull(objExpressDatabase.FindContact("CLUB"))
+        Assert.True(objExpressDatabase.IsGroupAddress("NET1"))
+        Assert.Contains("K1ABC", objExpressDatabase.GetGroupAddresses("NET1"))
+        frmMain.DisplayContacts()
+        Assert.True(FindControl(Of System.Windows.Forms.ListBox)("lstContacts").Items.Contains("CLUB"))
+    End Sub
+
+    <Fact>
+    Public Sub PersonalFolderIsAddedAndRemoved()
+        objExpressDatabase.MakePersonalFolder("Nets")
+        frmMain.InitializeFolderLists()
+        Assert.True(objExpressDatabase.IsPersonalFolder("Nets"))
+        Assert.True(FindControl(Of System.Windows.Forms.ListBox)("lstPersonalFolders").Items.Contains("Nets"))
+
+        Dim strId As String = PostToOutbox("Net report")
+        objExpressDatabase.ChangeFolder(strId, "Nets")
+        objExpressDatabase.RemoveFolderEntries("Nets")
+        Assert.True(objExpressDatabase.IsMIDInFolder(strId, "Deleted Items"))
+    End Sub
+
+    <Fact>
+    Public Sub TemplateIsApplied()
+        File.WriteAllText(strExecutionDirectory & "N0CALL\Templates\Checkin.txt", "To: NET1" & vbCrLf & "Subj: Check-in <msgsender>" & vbCrLf & "Msg:" & vbCrLf & "Hello" & vbCrLf)
+        Dim objTemplate As New Template(New MessageEditor)
+        Dim objArgs As New Template.TemplateReadArgs With {.strTemplateFile = "Checkin", .strMsgSender = "N0CALL"}
+
+        Assert.True(objTemplate.ReadTemplate(objArgs))
+        Assert.Equal("Check-in N0CALL", objTemplate.strSubject.Trim)
+        Assert.Contains("NET1", objTemplate.strTo)
+        Assert.Contains("Hello", objTemplate.strMessage)
+    End Sub
+
+    <Theory>
+    <InlineData("")>
+    <InlineData("NOT A CALL")>
+    Public Sub SetupRefusesEmptyOrInvalidCallsign(strCallsign As String)
+        Dim dlgSetup As New SiteProperties(True)
+        dlgSetup.Show()
+        For Each objControl As System.Windows.Forms.Control In dlgSetup.Controls
+            If TypeOf objControl Is System.Windows.Forms.TextBox Then
+                objControl.Text = strCallsign
+                Exit For
+            End If
+        Next
+        ' The refusal shows a message box; close it as soon as it appears
+        Dim tmrClose As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler tmrClose.Tick, Sub()
+                                      Dim lstOpen As New List(Of System.Windows.Forms.Form)
+                                      For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
+                                          If frmOpen IsNot dlgSetup AndAlso frmOpen IsNot frmMain Then lstOpen.Add(frmOpen)
+                                      Next
+                                      For Each frmOpen As System.Windows.Forms.Form In lstOpen
+                                          frmOpen.Close()
+                                      Next
+                                  End Sub
+        tmrClose.Start()
+        strMyCallsign = "N0CALL"
+        dlgSetup.AcceptButton.PerformClick()
+        tmrClose.Stop()
+
+        Assert.NotEqual(System.Windows.Forms.DialogResult.OK, dlgSetup.DialogResult)
+        Assert.Equal("N0CALL", strMyCallsign)
+        dlgSetup.Dispose()
+    End Sub
+
+End Class

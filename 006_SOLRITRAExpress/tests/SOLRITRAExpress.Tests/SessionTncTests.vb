@@ -1,0 +1,252 @@
+''' <summary>
+''' The radio session forms, opened as the main window's Start Session does, against the TNC
+''' stand-ins of stubs/TncHosts with the message-server stand-in (stubs/MessageServer) behind the
+''' radio link, both on free ports of this machine. The ARDOP form starts its TNC program itself,
+''' so a copy of the stand-in takes that program's place. Callsign N0CALL in a fresh program
+''' folder; the main window is never shown.
+''' </summary>
+<Collection("Globals")>
+Public Class SessionTncTests
+    Implements IDisposable
+
+    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "stubs"))
+    Private ReadOnly strFolder As String
+    Private ReadOnly frmMain As Main
+    Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
+    Private ReadOnly intServerPort As Integer = FreePort()
+    Private ReadOnly strOutboxId As String
+    Private ReadOnly lstDialogs As New List(Of String)
+    Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
+
+    Public Sub New()
+        strFolder = Path.Combine(Path.GetTempPath(), "SessionTnc" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(strFolder)
+        strExecutionDirectory = strFolder & "\"
+        strMyCallsign = "N0CALL"
+        strMyCallsignQualifier = ""
+        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
+        objGlobalDatabase = New GlobalDatabase
+        objGlobalDatabase.Initialize()
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        objUsageStats = New UsageStats
+        frmMain = New Main
+        objMain = frmMain
+        tmrDialogs.Start()
+
+        ' The TNC stand-ins, also the one a form starts, find the message server through this setting.
+        Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
+        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """") With {.UseShellExecute = False}))
+
+        ' One message waits for N0CALL at the server, in the B2 message form; one waits in the Outbox.
+        Directory.CreateDirectory(Path.Combine(strFolder, "mailboxes", "N0CALL"))
+        File.WriteAllText(Path.Combine(strFolder, "mailboxes", "N0CALL", "SESSIONTNC01.b2f"),
+                          "Mid: SESSIONTNC01" & vbCrLf & "Date: 2026/12/18 12:00" & vbCrLf & "Type: Private" & vbCrLf & "From: W1AW" & vbCrLf &
+                          "To: N0CALL" & vbCrLf & "Subject: From W1AW" & vbCrLf & "Mbo: W1AW" & vbCrLf & "Body: 5" & vbCrLf & vbCrLf & "Hello" & vbCrLf)
+        Dim objMessage As New Message
+        With objMessage
+            .MessageDate = Date.UtcNow
+            .Sender = strMyCallsign
+            .Source = strMyCallsign
+            .Subject = "Over the radio"
+            .Body = "Test body"
+            .RoutingFlag = "C"
+        End With
+        objMessage.AddAddress("W1AW")
+        Assert.True(objMessage.EncodeMime())
+        objExpressDatabase.SaveMessage(objMessage, "Outbox", False, False, False)
+        objExpressDatabase.SetMessageSendPending(objMessage.MessageId, True, True)
+        strOutboxId = objMessage.MessageId
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        tmrDialogs.Stop()
+        For Each objProcess In lstProcesses
+            If Not objProcess.HasExited Then objProcess.Kill()
+        Next
+        objExpressDatabase.Close()
+        objGlobalDatabase.Close()
+        frmMain.Dispose()
+        Try
+            Directory.Delete(strFolder, True)
+        Catch
+        End Try
+    End Sub
+
+    ' A dialog the form raises (the offer to update propagation estimates after ten seconds, a
+    ' message box) is closed like the operator would, and noted.
+    Private Sub tmrDialogs_Tick(sender As Object, e As EventArgs) Handles tmrDialogs.Tick
+        For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
+            If frmOpen.Modal Then
+                lstDialogs.Add(frmOpen.Text)
+                frmOpen.Close()
+                Exit For
+            End If
+        Next
+    End Sub
+
+    ' A free port and the one above it, in the range the TNC settings allow (2000 to 32000).
+    Private Shared Function FreePort() As Integer
+        Dim objRandom As New Random()
+        Do
+            Dim intPort As Integer = objRandom.Next(20000, 31999)
+            Dim objFirst As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort)
+            Dim objSecond As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort + 1)
+            Try
+                objFirst.Start()
+                objSecond.Start()
+                Return intPort
+            Catch ex As System.Net.Sockets.SocketException
+            Finally
+                objFirst.Stop()
+                objSecond.Stop()
+            End Try
+        Loop
+    End Function
+
+    ' Runs the forms' timers until the condition holds or the seconds pass.
+    Private Shared Function WaitFor(fncCondition As Func(Of Boolean), intSeconds As Integer) As Boolean
+        Dim dttLimit As Date = Now.AddSeconds(intSeconds)
+        Do Until fncCondition()
+            If Now > dttLimit Then Return False
+            System.Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return True
+    End Function
+
+    Private Shared Function FindItem(frmForm As System.Windows.Forms.Form, strName As String) As System.Windows.Forms.ToolStripItem
+        For Each objControl As System.Windows.Forms.Control In frmForm.Controls
+            If TypeOf objControl Is System.Windows.Forms.ToolStrip Then
+                Dim arrFound() As System.Windows.Forms.ToolStripItem = CType(objControl, System.Windows.Forms.ToolStrip).Items.Find(strName, True)
+                If arrFound.Length > 0 Then Return arrFound(0)
+            End If
+        Next
+        Return Nothing
+    End Function
+
+    ' Opens the session type as the main window's Start Session does, waits until the form can
+    ' call, and calls.
+    Private Function StartCall(strType As String) As System.Windows.Forms.Form
+        frmMain.cmbSessionType.Text = strType
+        frmMain.StartSession()
+        Dim frmSession As System.Windows.Forms.Form = CType(objSession, System.Windows.Forms.Form)
+        Dim mnuStart As System.Windows.Forms.ToolStripItem = FindItem(frmSession, "mnuStart")
+        Assert.True(WaitFor(Function() mnuStart.Enabled, 30), "the TNC was not ready")
+        mnuStart.PerformClick()
+        Return frmSession
+    End Function
+
+    ' The main window was never shown; closed, it stays out of the way when a session closes.
+    Private Sub CloseSession(frmSession As System.Windows.Forms.Form)
+        frmMain.Dispose()
+        frmSession.Close()
+    End Sub
+
+    ' The message waiting at the server comes in, the Outbox message goes out, the link ends.
+    Private Sub AssertExchange(frmSession As System.Windows.Forms.Form)
+        Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder("SESSIONTNC01", "Inbox"), 60), "no message received")
+        Assert.True(File.Exists(Path.Combine(strFolder, "mailboxes", "W1AW", strOutboxId & ".b2f")), "no message sent")
+        Assert.Equal(0, objExpressDatabase.CheckPendingOutboundMessages())
+        Dim mnuStart As System.Windows.Forms.ToolStripItem = FindItem(frmSession, "mnuStart")
+        Assert.True(WaitFor(Function() mnuStart.Enabled, 30), "the link did not end")
+    End Sub
+
+    ' Starts the TNC stand-in for one kind of TNC on a free port and waits until it listens.
+    Private Function StartTncHosts(strKind As String) As Integer
+        Dim intPort As Integer = FreePort()
+        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "TncHosts", "bin", "Debug", "TncHosts.exe") & """ " & strKind & "=" & intPort.ToString) With {.UseShellExecute = False}))
+        Assert.True(WaitFor(Function()
+                                Try
+                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
+                                    End Using
+                                    Return True
+                                Catch ex As System.Net.Sockets.SocketException
+                                    Return False
+                                End Try
+                            End Function, 10), "the TNC stand-in did not start")
+        Return intPort
+    End Function
+
+    Private Sub UseArdopStandIn()
+        File.Copy(Path.Combine(strStubs, "TncHosts", "bin", "Debug", "TncHosts.exe"), Path.Combine(strFolder, strArdopProgramName))
+        objINIFile.WriteInteger("Ardop TNC", "TCP Port", FreePort())
+        objINIFile.WriteString(CallsignAndQualifier, "Ardop SELSALOR Remote Callsign", "W1AW-10")
+        objINIFile.WriteString(CallsignAndQualifier, "Ardop SELSALOR Center Frequency", "7102.500")
+    End Sub
+
+    <Fact>
+    Public Sub ArdopCallExchangesMessagesThroughTheTnc()
+        UseArdopStandIn()
+        Dim frmSession As System.Windows.Forms.Form = StartCall("Ardop Tortatra")
+        Try
+            AssertExchange(frmSession)
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ArdopCallThatNoStationAnswersFailsAndKeepsTheOutbox()
+        UseArdopStandIn()
+        lstProcesses(0).Kill()
+        lstProcesses(0).WaitForExit()
+        Dim frmSession As System.Windows.Forms.Form = StartCall("Ardop Tortatra")
+        Try
+            Dim mnuStart As System.Windows.Forms.ToolStripItem = FindItem(frmSession, "mnuStart")
+            Assert.True(WaitFor(Function() mnuStart.Enabled, 30), "the failed call did not end")
+            Assert.Contains("*** Failure connecting to W1AW-10", frmSession.Controls.Find("txtArdopSession", True)(0).Text)
+            Assert.Equal(1, objExpressDatabase.CheckPendingOutboundMessages())
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub VaraCallExchangesMessagesThroughTheTnc()
+        Dim intPort As Integer = StartTncHosts("vara")
+        objINIFile.WriteInteger("Vara TNC", "TCP Port", intPort)
+        objINIFile.WriteBoolean("Vara TNC", "Auto Launch Vara", False)
+        objINIFile.WriteString(CallsignAndQualifier, "Vara SELSALOR Remote Callsign", "W1AW-10")
+        objINIFile.WriteString(CallsignAndQualifier, "Vara SELSALOR Center Frequency", "7102.500")
+        Dim frmSession As System.Windows.Forms.Form = StartCall("Vara HF Tortatra")
+        Try
+            AssertExchange(frmSession)
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub VaraTncThatDoesNotAnswerLeavesStartOff()
+        objINIFile.WriteInteger("Vara TNC", "TCP Port", FreePort())
+        objINIFile.WriteBoolean("Vara TNC", "Auto Launch Vara", False)
+        frmMain.cmbSessionType.Text = "Vara HF Tortatra"
+        frmMain.StartSession()
+        Dim frmSession As System.Windows.Forms.Form = CType(objSession, System.Windows.Forms.Form)
+        Try
+            Assert.True(WaitFor(Function() FindItem(frmSession, "lblStatus").Text = "Vara TNC initialization failed", 30), "no failure shown")
+            Assert.Contains("Unable to open Vara command port", lstDialogs)
+            Assert.Contains("*** Failure to open Command Port", frmSession.Controls.Find("txtVaraSession", True)(0).Text)
+            Assert.False(FindItem(frmSession, "mnuStart").Enabled)
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PacketCallExchangesMessagesThroughTheKissTnc()
+        objINIFile.WriteString("Packet TNC", "Packet TNC", "KISS")
+        objINIFile.WriteString("Packet TNC", "Packet Serial Port", "TCP")
+        objINIFile.WriteInteger("Packet TNC", "TCPPort", StartTncHosts("kiss"))
+        objINIFile.WriteString(CallsignAndQualifier, "Packet SELSALOR Remote Callsign", "W1AW-10")
+        Dim frmSession As System.Windows.Forms.Form = StartCall("Packet Tortatra")
+        Try
+            AssertExchange(frmSession)
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+End Class
