@@ -105,7 +105,7 @@ Public Class PacketInitializers
                 ' byte is buffered.
                 AddHandler objSerial.DataReceived, AddressOf DataReceivedEvent
                 objSerial.PortName = strPacketTNCSerialPort
-                objSerial.ReceivedBytesThreshold = 1
+                ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
                 objSerial.BaudRate = intPacketSerialPortBaud
                 objSerial.DataBits = 8
                 objSerial.StopBits = IO.Ports.StopBits.One
@@ -179,6 +179,17 @@ Public Class PacketInitializers
             ' blnInitOK depends only on objSerial, because every failure path above sets objSerial
             ' to Nothing.
             If Not objSerial Is Nothing Then blnInitOK = True
+            ' Mono raises no DataReceived event for a serial port; there the port is read on a timer.
+            If blnInitOK And Type.GetType("Mono.Runtime") IsNot Nothing Then tmrMonoRead = New Timer(AddressOf MonoRead, Nothing, 50, 50)
+        End Sub
+
+        Private tmrMonoRead As Timer
+
+        Private Sub MonoRead(objState As Object)
+            Try
+                If objSerial IsNot Nothing AndAlso objSerial.IsOpen AndAlso objSerial.BytesToRead > 0 Then DataReceivedEvent(objSerial, Nothing)
+            Catch
+            End Try
         End Sub
 
         ''' <summary>
@@ -187,6 +198,7 @@ Public Class PacketInitializers
         ''' through objSerial fail.
         ''' </summary>
         Public Sub Close()
+            If tmrMonoRead IsNot Nothing Then tmrMonoRead.Dispose()
             If Not objSerial Is Nothing Then
                 Try
                     objSerial.Close()

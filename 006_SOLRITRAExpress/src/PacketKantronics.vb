@@ -295,7 +295,7 @@ Public Class PacketKantronics
             objSerial.PortName = strSerialPort
             ' Raises DataReceived as soon as any byte arrives, so input reaches quePortInput with
             ' little delay.
-            objSerial.ReceivedBytesThreshold = 1
+            ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
             objSerial.BaudRate = intSerialBaud
             objSerial.DataBits = 8
             objSerial.StopBits = IO.Ports.StopBits.One
@@ -622,6 +622,8 @@ Public Class PacketKantronics
             queDataBlockOut.Clear()
         End If
 
+        ' Mono raises no DataReceived event for a serial port; there the port is read on this tick.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso objSerial IsNot Nothing AndAlso objSerial.IsOpen AndAlso objSerial.BytesToRead > 0 Then DataReceivedEvent(objSerial, Nothing)
         PollIncoming()
         PollOutgoing()
 

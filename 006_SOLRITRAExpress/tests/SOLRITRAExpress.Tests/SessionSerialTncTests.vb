@@ -1,0 +1,210 @@
+''' <summary>
+''' The Pactor and packet session forms, opened as the main window's Start Session does, driving
+''' their serial TNCs through the forms' own TNC classes against the serial-TNC stand-in
+''' (stubs/SerialTncs), with the message-server stand-in (stubs/MessageServer) behind the radio
+''' link, both on free ports of this machine. The SCS PTC is reached over TCP as its setup offers;
+''' the Kantronics TNC through a serial port, a pseudo-terminal that socat links to the stand-in,
+''' which Mono opens only with the stand-in's ptylines.so in LD_PRELOAD. Callsign N0CALL in a fresh
+''' program folder; the main window is never shown.
+''' </summary>
+<Collection("Globals")>
+Public Class SessionSerialTncTests
+    Implements IDisposable
+
+    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "stubs"))
+    Private ReadOnly strFolder As String
+    Private ReadOnly frmMain As Main
+    Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
+    Private ReadOnly intServerPort As Integer = FreePort()
+    Private ReadOnly strOutboxId As String
+    Private ReadOnly lstDialogs As New List(Of String)
+    Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
+
+    Public Sub New()
+        strFolder = Path.Combine(Path.GetTempPath(), "SessionSerialTnc" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(strFolder)
+        strExecutionDirectory = strFolder & "\"
+        strMyCallsign = "N0CALL"
+        strMyCallsignQualifier = ""
+        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
+        objGlobalDatabase = New GlobalDatabase
+        objGlobalDatabase.Initialize()
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        objUsageStats = New UsageStats
+        frmMain = New Main
+        objMain = frmMain
+        ' Propagation data is current, so the poll timer asks no question.
+        File.WriteAllText(strDataDirectory & "SOLRITRA Path Indices.dat", "")
+        File.WriteAllText(strDataDirectory & "Path Quality.csv", "")
+        dttLastPropUpdateDeclined = Date.UtcNow
+        tmrDialogs.Start()
+
+        ' The TNC stand-in finds the message server through this setting.
+        Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
+        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """") With {.UseShellExecute = False}))
+
+        ' One message waits for N0CALL at the server, in the B2 message form; one waits in the Outbox.
+        Directory.CreateDirectory(Path.Combine(strFolder, "mailboxes", "N0CALL"))
+        File.WriteAllText(Path.Combine(strFolder, "mailboxes", "N0CALL", "SERIALTNC01.b2f"),
+                          "Mid: SERIALTNC01" & vbCrLf & "Date: 2026/12/18 12:00" & vbCrLf & "Type: Private" & vbCrLf & "From: W1AW" & vbCrLf &
+                          "To: N0CALL" & vbCrLf & "Subject: From W1AW" & vbCrLf & "Mbo: W1AW" & vbCrLf & "Body: 5" & vbCrLf & vbCrLf & "Hello" & vbCrLf)
+        Dim objMessage As New Message
+        With objMessage
+            .MessageDate = Date.UtcNow
+            .Sender = strMyCallsign
+            .Source = strMyCallsign
+            .Subject = "Over Pactor"
+            .Body = "Test body"
+            .RoutingFlag = "C"
+        End With
+        objMessage.AddAddress("W1AW")
+        Assert.True(objMessage.EncodeMime())
+        objExpressDatabase.SaveMessage(objMessage, "Outbox", False, False, False)
+        objExpressDatabase.SetMessageSendPending(objMessage.MessageId, True, True)
+        strOutboxId = objMessage.MessageId
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        tmrDialogs.Stop()
+        For Each objProcess In lstProcesses
+            If Not objProcess.HasExited Then objProcess.Kill()
+        Next
+        objExpressDatabase.Close()
+        objGlobalDatabase.Close()
+        frmMain.Dispose()
+        Try
+            Directory.Delete(strFolder, True)
+        Catch
+        End Try
+    End Sub
+
+    ' A message box a form raises is closed as the operator would, and noted.
+    Private Sub tmrDialogs_Tick(sender As Object, e As EventArgs) Handles tmrDialogs.Tick
+        For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
+            If frmOpen.Modal Then
+                lstDialogs.Add(frmOpen.Text)
+                frmOpen.Close()
+            End If
+        Next
+    End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        objListener.Start()
+        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
+        objListener.Stop()
+        Return intPort
+    End Function
+
+    ' Runs the forms' timers until the condition holds or the seconds pass.
+    Private Shared Function WaitFor(fncCondition As Func(Of Boolean), intSeconds As Integer) As Boolean
+        Dim dttLimit As Date = Now.AddSeconds(intSeconds)
+        Do Until fncCondition()
+            If Now > dttLimit Then Return False
+            System.Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return True
+    End Function
+
+    ' Starts the serial-TNC stand-in with one TNC on a free port and waits until it listens.
+    Private Function StartSerialTncs(strKind As String) As Integer
+        Dim intPort As Integer = FreePort()
+        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "SerialTncs", "bin", "Debug", "SerialTncs.exe") & """ " & strKind & "=" & intPort.ToString) With {.UseShellExecute = False}))
+        Assert.True(WaitFor(Function()
+                                Try
+                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
+                                    End Using
+                                    Return True
+                                Catch ex As System.Net.Sockets.SocketException
+                                    Return False
+                                End Try
+                            End Function, 10), "the TNC stand-in did not start")
+        Return intPort
+    End Function
+
+    ' Opens the Pactor session on the PTC stand-in, waits until the TNC is in host mode, and calls W1AW.
+    Private Function StartPactorCall() As PactorSELSALORSession
+        objINIFile.WriteString("Pactor TNC", "Type", "PTC-IIusb")
+        objINIFile.WriteString("Pactor TNC", "Port", "(TCP/IP)")
+        objINIFile.WriteString("Pactor TNC", "IP Address", "127.0.0.1")
+        objINIFile.WriteString("Pactor TNC", "IP Port", StartSerialTncs("scs").ToString)
+        objINIFile.WriteString(CallsignAndQualifier(), "Pactor SELSALOR Remote Callsign", "W1AW")
+        objINIFile.WriteString(CallsignAndQualifier(), "Pactor SELSALOR Center Frequency", "14105.000")
+        frmMain.cmbSessionType.Text = "Pactor Tortatra"
+        frmMain.StartSession()
+        Dim frmSession As PactorSELSALORSession = CType(objSession, PactorSELSALORSession)
+        Assert.True(WaitFor(Function() frmSession.txtPactorSession.Text.Contains("*** Ready"), 30), "the TNC was not ready")
+        frmSession.mnuStart.PerformClick()
+        Return frmSession
+    End Function
+
+    ' The main window was never shown; closed, it stays out of the way when a session closes.
+    Private Sub CloseSession(frmSession As System.Windows.Forms.Form)
+        frmMain.Dispose()
+        frmSession.Close()
+    End Sub
+
+    ' The Kantronics stand-in behind a pseudo-terminal in the program folder, set as the packet TNC.
+    Private Sub UseKantronicsOnPseudoTerminal()
+        Dim intPort As Integer = StartSerialTncs("kantronics")
+        Dim strPort As String = Path.Combine(strFolder, "ttyKPC")
+        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("socat", "pty,link=" & strPort & ",raw,echo=0 tcp:127.0.0.1:" & intPort.ToString) With {.UseShellExecute = False}))
+        Assert.True(WaitFor(Function() File.Exists(strPort), 10), "socat made no pseudo-terminal")
+        objINIFile.WriteString("Packet TNC", "Packet TNC", "Kantronics")
+        objINIFile.WriteString("Packet TNC", "Packet TNC Model", "KPC-3+")
+        objINIFile.WriteString("Packet TNC", "Packet Serial Port", strPort)
+        objINIFile.WriteString(CallsignAndQualifier(), "Packet SELSALOR Remote Callsign", "W1AW-10")
+    End Sub
+
+    <Fact>
+    Public Sub PacketCallExchangesMessagesThroughTheKantronicsTnc()
+        UseKantronicsOnPseudoTerminal()
+        frmMain.cmbSessionType.Text = "Packet Tortatra"
+        frmMain.StartSession()
+        Dim frmSession As PacketSELSALORSession = CType(objSession, PacketSELSALORSession)
+        Try
+            Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 30), "the TNC was not ready")
+            frmSession.mnuStart.PerformClick()
+            Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder("SERIALTNC01", "Inbox"), 60), "no message received")
+            Assert.True(File.Exists(Path.Combine(strFolder, "mailboxes", "W1AW", strOutboxId & ".b2f")), "no message sent")
+            Assert.Equal(0, objExpressDatabase.CheckPendingOutboundMessages())
+            Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 30), "the link did not end")
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PactorCallExchangesMessagesThroughTheScsTnc()
+        Dim frmSession As PactorSELSALORSession = StartPactorCall()
+        Try
+            Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder("SERIALTNC01", "Inbox"), 60), "no message received")
+            Assert.True(File.Exists(Path.Combine(strFolder, "mailboxes", "W1AW", strOutboxId & ".b2f")), "no message sent")
+            Assert.Equal(0, objExpressDatabase.CheckPendingOutboundMessages())
+            Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 30), "the link did not end")
+        Finally
+            CloseSession(frmSession)
+        End Try
+        Assert.Empty(lstDialogs)
+    End Sub
+
+    <Fact>
+    Public Sub PactorLinkDroppedMidSessionEndsTheCallAndKeepsTheOutbox()
+        Dim frmSession As PactorSELSALORSession = StartPactorCall()
+        Try
+            Assert.True(WaitFor(Function() frmSession.lblFree.Text.StartsWith("Connected"), 30), "no connection")
+            lstProcesses(0).Kill()
+            lstProcesses(0).WaitForExit()
+            Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 30), "the dropped link did not end the call")
+            Assert.Contains("*** Disconnected at", frmSession.txtPactorSession.Text)
+            Assert.Equal(1, objExpressDatabase.CheckPendingOutboundMessages())
+            Assert.False(objExpressDatabase.IsMIDInFolder("SERIALTNC01", "Inbox"))
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+End Class

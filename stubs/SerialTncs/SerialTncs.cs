@@ -1,0 +1,568 @@
+// Stand-in for the serial TNCs the session forms drive, on 127.0.0.1 TCP ports:
+// - scs: the SCS PTC, its text command mode ("cmd: " prompts) and its CRC host mode (WA8DED
+//   frames AA AA, channel, code, length, data, CRC-CCITT; AA stuffed as AA 00), reached over TCP
+//   the way the Pactor form offers it (port "(TCP/IP)": every FF byte doubled on the wire). The
+//   link's bytes come back as data frames when the host polls with G, its connect and disconnect
+//   as link messages, its state as the status frames on channel 254.
+// - kantronics: a Kantronics TNC's host mode (FEND-framed: type C command, D data, S report; port
+//   and stream bytes; FESC escapes), entered by "IN HOST" and RESET in command mode. The packet
+//   form reaches it through a serial port: a pseudo-terminal that socat links to this TCP port,
+//   e.g. socat pty,link=/tmp/ttyKPC,raw,echo=0 tcp:127.0.0.1:8400 (with ptylines.so preloaded,
+//   see ptylines.c).
+// A connect request opens a link to the remote station, the message-server stand-in's telnet
+// port, logged in as the TNC's MYCALL.
+// Usage: SerialTncs.exe [server=127.0.0.1:8772] [password=CMSTelnet] [scs=3000] [kantronics=8400]
+// The environment variable TNCHOSTS_SERVER=host:port sets the server's default.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
+using System.Threading;
+
+static class SerialTncs
+{
+    public static string ServerHost = "127.0.0.1";
+    public static int ServerPort = 8772;
+    public static string Password = "CMSTelnet";
+    public static readonly Encoding Latin1 = Encoding.GetEncoding(28591);
+
+    static void Main(string[] args)
+    {
+        var tncs = new List<string>();
+        string server = Environment.GetEnvironmentVariable("TNCHOSTS_SERVER");
+        var all = new List<string>();
+        if (!string.IsNullOrEmpty(server)) all.Add("server=" + server);
+        all.AddRange(args);
+        foreach (string arg in all)
+        {
+            int eq = arg.IndexOf('=');
+            string key = (eq < 0 ? arg : arg.Substring(0, eq)).ToLowerInvariant(), value = eq < 0 ? "" : arg.Substring(eq + 1);
+            if (key == "server")
+            {
+                string[] parts = value.Split(':');
+                ServerHost = parts[0];
+                if (parts.Length > 1) ServerPort = int.Parse(parts[1]);
+            }
+            else if (key == "password") Password = value;
+            else tncs.Add(key + "=" + value);
+        }
+        if (tncs.Count == 0) tncs.AddRange(new[] { "scs=3000", "kantronics=8400" });
+        foreach (string tnc in tncs)
+        {
+            string kind = tnc.Split('=')[0];
+            int port = int.Parse(tnc.Split('=')[1]);
+            if (kind == "scs") Listen(port, c => new ScsTnc(c).Run());
+            else if (kind == "kantronics") Listen(port, c => new KantronicsTnc(c).Run());
+            else throw new ArgumentException("Unknown TNC: " + kind);
+            Log(kind + " TNC listening on 127.0.0.1:" + port);
+        }
+        Log("Remote station: message server at " + ServerHost + ":" + ServerPort);
+        Thread.Sleep(Timeout.Infinite);
+    }
+
+    // Each host that connects gets a TNC of its own.
+    static void Listen(int port, Action<TcpClient> serve)
+    {
+        var listener = new TcpListener(IPAddress.Loopback, port);
+        listener.Start();
+        new Thread(() =>
+        {
+            while (true)
+            {
+                TcpClient c = listener.AcceptTcpClient();
+                c.NoDelay = true;
+                new Thread(() => serve(c)) { IsBackground = true }.Start();
+            }
+        }) { IsBackground = true }.Start();
+    }
+
+    public static void Log(string text)
+    {
+        lock (Latin1) Console.WriteLine(DateTime.Now.ToString("HH:mm:ss.fff ") + text);
+    }
+}
+
+// The remote station: the message-server stand-in's telnet port, logged in as the calling station.
+class ServerLink
+{
+    readonly TcpClient client = new TcpClient();
+    readonly Stream stream;
+
+    public ServerLink(string callsign)
+    {
+        client.Connect(SerialTncs.ServerHost, SerialTncs.ServerPort);
+        client.NoDelay = true;
+        stream = client.GetStream();
+        client.ReceiveTimeout = 10000;
+        WaitFor("Callsign :");
+        Send(SerialTncs.Latin1.GetBytes(callsign + "\r"));
+        WaitFor("Password :");
+        Send(SerialTncs.Latin1.GetBytes(SerialTncs.Password + "\r"));
+        client.ReceiveTimeout = 0;
+    }
+
+    void WaitFor(string prompt)
+    {
+        var text = new StringBuilder();
+        while (!text.ToString().EndsWith(prompt))
+        {
+            int b = stream.ReadByte();
+            if (b < 0) throw new IOException("the message server closed the link");
+            text.Append((char)b);
+        }
+    }
+
+    // Hands the station's bytes on until it closes the link, then calls closed.
+    public void Start(Action<byte[]> received, Action closed)
+    {
+        new Thread(() =>
+        {
+            var buffer = new byte[4096];
+            try
+            {
+                int n, skip = 0;
+                bool first = true;
+                while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
+                {
+                    // The line end of the password prompt is not the remote station's data.
+                    while (first && skip < n && (buffer[skip] == 13 || buffer[skip] == 10)) skip++;
+                    if (skip == n) { skip = 0; continue; }
+                    first = false;
+                    var data = new byte[n - skip];
+                    Array.Copy(buffer, skip, data, 0, n - skip);
+                    skip = 0;
+                    received(data);
+                }
+            }
+            catch (Exception) { }
+            client.Close();
+            closed();
+        }) { IsBackground = true }.Start();
+    }
+
+    public void Send(byte[] data)
+    {
+        lock (this)
+        {
+            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
+        }
+    }
+
+    public void Close() { client.Close(); }
+}
+
+// The SCS PTC over TCP.
+class ScsTnc
+{
+    readonly TcpClient host;
+    readonly Stream stream;
+    bool hostMode, lastFF;
+    string myCall = "", remoteCall = "";
+    readonly StringBuilder line = new StringBuilder();
+    readonly List<byte> frame = new List<byte>();
+    bool stuffed;
+    ServerLink link;
+    bool connected;
+    // What the host fetches with G on channel 31: link messages first, then received data, then
+    // the echo of the data it sent.
+    readonly Queue<string> messages = new Queue<string>();
+    readonly Queue<byte[]> received = new Queue<byte[]>();
+    readonly Queue<byte[]> echoes = new Queue<byte[]>();
+
+    public ScsTnc(TcpClient host)
+    {
+        this.host = host;
+        stream = host.GetStream();
+        SerialTncs.Log("SCS host connected");
+    }
+
+    public void Run()
+    {
+        var buffer = new byte[4096];
+        try
+        {
+            int n;
+            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
+                for (int i = 0; i < n; i++)
+                {
+                    // A doubled FF is one FF.
+                    if (buffer[i] == 0xFF && lastFF) { lastFF = false; continue; }
+                    lastFF = buffer[i] == 0xFF;
+                    if (hostMode) HostByte(buffer[i]); else TextByte(buffer[i]);
+                }
+        }
+        catch (Exception) { }
+        SerialTncs.Log("SCS host closed the port");
+        Hangup(false);
+        host.Close();
+    }
+
+    void Write(byte[] data)
+    {
+        lock (stream)
+        {
+            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
+        }
+    }
+
+    // Command mode: every line (or escape) gets the prompt; JHOST4 starts host mode.
+    void TextByte(byte b)
+    {
+        if (b != 13 && b != 27)
+        {
+            if (b >= 32 && b < 127) line.Append((char)b);
+            return;
+        }
+        string text = line.ToString().Trim();
+        line.Length = 0;
+        SerialTncs.Log("SCS < " + text);
+        if (text.ToUpperInvariant().StartsWith("MYCALL ")) myCall = text.Substring(7).Trim();
+        if (text.ToUpperInvariant() == "JHOST4")
+        {
+            hostMode = true;
+            frame.Clear();
+            return;
+        }
+        Write(SerialTncs.Latin1.GetBytes("\r\ncmd: "));
+    }
+
+    // Host mode: AA AA, then channel, code, length and length+1 bytes, then the CRC; after the
+    // header an AA is followed by a stuffed 00.
+    void HostByte(byte b)
+    {
+        if (frame.Count < 2)
+        {
+            if (b == 0xAA) frame.Add(b); else frame.Clear();
+            return;
+        }
+        if (stuffed)
+        {
+            stuffed = false;
+            if (b == 0) return;
+        }
+        stuffed = b == 0xAA;
+        frame.Add(b);
+        if (frame.Count >= 5 && frame.Count == frame[4] + 8)
+        {
+            byte[] f = frame.ToArray();
+            frame.Clear();
+            stuffed = false;
+            if (Crc(f, 2, f.Length - 4) != (f[f.Length - 2] | f[f.Length - 1] << 8)) SerialTncs.Log("SCS frame with a bad CRC");
+            else Frame(f[2], (f[3] & 0x7F) == 0, Sub(f, 5, f[4] + 1));
+        }
+    }
+
+    static byte[] Sub(byte[] data, int offset, int length)
+    {
+        var part = new byte[length];
+        Array.Copy(data, offset, part, 0, length);
+        return part;
+    }
+
+    static int Crc(byte[] data, int offset, int length)
+    {
+        int crc = 0xFFFF;
+        for (int i = offset; i < offset + length; i++)
+        {
+            int value = data[i];
+            for (int bit = 0; bit < 8; bit++)
+            {
+                crc = ((crc ^ value) & 1) != 0 ? (crc >> 1) ^ 0x8408 : crc >> 1;
+                value >>= 1;
+            }
+        }
+        return ~crc & 0xFFFF;
+    }
+
+    // Sends one reply frame: code 0 alone, codes 1 to 5 with a 00-ended text, higher codes with a
+    // length byte and data.
+    void Reply(int channel, int code, byte[] data)
+    {
+        var body = new List<byte> { (byte)channel, (byte)code };
+        if (code >= 1 && code <= 5) { body.AddRange(data); body.Add(0); }
+        else if (code > 5) { body.Add((byte)(data.Length - 1)); body.AddRange(data); }
+        byte[] b = body.ToArray();
+        int crc = Crc(b, 0, b.Length);
+        body.Add((byte)(crc & 0xFF));
+        body.Add((byte)(crc >> 8));
+        var wire = new List<byte> { 0xAA, 0xAA };
+        foreach (byte x in body)
+        {
+            wire.Add(x);
+            if (x == 0xAA) wire.Add(0);
+            if (x == 0xFF) wire.Add(0xFF);
+        }
+        Write(wire.ToArray());
+    }
+
+    void Reply(int channel, int code, string text) { Reply(channel, code, SerialTncs.Latin1.GetBytes(text)); }
+
+    void Frame(int channel, bool isData, byte[] data)
+    {
+        if (isData)
+        {
+            ServerLink l = link;
+            if (l != null && connected) l.Send(data);
+            lock (messages) echoes.Enqueue(data);
+            Reply(channel, 0, "");
+            return;
+        }
+        string command = SerialTncs.Latin1.GetString(data).Trim();
+        if (command != "G" && command != "G3" && command != "L") SerialTncs.Log("SCS < #" + channel + " " + command);
+        string upper = command.ToUpperInvariant();
+        if (channel == 254)
+        {
+            // Status: ARQ traffic while linked, standby otherwise; level 3, speed 2, no offset.
+            Reply(254, 7, new byte[] { (byte)(connected ? 0x22 : 0x00), 3, 2, 0x80 });
+            return;
+        }
+        if (channel != 31) { Reply(channel, 0, ""); return; }
+        if (upper == "G")
+        {
+            lock (messages)
+            {
+                if (messages.Count > 0) { Reply(31, 3, "(31) " + messages.Dequeue()); return; }
+                if (received.Count > 0) { Reply(31, 7, received.Dequeue()); return; }
+                if (echoes.Count > 0) { Reply(31, 8, echoes.Dequeue()); return; }
+            }
+            Reply(31, 0, "");
+        }
+        else if (upper == "L") Reply(31, 1, "0 0 0 0 0 0");
+        else if (upper.StartsWith("C "))
+        {
+            Reply(31, 0, "");
+            string target = command.Substring(2).Trim().TrimStart('%', '!').ToUpperInvariant();
+            new Thread(() => Call(target)) { IsBackground = true }.Start();
+        }
+        else if (upper == "D" || upper == "DD" || upper == "#DD")
+        {
+            Reply(31, 0, "");
+            Hangup(true);
+        }
+        else if (upper == "JHOST0")
+        {
+            Reply(31, 0, "");
+            hostMode = false;
+        }
+        else
+        {
+            if (upper.StartsWith("I") && !upper.StartsWith("I ") && command.Length > 1) myCall = command.Substring(1).Trim();
+            Reply(31, 0, "");
+        }
+    }
+
+    void Call(string target)
+    {
+        SerialTncs.Log("SCS calling " + target + " as " + myCall);
+        ServerLink l;
+        try { l = new ServerLink(BaseCall(myCall)); }
+        catch (Exception e)
+        {
+            SerialTncs.Log("SCS call to " + target + " failed: " + e.Message);
+            lock (messages) messages.Enqueue("DISCONNECTED fm " + target);
+            return;
+        }
+        remoteCall = target;
+        link = l;
+        connected = true;
+        lock (messages) messages.Enqueue("CONNECTED to " + target);
+        l.Start(data =>
+        {
+            lock (messages)
+                for (int offset = 0; offset < data.Length; offset += 256)
+                    received.Enqueue(Sub(data, offset, Math.Min(256, data.Length - offset)));
+        }, () =>
+        {
+            if (link != l) return;
+            SerialTncs.Log("SCS link closed by the remote station");
+            Hangup(true);
+        });
+    }
+
+    // Ends the link; the host hears of it with its next G.
+    void Hangup(bool report)
+    {
+        ServerLink l = link;
+        link = null;
+        if (l != null) l.Close();
+        if (connected && report) lock (messages) messages.Enqueue("DISCONNECTED fm " + remoteCall);
+        connected = false;
+    }
+
+    static string BaseCall(string callsign)
+    {
+        callsign = callsign.Trim().ToUpperInvariant();
+        return callsign.EndsWith("-0") ? callsign.Substring(0, callsign.Length - 2) : callsign;
+    }
+}
+
+// The Kantronics TNC in host mode.
+class KantronicsTnc
+{
+    const byte FEND = 0xC0, FESC = 0xDB, TFEND = 0xDC, TFESC = 0xDD;
+    readonly TcpClient host;
+    readonly Stream stream;
+    bool hostMode, hostInterface;
+    readonly StringBuilder line = new StringBuilder();
+    readonly List<byte> frame = new List<byte>();
+    ServerLink link;
+    string myCall = "";
+
+    public KantronicsTnc(TcpClient host)
+    {
+        this.host = host;
+        stream = host.GetStream();
+        SerialTncs.Log("Kantronics host connected");
+    }
+
+    public void Run()
+    {
+        var buffer = new byte[4096];
+        try
+        {
+            int n;
+            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
+                for (int i = 0; i < n; i++)
+                    if (hostMode) HostByte(buffer[i]); else TextByte(buffer[i]);
+        }
+        catch (Exception) { }
+        SerialTncs.Log("Kantronics host closed the port");
+        Hangup(false);
+        host.Close();
+    }
+
+    void Write(byte[] data)
+    {
+        lock (stream)
+        {
+            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
+        }
+    }
+
+    // Command mode: each line (or the autobaud *) gets the prompt; RESET after INTFACE HOST comes
+    // back in host mode, shown by two FENDs.
+    void TextByte(byte b)
+    {
+        if (b != 13 && b != '*')
+        {
+            if (b >= 32 && b < 127) line.Append((char)b);
+            return;
+        }
+        string text = line.ToString().Trim().ToUpperInvariant();
+        line.Length = 0;
+        SerialTncs.Log("Kantronics < " + text);
+        string[] words = text.Split(' ');
+        if (words[0] == "MYCALL" && words.Length > 1) myCall = words[1];
+        if ((words[0] == "IN" || words[0] == "INTFACE") && words.Length > 1) hostInterface = words[1] == "HOST";
+        if (text == "RESET" && hostInterface)
+        {
+            hostMode = true;
+            frame.Clear();
+            Write(new[] { FEND, FEND });
+        }
+        else Write(SerialTncs.Latin1.GetBytes("\r\ncmd:"));
+    }
+
+    void HostByte(byte b)
+    {
+        if (b != FEND) { frame.Add(b); return; }
+        if (frame.Count == 0) return;
+        byte[] f = frame.ToArray();
+        frame.Clear();
+        if (f.Length == 1 && f[0] == 0x71)
+        {
+            SerialTncs.Log("Kantronics < exit host mode");
+            hostMode = false;
+            return;
+        }
+        if (f.Length < 3) return;
+        var payload = new List<byte>();
+        for (int i = 3; i < f.Length; i++)
+        {
+            if (f[i] == FESC && i + 1 < f.Length) { i++; payload.Add(f[i] == TFEND ? FEND : f[i] == TFESC ? FESC : f[i]); }
+            else payload.Add(f[i]);
+        }
+        if (f[0] == 'D')
+        {
+            ServerLink l = link;
+            if (l != null) l.Send(payload.ToArray());
+        }
+        else if (f[0] == 'C') Command(SerialTncs.Latin1.GetString(payload.ToArray()).Trim());
+    }
+
+    void Frame(char type, byte[] data)
+    {
+        var wire = new List<byte> { FEND, (byte)type, (byte)'1', (byte)(type == 'D' ? 'A' : '0') };
+        foreach (byte x in data)
+        {
+            if (x == FEND) { wire.Add(FESC); wire.Add(TFEND); }
+            else if (x == FESC) { wire.Add(FESC); wire.Add(TFESC); }
+            else wire.Add(x);
+        }
+        wire.Add(FEND);
+        Write(wire.ToArray());
+    }
+
+    void Report(string text)
+    {
+        SerialTncs.Log("Kantronics > " + text);
+        Frame('S', SerialTncs.Latin1.GetBytes(text));
+    }
+
+    void Command(string command)
+    {
+        string upper = command.ToUpperInvariant();
+        if (upper == "S")
+        {
+            // The status the host asks for: the room in the transmit buffer.
+            Frame('C', SerialTncs.Latin1.GetBytes("FREE BYTES 1500/1500\r\n"));
+            return;
+        }
+        SerialTncs.Log("Kantronics < " + command);
+        if (upper.StartsWith("C "))
+        {
+            string target = upper.Substring(2).Trim().Split(' ')[0];
+            new Thread(() => Call(target)) { IsBackground = true }.Start();
+        }
+        else if (upper == "D") Hangup(true);
+    }
+
+    void Call(string target)
+    {
+        ServerLink l;
+        try { l = new ServerLink(myCall.EndsWith("-0") ? myCall.Substring(0, myCall.Length - 2) : myCall); }
+        catch (Exception e)
+        {
+            SerialTncs.Log("Kantronics call to " + target + " failed: " + e.Message);
+            Report("*** retry count exceeded\r\n*** DISCONNECTED");
+            return;
+        }
+        link = l;
+        Report("*** CONNECTED to " + target);
+        l.Start(data =>
+        {
+            for (int offset = 0; offset < data.Length; offset += 256)
+            {
+                var part = new byte[Math.Min(256, data.Length - offset)];
+                Array.Copy(data, offset, part, 0, part.Length);
+                Frame('D', part);
+            }
+        }, () =>
+        {
+            if (link != l) return;
+            SerialTncs.Log("Kantronics link closed by the remote station");
+            Hangup(true);
+        });
+    }
+
+    void Hangup(bool report)
+    {
+        ServerLink l = link;
+        link = null;
+        if (l == null) return;
+        l.Close();
+        if (report) Report("*** DISCONNECTED");
+    }
+}
