@@ -36,7 +36,8 @@ Namespace MD5lib
     ''' <summary>
     ''' Encrypts strings stored in the INI file with AES-256 (CBC, random IV). The key is the SHA-256
     ''' of a per-installation seed. Stored values carry the "WLENC1:" marker followed by the Base64
-    ''' of IV and cipher text; a value without the marker is cleartext and is returned unchanged.
+    ''' of IV and cipher text, less its "=" padding (the INI file drops a line with a second "=");
+    ''' a value without the marker is cleartext and is returned unchanged.
     ''' </summary>
     Public Class Encryption
 
@@ -80,7 +81,7 @@ Namespace MD5lib
                 Dim bytStored(objAes.IV.Length + bytCipher.Length - 1) As Byte
                 objAes.IV.CopyTo(bytStored, 0)
                 bytCipher.CopyTo(bytStored, objAes.IV.Length)
-                Return strMarker & Convert.ToBase64String(bytStored)
+                Return strMarker & Convert.ToBase64String(bytStored).TrimEnd("="c)
             End Using
 
         End Function
@@ -89,7 +90,8 @@ Namespace MD5lib
 
             If Not strStoredValue.StartsWith(strMarker, StringComparison.Ordinal) Then Return strStoredValue
 
-            Dim bytStored() As Byte = Convert.FromBase64String(strStoredValue.Substring(strMarker.Length))
+            Dim strBase64 As String = strStoredValue.Substring(strMarker.Length)
+            Dim bytStored() As Byte = Convert.FromBase64String(strBase64.PadRight((strBase64.Length + 3) \ 4 * 4, "="c))
             Using objAes As Aes = Aes.Create()
                 objAes.Key = PasswordSeedToEncryptionKey(strSeed)
                 Dim bytIV(15) As Byte

@@ -107,7 +107,7 @@ Public Class PacketSCSTracker
             AddHandler objSerialPort.DataReceived, AddressOf Me.DataReceivedEvent
 
             objSerialPort.PortName = strSerialPort
-            objSerialPort.ReceivedBytesThreshold = 1
+            ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
             objSerialPort.BaudRate = intSerialBaud
             objSerialPort.DataBits = 8
             objSerialPort.StopBits = StopBits.One
@@ -415,6 +415,8 @@ Public Class PacketSCSTracker
                     Do While dteEnd >= Now
 
                         Thread.Sleep(10)
+                        ' Mono raises no DataReceived event for a serial port; there the port is read here.
+                        If Type.GetType("Mono.Runtime") IsNot Nothing Then DataReceivedEvent(objSerialPort, Nothing)
                         Dim blnExitDataWait As Boolean = False
                         SyncLock objTNCFrameLock
                             ' Only index 2 (the reply code) is needed to decide when the reply is

@@ -1,7 +1,9 @@
 // Stand-in for the serial TNCs the session forms drive, on 127.0.0.1 TCP ports:
-// - scs: the SCS PTC, its text command mode ("cmd: " prompts) and its CRC host mode (WA8DED
-//   frames AA AA, channel, code, length, data, CRC-CCITT; AA stuffed as AA 00), reached over TCP
-//   the way the Pactor form offers it (port "(TCP/IP)": every FF byte doubled on the wire). The
+// - scs: the SCS PTC, its text command mode ("cmd: " prompts, "pac: " after PAC) and its host
+//   mode: with CRC after JHOST4 (WA8DED frames AA AA, channel, code, length, data, CRC-CCITT; AA
+//   stuffed as AA 00), as the Pactor form drives it over TCP (port "(TCP/IP)": every FF byte
+//   doubled on the wire), or plain after JHOST1 (channel, code, length, data), as the packet form
+//   drives it through a serial port (a pseudo-terminal linked by socat, as for the Kantronics). The
 //   link's bytes come back as data frames when the host polls with G, its connect and disconnect
 //   as link messages, its state as the status frames on channel 254.
 // - kantronics: a Kantronics TNC's host mode (FEND-framed: type C command, D data, S report; port
@@ -158,7 +160,7 @@ class ScsTnc
 {
     readonly TcpClient host;
     readonly Stream stream;
-    bool hostMode, lastFF;
+    bool hostMode, crc, pac, escape, lastFF;
     string myCall = "", remoteCall = "";
     readonly StringBuilder line = new StringBuilder();
     readonly List<byte> frame = new List<byte>();
@@ -187,8 +189,8 @@ class ScsTnc
             while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
                 for (int i = 0; i < n; i++)
                 {
-                    // A doubled FF is one FF.
-                    if (buffer[i] == 0xFF && lastFF) { lastFF = false; continue; }
+                    // Over TCP a doubled FF is one FF.
+                    if (buffer[i] == 0xFF && lastFF && crc) { lastFF = false; continue; }
                     lastFF = buffer[i] == 0xFF;
                     if (hostMode) HostByte(buffer[i]); else TextByte(buffer[i]);
                 }
@@ -207,31 +209,55 @@ class ScsTnc
         }
     }
 
-    // Command mode: every line (or escape) gets the prompt; JHOST4 starts host mode.
+    // Command mode: every line gets the prompt, but for a line after ESC (a command of the packet
+    // terminal); JHOST4 or JHOST1 starts host mode.
     void TextByte(byte b)
     {
-        if (b != 13 && b != 27)
+        if (b == 27)
+        {
+            line.Length = 0;
+            escape = true;
+            return;
+        }
+        if (b != 13)
         {
             if (b >= 32 && b < 127) line.Append((char)b);
             return;
         }
         string text = line.ToString().Trim();
         line.Length = 0;
+        bool prompt = !escape;
+        escape = false;
         SerialTncs.Log("SCS < " + text);
-        if (text.ToUpperInvariant().StartsWith("MYCALL ")) myCall = text.Substring(7).Trim();
-        if (text.ToUpperInvariant() == "JHOST4")
+        string upper = text.ToUpperInvariant();
+        if (upper.StartsWith("MYCALL ")) myCall = text.Substring(7).Trim();
+        if (upper == "JHOST4" || upper == "JHOST1")
         {
             hostMode = true;
+            crc = upper == "JHOST4";
             frame.Clear();
             return;
         }
-        Write(SerialTncs.Latin1.GetBytes("\r\ncmd: "));
+        if (upper == "PAC") pac = true;
+        if (upper == "QUIT") pac = false;
+        if (prompt) Write(SerialTncs.Latin1.GetBytes(pac ? "\r\npac: " : "\r\ncmd: "));
     }
 
     // Host mode: AA AA, then channel, code, length and length+1 bytes, then the CRC; after the
     // header an AA is followed by a stuffed 00.
     void HostByte(byte b)
     {
+        if (!crc)
+        {
+            frame.Add(b);
+            if (frame.Count >= 3 && frame.Count == frame[2] + 4)
+            {
+                byte[] p = frame.ToArray();
+                frame.Clear();
+                Frame(p[0], p[1] == 0, Sub(p, 3, p[2] + 1));
+            }
+            return;
+        }
         if (frame.Count < 2)
         {
             if (b == 0xAA) frame.Add(b); else frame.Clear();
@@ -284,6 +310,7 @@ class ScsTnc
         if (code >= 1 && code <= 5) { body.AddRange(data); body.Add(0); }
         else if (code > 5) { body.Add((byte)(data.Length - 1)); body.AddRange(data); }
         byte[] b = body.ToArray();
+        if (!this.crc) { Write(b); return; }
         int crc = Crc(b, 0, b.Length);
         body.Add((byte)(crc & 0xFF));
         body.Add((byte)(crc >> 8));
@@ -305,7 +332,8 @@ class ScsTnc
         {
             ServerLink l = link;
             if (l != null && connected) l.Send(data);
-            lock (messages) echoes.Enqueue(data);
+            // The packet host counts what it sent itself; only the Pactor host is echoed.
+            if (crc) lock (messages) echoes.Enqueue(data);
             Reply(channel, 0, "");
             return;
         }
@@ -318,38 +346,39 @@ class ScsTnc
             Reply(254, 7, new byte[] { (byte)(connected ? 0x22 : 0x00), 3, 2, 0x80 });
             return;
         }
-        if (channel != 31) { Reply(channel, 0, ""); return; }
+        if (upper == "JHOST0")
+        {
+            Reply(channel, 0, "");
+            hostMode = false;
+            return;
+        }
+        if (channel == 0 || channel > 31) { Reply(channel, 0, ""); return; }
         if (upper == "G")
         {
             lock (messages)
             {
-                if (messages.Count > 0) { Reply(31, 3, "(31) " + messages.Dequeue()); return; }
-                if (received.Count > 0) { Reply(31, 7, received.Dequeue()); return; }
-                if (echoes.Count > 0) { Reply(31, 8, echoes.Dequeue()); return; }
+                if (messages.Count > 0) { Reply(channel, 3, "(" + channel + ") " + messages.Dequeue()); return; }
+                if (received.Count > 0) { Reply(channel, 7, received.Dequeue()); return; }
+                if (echoes.Count > 0) { Reply(channel, 8, echoes.Dequeue()); return; }
             }
-            Reply(31, 0, "");
+            Reply(channel, 0, "");
         }
-        else if (upper == "L") Reply(31, 1, "0 0 0 0 0 0");
+        else if (upper == "L") Reply(channel, 1, "0 0 0 0 0 0");
         else if (upper.StartsWith("C "))
         {
-            Reply(31, 0, "");
+            Reply(channel, 0, "");
             string target = command.Substring(2).Trim().TrimStart('%', '!').ToUpperInvariant();
             new Thread(() => Call(target)) { IsBackground = true }.Start();
         }
         else if (upper == "D" || upper == "DD" || upper == "#DD")
         {
-            Reply(31, 0, "");
+            Reply(channel, 0, "");
             Hangup(true);
-        }
-        else if (upper == "JHOST0")
-        {
-            Reply(31, 0, "");
-            hostMode = false;
         }
         else
         {
             if (upper.StartsWith("I") && !upper.StartsWith("I ") && command.Length > 1) myCall = command.Substring(1).Trim();
-            Reply(31, 0, "");
+            Reply(channel, 0, "");
         }
     }
 

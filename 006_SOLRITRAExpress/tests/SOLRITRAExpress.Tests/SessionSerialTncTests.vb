@@ -147,21 +147,17 @@ Public Class SessionSerialTncTests
         frmSession.Close()
     End Sub
 
-    ' The Kantronics stand-in behind a pseudo-terminal in the program folder, set as the packet TNC.
-    Private Sub UseKantronicsOnPseudoTerminal()
-        Dim intPort As Integer = StartSerialTncs("kantronics")
-        Dim strPort As String = Path.Combine(strFolder, "ttyKPC")
+    ' A TNC stand-in behind a pseudo-terminal in the program folder, set as the packet TNC; then a
+    ' packet call through it.
+    Private Sub PacketCallThroughPseudoTerminal(strKind As String, strType As String)
+        Dim intPort As Integer = StartSerialTncs(strKind)
+        Dim strPort As String = Path.Combine(strFolder, "ttyTNC")
         lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("socat", "pty,link=" & strPort & ",raw,echo=0 tcp:127.0.0.1:" & intPort.ToString) With {.UseShellExecute = False}))
         Assert.True(WaitFor(Function() File.Exists(strPort), 10), "socat made no pseudo-terminal")
-        objINIFile.WriteString("Packet TNC", "Packet TNC", "Kantronics")
+        objINIFile.WriteString("Packet TNC", "Packet TNC", strType)
         objINIFile.WriteString("Packet TNC", "Packet TNC Model", "KPC-3+")
         objINIFile.WriteString("Packet TNC", "Packet Serial Port", strPort)
         objINIFile.WriteString(CallsignAndQualifier(), "Packet SELSALOR Remote Callsign", "W1AW-10")
-    End Sub
-
-    <Fact>
-    Public Sub PacketCallExchangesMessagesThroughTheKantronicsTnc()
-        UseKantronicsOnPseudoTerminal()
         frmMain.cmbSessionType.Text = "Packet Tortatra"
         frmMain.StartSession()
         Dim frmSession As PacketSELSALORSession = CType(objSession, PacketSELSALORSession)
@@ -175,6 +171,16 @@ Public Class SessionSerialTncTests
         Finally
             CloseSession(frmSession)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub PacketCallExchangesMessagesThroughTheKantronicsTnc()
+        PacketCallThroughPseudoTerminal("kantronics", "Kantronics")
+    End Sub
+
+    <Fact>
+    Public Sub PacketCallExchangesMessagesThroughThePtcInPacketHostMode()
+        PacketCallThroughPseudoTerminal("scs", "PTC-IIusb")
     End Sub
 
     <Fact>
