@@ -140,7 +140,7 @@ Public Overloads Sub View(ByVal strSelectedMessageID As String, ByRef aryAttachm
                 bWriter.Write(objAttachment.Image)
                 bWriter.Close()
 
-                Process.Start(TempAttachmentPath(objAttachment.FileName))
+                StartViewer(objAttachment)
             Catch
                 ' If the launch fails, for example because no program is associated with the
                 ' extension, Notepad is tried on the same temp path.
@@ -313,11 +313,26 @@ Public Overloads Sub View(ByVal strSelectedMessageID As String, ByRef aryAttachm
                 bWriter.Write(objAttachment.Image)
                 bWriter.Close()
 
-                Process.Start(TempAttachmentPath(objAttachment.FileName))
+                StartViewer(objAttachment)
             Catch
                 Call MsgBox("Unable to view this attachment...")
             End Try
         End If
+    End Sub
+
+    ''' <summary>
+    ''' A received form (SOLRITRA_Express_Form_*.xml) opens as its filled HTML form; any other
+    ''' attachment, or a form whose display page is missing, opens from its temp file.
+    ''' </summary>
+    Private Sub StartViewer(ByVal objAttachment As Attachment)
+        Dim strPath As String = TempAttachmentPath(objAttachment.FileName)
+        If objAttachment.FileName.StartsWith("SOLRITRA_Express_Form_") AndAlso objAttachment.FileName.EndsWith(".xml") Then
+            Dim objMerge As New MergeFormVariables
+            Dim strHtmlFile As String = objMerge.FormToHtmlFile(ByteArrayToString(objAttachment.Image))
+            If strHtmlFile <> "" Then strPath = strHtmlFile Else If objMerge.strLastError <> "" Then MsgBox(objMerge.strLastError)
+        End If
+        ' Mono's shell starts no viewer for a document: xdg-open does, given a "/" path
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", strPath.Replace("\"c, "/"c)) Else Process.Start(strPath)
     End Sub
 
     ''' <summary>

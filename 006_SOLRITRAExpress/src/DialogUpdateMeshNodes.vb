@@ -84,7 +84,7 @@ Public Class DialogUpdateMeshNodes
         SaveSettings()
         Dim strDownloadError As String = ""
         ' Both this action and btnViewJson_Click request the same URL.
-        Dim strJson As String = DownloadMeshServicesJson("http://localnode.local.mesh:8080/cgi-bin/sysinfo.json?services=1", strDownloadError)
+        Dim strJson As String = DownloadMeshServicesJson("http://" & txtMasterNode.Text.Trim & ":8080/cgi-bin/sysinfo.json?services=1", strDownloadError)
         If String.IsNullOrWhiteSpace(strJson) Then
             Cursor = Cursors.Default
             SetStatus("Unable to get info from master node")
@@ -553,7 +553,7 @@ Public Class DialogUpdateMeshNodes
         ' Use the same bounded and redirect-checked download path as the list update action.
         Cursor = Cursors.WaitCursor
         Dim strerror As String = ""
-        Dim strJson As String = DownloadMeshServicesJson("http://localnode.local.mesh:8080/cgi-bin/sysinfo.json?services=1", strerror)
+        Dim strJson As String = DownloadMeshServicesJson("http://" & txtMasterNode.Text.Trim & ":8080/cgi-bin/sysinfo.json?services=1", strerror)
         Cursor = Cursors.Default
         If String.IsNullOrWhiteSpace(strJson) Then
             MessageBox.Show("Unable to get list of services." & vbCrLf & strerror & vbCrLf & "Are you connected to an AREDN node?", "Cannot get list of services", MessageBoxButtons.OK, MessageBoxIcon.Error)

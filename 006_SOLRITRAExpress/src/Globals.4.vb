@@ -666,7 +666,7 @@ Partial Public Module Globals
             ' program name and version come from the running application.
             Dim strJson As String = TortatraInterop.JsonSerializer(Of TortatraMQTT.ExceptionReport).Serialize(objReport)
             If blnImmediate Then
-                Dim objMQTT As New TortatraMQTT.MQTT("mqtt.example", 1883, "<mqtt-user>", "<mqtt-password>")
+                Dim objMQTT As New TortatraMQTT.MQTT(objINIFile.GetString("Properties", "MQTT Host", "mqtt.example"), 1883, "<mqtt-user>", "<mqtt-password>")
                 objMQTT.Publish("tortatra/programs/exception", strJson)
             Else
                 SendMQTTReport("tortatra/programs/exception", strJson)
@@ -743,7 +743,7 @@ Partial Public Module Globals
                     Dim blnOK As Boolean = False
 
                     Try
-                        Dim objMQTT As New TortatraMQTT.MQTT("mqtt.example", 1883, "<mqtt-user>", "<mqtt-password>")
+                        Dim objMQTT As New TortatraMQTT.MQTT(objINIFile.GetString("Properties", "MQTT Host", "mqtt.example"), 1883, "<mqtt-user>", "<mqtt-password>")
                         ' The Publish result is treated as an error text, so only an empty return
                         ' counts as delivered.
                         blnOK = (objMQTT.Publish(objMQTTparams.strTopic, objMQTTparams.strJson) = "")

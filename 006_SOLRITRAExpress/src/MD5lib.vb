@@ -91,7 +91,7 @@ Namespace MD5lib
             If Not strStoredValue.StartsWith(strMarker, StringComparison.Ordinal) Then Return strStoredValue
 
             Dim strBase64 As String = strStoredValue.Substring(strMarker.Length)
-            Dim bytStored() As Byte = Convert.FromBase64String(strBase64.PadRight((strBase64.Length + 3) \ 4 * 4, "="c))
+            Dim bytStored() As Byte = Convert.FromBase64String(strBase64.PadRight(((strBase64.Length + 3) \ 4) * 4, "="c))
             Using objAes As Aes = Aes.Create()
                 objAes.Key = PasswordSeedToEncryptionKey(strSeed)
                 Dim bytIV(15) As Byte

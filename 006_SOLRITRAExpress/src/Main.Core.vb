@@ -7,6 +7,8 @@ Partial Public Class Main
 
 #Region "Start and close"
 
+    Private objFormsUpdate As StandardFormsUpdate
+
     Public Sub New()
 
         InitializeComponent()
@@ -53,6 +55,8 @@ Partial Public Class Main
         clrBackColorText = Color.FromName(objINIFile.GetString("Properties", "Back color text", "White"))
         clrForeColorLists = Color.FromName(objINIFile.GetString("Properties", "Fore color lists", "Black"))
         clrBackColorLists = Color.FromName(objINIFile.GetString("Properties", "Back color lists", "White"))
+        DialogPreferences.ReadSettings()
+        DialogMessageNotification.ReadSettings()
 
         ' The icons are not in the first commit: an empty image stands for them
         AttachmentsIcon.Image = New Bitmap(1, 1)
@@ -101,6 +105,10 @@ Partial Public Class Main
 
         CheckSOLRITRAChannelsFile()
         objAutoupdate = New Autoupdate(Not blnAutoupdateEnable)
+        ' The standard forms are checked for updates on a background thread
+        objFormsUpdate = New StandardFormsUpdate
+        Dim thrFormsUpdate As New Thread(AddressOf objFormsUpdate.MainLoop) With {.IsBackground = True}
+        thrFormsUpdate.Start()
         objUsageStats = New UsageStats
 
         tmrPoll.Enabled = True
@@ -156,6 +164,7 @@ Partial Public Class Main
         Try
             If objSession IsNot Nothing AndAlso objSession.Active Then objSession.CloseSession()
             If objAutoupdate IsNot Nothing Then objAutoupdate.Close()
+            If objFormsUpdate IsNot Nothing Then objFormsUpdate.Close()
             objGPS.CloseGPS()
             If objUsageStats IsNot Nothing Then objUsageStats.WriteStats()
             If objExpressDatabase IsNot Nothing Then objExpressDatabase.Close()
@@ -705,6 +714,8 @@ Partial Public Class Main
         mnuStartSession.Enabled = Not blnSessionActive
         cmbSessionType.Enabled = Not blnSessionActive
         tsbOpenSession.Enabled = Not blnSessionActive
+        ' A session that ended may have moved messages from the Outbox
+        If Not blnSessionActive Then RefreshFolderCounts()
 
     End Sub
 
@@ -1052,6 +1063,38 @@ Partial Public Class Main
     Private Sub mnuAbout_Click(sender As Object, e As EventArgs) Handles mnuAbout.Click
         Dim dlgAbout As New About
         dlgAbout.ShowDialog()
+    End Sub
+
+    Private Sub mnuPreferences_Click(sender As Object, e As EventArgs) Handles mnuPreferences.Click
+        Dim dlgPreferences As New DialogPreferences
+        dlgPreferences.ShowDialog()
+    End Sub
+
+    Private Sub mnuMessageNotification_Click(sender As Object, e As EventArgs) Handles mnuMessageNotification.Click
+        Dim dlgNotification As New DialogMessageNotification
+        dlgNotification.ShowDialog()
+    End Sub
+
+    ''' <summary>
+    ''' The GRIB request chosen on the map is posted to INQUIRY like a catalog request; the map
+    ''' settings are kept for the next request.
+    ''' </summary>
+    Private Sub tsbGRIB_Click(sender As Object, e As EventArgs) Handles tsbGRIB.Click, MnuGribFile.Click
+        Dim dlgGrib As New MapRegion
+        dlgGrib.SetParameters(objINIFile.GetString("GRIB", "Map Parameters", ""))
+        If dlgGrib.ShowDialog() <> DialogResult.OK Then Exit Sub
+        objINIFile.WriteString("GRIB", "Map Parameters", dlgGrib.GetParameterString())
+        Dim objMsg As New Message
+        objMsg.AddAddress("INQUIRY", False)
+        objMsg.MessageDate = Date.UtcNow
+        objMsg.Subject = "REQUEST"
+        objMsg.Sender = strMyCallsign
+        objMsg.ReplyTo = strMyCallsign
+        objMsg.Source = strMyCallsign
+        objMsg.Body = dlgGrib.GetRequest()
+        objExpressDatabase.SaveMessage(objMsg, "Outbox", True, False, False)
+        objExpressDatabase.SetMessageSendPending(objMsg.MessageId, True, True)
+        MessageSent()
     End Sub
 
     Private Sub mnuBackup_Click(sender As Object, e As EventArgs) Handles mnuBackup.Click

@@ -29,13 +29,14 @@ Public Class MapRegion
     End Enum
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         pnlMap.AutoScroll = True
-        m_MapName = strExecutionDirectory & "WorldMap.jpg"
+        m_MapName = (strExecutionDirectory & "WorldMap.jpg").Replace("\", "/") ' Mono's Image.FromFile takes no "\"
         pbMapImage.SizeMode = PictureBoxSizeMode.AutoSize
         SetStyle(ControlStyles.AllPaintingInWmPaint, True)
         SetStyle(ControlStyles.UserPaint, True)
         SetStyle(ControlStyles.DoubleBuffer, True)
         ' Bitmap.FromFile keeps WorldMap.jpg open for as long as m_Image is alive.
-        m_Image = Bitmap.FromFile(m_MapName, True)
+        ' A missing map is a blank placeholder of the map's size
+        m_Image = If(IO.File.Exists(m_MapName), Bitmap.FromFile(m_MapName, True), New Bitmap(2058, 1746))
         updnResolution.DecimalPlaces = 1
         updnResolution.Minimum = 0.5
         updnResolution.Maximum = 50

@@ -264,7 +264,7 @@ Public Class PacketTimewave
             ' ReceivedBytesThreshold of 1 raises the event for every arriving byte.
             AddHandler objSerial.DataReceived, AddressOf DataReceivedEvent
             objSerial.PortName = strPacketTNCSerialPort
-            objSerial.ReceivedBytesThreshold = 1
+            ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
             objSerial.BaudRate = intPacketSerialPortBaud
             objSerial.DataBits = 8
             objSerial.StopBits = StopBits.One
@@ -542,6 +542,8 @@ Public Class PacketTimewave
 
         ' Since we have a timer running, we must run all of the work in a subroutine so that all of the variables are local.
 
+        ' Mono raises no DataReceived event for a serial port; there the port is read on this tick.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso objSerial IsNot Nothing AndAlso objSerial.IsOpen AndAlso objSerial.BytesToRead > 0 Then DataReceivedEvent(objSerial, Nothing)
         ProcessDataReceivedQueue()
         PollOutgoing()
 

@@ -13,7 +13,7 @@ Public Class WLWDatabase
         Dim objMySQL As MySqlConnectionStringBuilder
         objMySQL = New MySqlConnectionStringBuilder
         objMySQL.Port = 3306
-        objMySQL.Server = "radiomail.example"
+        objMySQL.Server = objINIFile.GetString("Properties", "MySQL Host", "radiomail.example")
         objMySQL.UserID = "wlwview"
         objMySQL.Password = "YOUR_DB_PASSWORD"
         objMySQL.UseCompression = False

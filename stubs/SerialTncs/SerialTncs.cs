@@ -11,9 +11,15 @@
 //   form reaches it through a serial port: a pseudo-terminal that socat links to this TCP port,
 //   e.g. socat pty,link=/tmp/ttyKPC,raw,echo=0 tcp:127.0.0.1:8400 (with ptylines.so preloaded,
 //   see ptylines.c).
+// - timewave: an AEA/Timewave TNC's host mode (SOH, type, text or data, ETB; DLE before a SOH, DLE
+//   or ETB in the data), entered by HOST ON in command mode; reached through a pseudo-terminal like
+//   the Kantronics. A command is answered by its mnemonic (with the value when it asks for one:
+//   HOST is $01, CO alone gives the link status), sent data by an XX link report, a connect by
+//   the CONNECTED or DISCONNECTED report.
 // A connect request opens a link to the remote station, the message-server stand-in's telnet
 // port, logged in as the TNC's MYCALL.
 // Usage: SerialTncs.exe [server=127.0.0.1:8772] [password=CMSTelnet] [scs=3000] [kantronics=8400]
+//        [timewave=8410]
 // The environment variable TNCHOSTS_SERVER=host:port sets the server's default.
 using System;
 using System.Collections.Generic;
@@ -50,13 +56,14 @@ static class SerialTncs
             else if (key == "password") Password = value;
             else tncs.Add(key + "=" + value);
         }
-        if (tncs.Count == 0) tncs.AddRange(new[] { "scs=3000", "kantronics=8400" });
+        if (tncs.Count == 0) tncs.AddRange(new[] { "scs=3000", "kantronics=8400", "timewave=8410" });
         foreach (string tnc in tncs)
         {
             string kind = tnc.Split('=')[0];
             int port = int.Parse(tnc.Split('=')[1]);
             if (kind == "scs") Listen(port, c => new ScsTnc(c).Run());
             else if (kind == "kantronics") Listen(port, c => new KantronicsTnc(c).Run());
+            else if (kind == "timewave") Listen(port, c => new TimewaveTnc(c).Run());
             else throw new ArgumentException("Unknown TNC: " + kind);
             Log(kind + " TNC listening on 127.0.0.1:" + port);
         }
@@ -78,6 +85,12 @@ static class SerialTncs
                 new Thread(() => serve(c)) { IsBackground = true }.Start();
             }
         }) { IsBackground = true }.Start();
+    }
+
+    public static string BaseCall(string callsign)
+    {
+        callsign = callsign.Trim().ToUpperInvariant();
+        return callsign.EndsWith("-0") ? callsign.Substring(0, callsign.Length - 2) : callsign;
     }
 
     public static void Log(string text)
@@ -386,7 +399,7 @@ class ScsTnc
     {
         SerialTncs.Log("SCS calling " + target + " as " + myCall);
         ServerLink l;
-        try { l = new ServerLink(BaseCall(myCall)); }
+        try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
         catch (Exception e)
         {
             SerialTncs.Log("SCS call to " + target + " failed: " + e.Message);
@@ -418,12 +431,6 @@ class ScsTnc
         if (l != null) l.Close();
         if (connected && report) lock (messages) messages.Enqueue("DISCONNECTED fm " + remoteCall);
         connected = false;
-    }
-
-    static string BaseCall(string callsign)
-    {
-        callsign = callsign.Trim().ToUpperInvariant();
-        return callsign.EndsWith("-0") ? callsign.Substring(0, callsign.Length - 2) : callsign;
     }
 }
 
@@ -561,7 +568,7 @@ class KantronicsTnc
     void Call(string target)
     {
         ServerLink l;
-        try { l = new ServerLink(myCall.EndsWith("-0") ? myCall.Substring(0, myCall.Length - 2) : myCall); }
+        try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
         catch (Exception e)
         {
             SerialTncs.Log("Kantronics call to " + target + " failed: " + e.Message);
@@ -593,5 +600,175 @@ class KantronicsTnc
         if (l == null) return;
         l.Close();
         if (report) Report("*** DISCONNECTED");
+    }
+}
+
+// The AEA/Timewave TNC in host mode.
+class TimewaveTnc
+{
+    const byte SOH = 0x01, DLE = 0x10, ETB = 0x17;
+    readonly TcpClient host;
+    readonly Stream stream;
+    bool hostMode, escaped, inFrame;
+    readonly StringBuilder line = new StringBuilder();
+    readonly List<byte> frame = new List<byte>();
+    ServerLink link;
+    string myCall = "";
+
+    public TimewaveTnc(TcpClient host)
+    {
+        this.host = host;
+        stream = host.GetStream();
+        SerialTncs.Log("Timewave host connected");
+    }
+
+    public void Run()
+    {
+        var buffer = new byte[4096];
+        try
+        {
+            int n;
+            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
+                for (int i = 0; i < n; i++)
+                    if (hostMode) HostByte(buffer[i]); else TextByte(buffer[i]);
+        }
+        catch (Exception) { }
+        SerialTncs.Log("Timewave host closed the port");
+        Hangup(false);
+        host.Close();
+    }
+
+    void Write(byte[] data)
+    {
+        lock (stream)
+        {
+            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
+        }
+    }
+
+    // Command mode: each line, the autobaud * and Ctrl-C get the prompt; HOST ON starts host mode.
+    void TextByte(byte b)
+    {
+        if (b != 13 && b != '*' && b != 3)
+        {
+            if (b >= 32 && b < 127) line.Append((char)b);
+            return;
+        }
+        string text = line.ToString().Trim().ToUpperInvariant();
+        line.Length = 0;
+        SerialTncs.Log("Timewave < " + text);
+        string[] words = text.Split(' ');
+        if (words[0] == "MYCALL" && words.Length > 1) myCall = words[1];
+        if (text == "HOST ON")
+        {
+            hostMode = true;
+            inFrame = false;
+            return;
+        }
+        Write(SerialTncs.Latin1.GetBytes("\r\ncmd:"));
+    }
+
+    void HostByte(byte b)
+    {
+        if (!escaped && b == DLE) { escaped = true; return; }
+        if (!escaped && b == SOH) { inFrame = true; frame.Clear(); return; }
+        if (!escaped && b == ETB)
+        {
+            if (inFrame && frame.Count > 0) Frame(frame[0], frame.GetRange(1, frame.Count - 1).ToArray());
+            inFrame = false;
+            return;
+        }
+        escaped = false;
+        if (inFrame) frame.Add(b);
+    }
+
+    void Send(byte type, byte[] data)
+    {
+        var wire = new List<byte> { SOH, type };
+        foreach (byte x in data)
+        {
+            if (x == SOH || x == DLE || x == ETB) wire.Add(DLE);
+            wire.Add(x);
+        }
+        wire.Add(ETB);
+        Write(wire.ToArray());
+    }
+
+    void Send(byte type, string text) { Send(type, SerialTncs.Latin1.GetBytes(text)); }
+
+    void Frame(byte type, byte[] data)
+    {
+        if (type == 0x20)
+        {
+            ServerLink l = link;
+            if (l != null) l.Send(data);
+            Send(0x5F, "XX");
+            return;
+        }
+        if (type != 0x4F) return;
+        string command = SerialTncs.Latin1.GetString(data).Trim().ToUpperInvariant();
+        string mnemonic = command.Length > 2 ? command.Substring(0, 2) : command;
+        if (command == "CO")
+        {
+            // The link status: no frames outstanding, no retries.
+            Send(0x4F, "CO  00  ");
+            return;
+        }
+        SerialTncs.Log("Timewave < " + command);
+        if (command == "HON")
+        {
+            hostMode = false;
+            return;
+        }
+        Send(0x4F, command == "HO" ? "HO$01" : mnemonic);
+        if (mnemonic == "CO")
+        {
+            string target = command.Substring(2).Trim().Split(' ')[0];
+            new Thread(() => Call(target)) { IsBackground = true }.Start();
+        }
+        else if (mnemonic == "DI") Hangup(true);
+    }
+
+    void Report(string text)
+    {
+        SerialTncs.Log("Timewave > " + text);
+        Send(0x50, text);
+    }
+
+    void Call(string target)
+    {
+        ServerLink l;
+        try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
+        catch (Exception e)
+        {
+            SerialTncs.Log("Timewave call to " + target + " failed: " + e.Message);
+            Report("DISCONNECTED");
+            return;
+        }
+        link = l;
+        Report("CONNECTED to " + target);
+        l.Start(data =>
+        {
+            for (int offset = 0; offset < data.Length; offset += 128)
+            {
+                var part = new byte[Math.Min(128, data.Length - offset)];
+                Array.Copy(data, offset, part, 0, part.Length);
+                Send(0x30, part);
+            }
+        }, () =>
+        {
+            if (link != l) return;
+            SerialTncs.Log("Timewave link closed by the remote station");
+            Hangup(true);
+        });
+    }
+
+    void Hangup(bool report)
+    {
+        ServerLink l = link;
+        link = null;
+        if (l == null) return;
+        l.Close();
+        if (report) Report("DISCONNECTED");
     }
 }

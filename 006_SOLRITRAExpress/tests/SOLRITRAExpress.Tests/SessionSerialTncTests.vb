@@ -3,9 +3,10 @@
 ''' their serial TNCs through the forms' own TNC classes against the serial-TNC stand-in
 ''' (stubs/SerialTncs), with the message-server stand-in (stubs/MessageServer) behind the radio
 ''' link, both on free ports of this machine. The SCS PTC is reached over TCP as its setup offers;
-''' the Kantronics TNC through a serial port, a pseudo-terminal that socat links to the stand-in,
-''' which Mono opens only with the stand-in's ptylines.so in LD_PRELOAD. Callsign N0CALL in a fresh
-''' program folder; the main window is never shown.
+''' the packet TNCs (Kantronics, Timewave, the PTC in packet host mode) through a serial port, a
+''' pseudo-terminal that socat links to the stand-in, which Mono opens only with the stand-in's
+''' ptylines.so in LD_PRELOAD. Callsign N0CALL in a fresh program folder; the main window is never
+''' shown.
 ''' </summary>
 <Collection("Globals")>
 Public Class SessionSerialTncTests
@@ -147,12 +148,11 @@ Public Class SessionSerialTncTests
         frmSession.Close()
     End Sub
 
-    ' A TNC stand-in behind a pseudo-terminal in the program folder, set as the packet TNC; then a
-    ' packet call through it.
-    Private Sub PacketCallThroughPseudoTerminal(strKind As String, strType As String)
-        Dim intPort As Integer = StartSerialTncs(strKind)
+    ' A pseudo-terminal in the program folder, linked by socat to the address given, set as the
+    ' packet TNC's serial port; then the packet session opened.
+    Private Function OpenPacketSessionOnPseudoTerminal(strSocatAddress As String, strType As String) As PacketSELSALORSession
         Dim strPort As String = Path.Combine(strFolder, "ttyTNC")
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("socat", "pty,link=" & strPort & ",raw,echo=0 tcp:127.0.0.1:" & intPort.ToString) With {.UseShellExecute = False}))
+        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("socat", "pty,link=" & strPort & ",raw,echo=0 " & strSocatAddress) With {.UseShellExecute = False}))
         Assert.True(WaitFor(Function() File.Exists(strPort), 10), "socat made no pseudo-terminal")
         objINIFile.WriteString("Packet TNC", "Packet TNC", strType)
         objINIFile.WriteString("Packet TNC", "Packet TNC Model", "KPC-3+")
@@ -160,7 +160,12 @@ Public Class SessionSerialTncTests
         objINIFile.WriteString(CallsignAndQualifier(), "Packet SELSALOR Remote Callsign", "W1AW-10")
         frmMain.cmbSessionType.Text = "Packet Tortatra"
         frmMain.StartSession()
-        Dim frmSession As PacketSELSALORSession = CType(objSession, PacketSELSALORSession)
+        Return CType(objSession, PacketSELSALORSession)
+    End Function
+
+    ' A packet call through the TNC stand-in of the kind given.
+    Private Sub PacketCallThroughPseudoTerminal(strKind As String, strType As String)
+        Dim frmSession As PacketSELSALORSession = OpenPacketSessionOnPseudoTerminal("tcp:127.0.0.1:" & StartSerialTncs(strKind).ToString, strType)
         Try
             Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 30), "the TNC was not ready")
             frmSession.mnuStart.PerformClick()
@@ -176,6 +181,23 @@ Public Class SessionSerialTncTests
     <Fact>
     Public Sub PacketCallExchangesMessagesThroughTheKantronicsTnc()
         PacketCallThroughPseudoTerminal("kantronics", "Kantronics")
+    End Sub
+
+    <Fact>
+    Public Sub PacketTncThatDoesNotAnswerLeavesStartOff()
+        ' The pseudo-terminal leads to a port that only listens: nothing answers the TNC's commands.
+        Dim frmSession As PacketSELSALORSession = OpenPacketSessionOnPseudoTerminal("tcp-listen:" & FreePort().ToString & ",bind=127.0.0.1", "Kantronics")
+        Try
+            Assert.True(WaitFor(Function() frmSession.txtPacketSession.Text.Contains("*** Initialization failed - Initialization of the packet TNC failed"), 30), "no failure shown")
+            Assert.False(frmSession.mnuStart.Enabled)
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PacketCallExchangesMessagesThroughTheTimewaveTnc()
+        PacketCallThroughPseudoTerminal("timewave", "AEA/Timewave")
     End Sub
 
     <Fact>
