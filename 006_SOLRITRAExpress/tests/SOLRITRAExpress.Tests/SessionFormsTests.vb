@@ -142,6 +142,7 @@ Public Class SessionFormsTests
             Assert.True(WaitFor(Function() frmSession.txtConnectionStatus.Text = "Connection status: Disconnected", 10), "the device kept its link")
             Assert.Contains("Successfully connected to a CMS", frmSession.txtTelnetSession.Text)
         Finally
+            Console.WriteLine("DBGTEXT>>" & frmSession.txtTelnetSession.Text & "<<DBGTEXT")
             CloseSession(frmSession)
         End Try
         Assert.Equal({"Important notice"}, lstDialogs)
