@@ -1161,7 +1161,7 @@ L0:
             SyncLock objDeviceLock
                 If blnDetailedLogging Then Log("*** Sending connect command" & vbCr)
                 enmIridiumConnecting = IridiumConnectingStates.ConnectCommandSent
-                objResults = objWS.performTask(objCredentials, aryRequest)
+                objResults = CallDevice(Function() objWS.performTask(objCredentials, aryRequest))
             End SyncLock
             If blnDetailedLogging Then Log("*** Connect command sent.  Waiting for reports on connection progress." & vbCr)
         Catch ex As Exception
@@ -1275,7 +1275,7 @@ L0:
             Dim objWS As New SOLRITRA_Express.IridiumGo.sdkClient
             SyncLock objDeviceLock
                 enmIridiumConnecting = IridiumConnectingStates.Idle
-                objResults = objWS.performTask(objParams)
+                objResults = CallDevice(Function() objWS.performTask(objParams))
             End SyncLock
         Catch ex As Exception
             Log("*** Exception doing disconnect: " & ex.Message & vbCr)
@@ -1301,6 +1301,21 @@ L0:
         End Select
 
 
+    End Function
+
+    ''' <summary>
+    ''' Makes a device web service call from the UI thread without the UI synchronization context:
+    ''' under Mono the reply can otherwise be posted to the UI thread that is blocked waiting for
+    ''' it, and the call hangs until its timeout.
+    ''' </summary>
+    Private Function CallDevice(Of T)(fncCall As Func(Of T)) As T
+        Dim objContext As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Try
+            Return fncCall()
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(objContext)
+        End Try
     End Function
 
     ''' <summary>
@@ -1337,7 +1352,7 @@ L0:
         Try
             Dim objWS As New SOLRITRA_Express.IridiumGo.sdkClient
             SyncLock objDeviceLock
-                objResults = objWS.performTask(objParams)
+                objResults = CallDevice(Function() objWS.performTask(objParams))
             End SyncLock
         Catch
             Return False

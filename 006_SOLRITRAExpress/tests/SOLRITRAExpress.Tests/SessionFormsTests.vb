@@ -63,18 +63,20 @@ Public Class SessionFormsTests
         Next
     End Sub
 
-    ' Starts a stand-in of stubs/ and waits until it listens on its port.
+    ' Starts a stand-in of stubs/ once no other run holds its port, and waits until it listens there.
     Private Sub StartStandIn(strProject As String, intPort As Integer, strArguments As String)
+        Dim fncListening As Func(Of Boolean) = Function()
+                                                   Try
+                                                       Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
+                                                       End Using
+                                                       Return True
+                                                   Catch ex As System.Net.Sockets.SocketException
+                                                       Return False
+                                                   End Try
+                                               End Function
+        Assert.True(WaitFor(Function() Not fncListening(), 120), "port " & intPort.ToString & " is held by another run")
         lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, strProject, "bin", "Debug", strProject & ".exe") & """ " & intPort.ToString & " " & strArguments) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), strProject & " did not start")
+        Assert.True(WaitFor(fncListening, 10), strProject & " did not start")
     End Sub
 
     ' Runs the forms' timers until the condition holds or the seconds pass.
@@ -142,7 +144,6 @@ Public Class SessionFormsTests
             Assert.True(WaitFor(Function() frmSession.txtConnectionStatus.Text = "Connection status: Disconnected", 10), "the device kept its link")
             Assert.Contains("Successfully connected to a CMS", frmSession.txtTelnetSession.Text)
         Finally
-            Console.WriteLine("DBGTEXT>>" & frmSession.txtTelnetSession.Text & "<<DBGTEXT")
             CloseSession(frmSession)
         End Try
         Assert.Equal({"Important notice"}, lstDialogs)
