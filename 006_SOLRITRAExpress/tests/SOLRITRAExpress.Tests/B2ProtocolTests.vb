@@ -68,7 +68,7 @@ Public Class B2ProtocolTests
         Dim strMid As String = QueueOutboxMessage("TESTPO")
 
         Dim intPort As Integer = FreePort()
-        Dim strServer As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe"))
+        Dim strServer As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe"))
         Dim objInfo As New ProcessStartInfo("mono", """" & strServer & """ " & intPort.ToString & " """ & strMailboxes & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         Dim objListening As New ManualResetEvent(False)
