@@ -80,15 +80,6 @@ Public Class SessionFormsTests
     End Sub
 
     ' Runs the forms' timers until the condition holds or the seconds pass.
-    Private Shared Function WaitFor(fncCondition As Func(Of Boolean), intSeconds As Integer) As Boolean
-        Dim dttLimit As Date = Now.AddSeconds(intSeconds)
-        Do Until fncCondition()
-            If Now > dttLimit Then Return False
-            System.Windows.Forms.Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Return True
-    End Function
 
     ' Opens the session type as the main window's Start Session does.
     Private Function OpenSession(strType As String) As System.Windows.Forms.Form

@@ -100,15 +100,6 @@ Public Class SessionSerialTncTests
     End Function
 
     ' Runs the forms' timers until the condition holds or the seconds pass.
-    Private Shared Function WaitFor(fncCondition As Func(Of Boolean), intSeconds As Integer) As Boolean
-        Dim dttLimit As Date = Now.AddSeconds(intSeconds)
-        Do Until fncCondition()
-            If Now > dttLimit Then Return False
-            System.Windows.Forms.Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Return True
-    End Function
 
     ' Starts the serial-TNC stand-in with one TNC on a free port and waits until it listens.
     Private Function StartSerialTncs(strKind As String) As Integer

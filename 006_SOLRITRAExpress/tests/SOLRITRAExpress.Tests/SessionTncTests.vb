@@ -106,15 +106,6 @@ Public Class SessionTncTests
     End Function
 
     ' Runs the forms' timers until the condition holds or the seconds pass.
-    Private Shared Function WaitFor(fncCondition As Func(Of Boolean), intSeconds As Integer) As Boolean
-        Dim dttLimit As Date = Now.AddSeconds(intSeconds)
-        Do Until fncCondition()
-            If Now > dttLimit Then Return False
-            System.Windows.Forms.Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Return True
-    End Function
 
     Private Shared Function FindItem(frmForm As System.Windows.Forms.Form, strName As String) As System.Windows.Forms.ToolStripItem
         For Each objControl As System.Windows.Forms.Control In frmForm.Controls
