@@ -71,6 +71,9 @@ Partial Public Class Main
         cmbSessionType.AddSection("P2P", {"Packet P2P", "Pactor P2P", "Robust Packet P2P", "Ardop P2P", "Vara HF P2P", "Vara FM P2P", "Telnet P2P"})
         cmbSessionType.AddSection("Radio-only", {"Pactor Radio-only", "Vara HF Radio-only", "Vara FM Radio-only", "Telnet Radio-only"})
         cmbSessionType.AddSection("Post Office", {"Telnet Post Office"})
+        cmbSessionType.AddSection("WINMOR", {"WINMOR SELSALOR", "WINMOR P2P"})
+        blnEnableTwArdop = objINIFile.GetBoolean("Properties", "Enable TwArdop", blnEnableTwArdop)
+        If blnEnableTwArdop Then cmbSessionType.AddSection("PK-Link", {"Timewave PK-Link", "PK-Link P2P", "Timewave PK-Link Radio-only"})
         cmbSessionType.RestoreExpandedSections(objINIFile.GetString("Properties", "Session Sections", ""))
         cmbSessionType.Text = objINIFile.GetString("Properties", "Session Type", "Telnet Tortatra")
 
@@ -858,6 +861,10 @@ Partial Public Class Main
             frmSession = New ArdopSession
         ElseIf strType.StartsWith("Vara HF") Then
             frmSession = New VaraSession
+        ElseIf strType.StartsWith("Timewave PK-Link") OrElse strType = "PK-Link P2P" Then
+            frmSession = New TwArdopSession
+        ElseIf strType.StartsWith("WINMOR") Then
+            frmSession = New WINMORSession
         End If
 
         objINIFile.WriteString("Properties", "Session Type", strType)
@@ -867,7 +874,7 @@ Partial Public Class Main
         End If
 
         strCurrentSession = strType
-        objSession = CType(frmSession, Session)
+        objSession = TryCast(frmSession, Session)
         UpdateMainStatusBar(strType & " session", "", True)
         frmSession.Show()
 
