@@ -234,6 +234,7 @@ Public Class B2Protocol
         If enmState = B2State.Receiving Then RaiseEvent B2TransferBinary(False)
         If blnConnected Then RaiseEvent B2Log("*** B2 session ended after " & SessionTime.ToString & " s: " &
             intMessagesSent.ToString & " sent, " & intMessagesReceived.ToString & " received")
+        If intMessagesSent > 0 AndAlso objMain IsNot Nothing Then objMain.UpdateFolder("", "Outbox")
         blnConnected = False
         enmState = B2State.Idle
         queIncoming.Clear()
@@ -348,7 +349,7 @@ Public Class B2Protocol
     Private Sub SendProposals()
         ' Our turn: propose up to five pending messages, or FF; FQ if the remote side had nothing either.
         lstOutgoing.Clear()
-        For Each strMid As String In objExpressDatabase.GetPendingOutboundMessages(PendingSessionType(), strRemoteCallsign, strMessageServer)
+        For Each strMid As String In objExpressDatabase.GetPendingOutboundMessages(PendingSessionType(), If(B2PeerToPeer And strMessageServer <> "", strMessageServer, strRemoteCallsign), If(strMessageServer = strCMSMailServer, "", strMessageServer))
             If lstOutgoing.Count >= 5 Then Exit For
             If lstProposed.Contains(strMid) Then Continue For
             If Not blnSendAll And strMid <> strSpecificMessage Then Continue For

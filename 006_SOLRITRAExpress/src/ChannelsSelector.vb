@@ -11,7 +11,7 @@ Public Class ChannelsSelector
     Dim intUpperMode As Integer
     Dim objPropagation As New Propagation
     Dim objRadio As Radio
-    Dim stcChannel As HFChannel
+    Dim stcChannel As New HFChannel
 
     ''' <summary>
     ''' Returns True when the channel is open at the current UTC hour, or always when hourly

@@ -73,6 +73,10 @@ Partial Public Class Main
         cmbSessionType.AddSection("Post Office", {"Telnet Post Office"})
         cmbSessionType.AddSection("WINMOR", {"WINMOR SELSALOR", "WINMOR P2P"})
         blnEnableTwArdop = objINIFile.GetBoolean("Properties", "Enable TwArdop", blnEnableTwArdop)
+        intSessionTop = objINIFile.GetInteger("Session Form", "Top", 100)
+        intSessionLeft = objINIFile.GetInteger("Session Form", "Left", 100)
+        intSessionWidth = objINIFile.GetInteger("Session Form", "Width", 650)
+        intSessionHeight = objINIFile.GetInteger("Session Form", "Height", 400)
         If blnEnableTwArdop Then cmbSessionType.AddSection("PK-Link", {"Timewave PK-Link", "PK-Link P2P", "Timewave PK-Link Radio-only"})
         cmbSessionType.RestoreExpandedSections(objINIFile.GetString("Properties", "Session Sections", ""))
         cmbSessionType.Text = objINIFile.GetString("Properties", "Session Type", "Telnet Tortatra")
@@ -113,6 +117,8 @@ Partial Public Class Main
         Dim thrFormsUpdate As New Thread(AddressOf objFormsUpdate.MainLoop) With {.IsBackground = True}
         thrFormsUpdate.Start()
         objUsageStats = New UsageStats
+        objLogP2PMessages = New LogP2PMessages
+        objLogP2PMessages.StartLogging()
 
         tmrPoll.Enabled = True
         tmrNewMessage.Enabled = True
@@ -167,6 +173,7 @@ Partial Public Class Main
         Try
             If objSession IsNot Nothing AndAlso objSession.Active Then objSession.CloseSession()
             If objAutoupdate IsNot Nothing Then objAutoupdate.Close()
+            If objLogP2PMessages IsNot Nothing Then objLogP2PMessages.StopLogging()
             If objFormsUpdate IsNot Nothing Then objFormsUpdate.Close()
             objGPS.CloseGPS()
             If objUsageStats IsNot Nothing Then objUsageStats.WriteStats()

@@ -542,7 +542,7 @@ Public Class PacketKISS
             objSerial = New SerialPort
             objSerial.PortName = strSerialPort
             ' A threshold of 1 raises DataReceived as soon as any byte arrives.
-            objSerial.ReceivedBytesThreshold = 1
+            ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
             objSerial.BaudRate = intSerialBaud
             objSerial.DataBits = 8
             objSerial.StopBits = StopBits.One

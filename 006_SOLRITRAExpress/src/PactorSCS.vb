@@ -684,6 +684,7 @@ Public Class PactorSCS
         Try
             'Remove any installed handler first so shutdown does not recurse.
             RemoveHandler objSerialPortLocal.DataReceived, AddressOf OnFrameDataReceived
+            If tmrMonoRead IsNot Nothing Then tmrMonoRead.Dispose()
         Catch ex As Exception
             DebugLog("[CloseSerialPort] Error removing data received handler: " & ex.Message)
         End Try
@@ -1341,7 +1342,7 @@ Public Class PactorSCS
 
             objSerialPort.PortName = strPactorSerialPort
             objSerialPort.WriteTimeout = 1000
-            objSerialPort.ReceivedBytesThreshold = 1
+            ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
             objSerialPort.BaudRate = intPactorSerialBaud
             objSerialPort.DataBits = 8
             objSerialPort.StopBits = StopBits.One
@@ -1349,7 +1350,7 @@ Public Class PactorSCS
             objSerialPort.Handshake = Handshake.None
             objSerialPort.RtsEnable = True
             objSerialPort.DtrEnable = True
-            objSerialPort.DiscardNull = False
+            ' DiscardNull stays at its default of False: Mono's setter throws.
 
             Dim strErrMsg As String = ""
 
@@ -1397,6 +1398,8 @@ Public Class PactorSCS
                 Return False
             End If
 
+            ' Mono raises no DataReceived event for a serial port; there the port is read on a timer.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then tmrMonoRead = New Timer(AddressOf MonoRead, New Object, 50, 50)
             ' ReadyCommand means the port is open but the modem has not yet been reset or
             ' switched to host mode.
             NewReadyState(ReadyState.ReadyCommand)
@@ -1408,6 +1411,17 @@ Public Class PactorSCS
             Return False
         End Try
     End Function
+
+    Private tmrMonoRead As Timer
+
+    Private Sub MonoRead(objState As Object)
+        SyncLock objState
+            Try
+                If objSerialPort IsNot Nothing AndAlso objSerialPort.IsOpen AndAlso objSerialPort.BytesToRead > 0 Then OnFrameDataReceived(objSerialPort, Nothing)
+            Catch
+            End Try
+        End SyncLock
+    End Sub
 
     ''' <summary>
     ''' %Q goes through Command, so it is sent only after the data already queued.

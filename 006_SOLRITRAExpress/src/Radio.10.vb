@@ -505,7 +505,7 @@ Partial Public Class Radio
             Exit Sub
         End If
 
-        Dim strtemp As String = cmbControlPort.Text.Trim.ToUpper()
+        Dim strtemp As String = cmbControlPort.Text.Trim()
         ' An empty control port entry keeps the previous value and writes it back into the box, so
         ' the field is never cleared.
         If strtemp <> "" Then

@@ -597,6 +597,7 @@ Partial Public Class Radio
         ' The timer is disposed and the form closed only after both serial ports have been
         ' released.
         DisposeMiTimer()
+        If tmrMonoRead IsNot Nothing Then tmrMonoRead.Dispose()
         ' Close down Radio form.
         Me.Close()
 

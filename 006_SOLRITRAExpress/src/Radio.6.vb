@@ -51,7 +51,7 @@ Partial Public Class Radio
             'Open Port with standard parameters
             objControlPort = New SerialPort
             objControlPort.WriteTimeout = 1000
-            objControlPort.ReceivedBytesThreshold = 1
+            ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
             objControlPort.BaudRate = intControlBaud
             objControlPort.DataBits = 8
             objControlPort.Parity = Parity.None
@@ -122,6 +122,8 @@ Partial Public Class Radio
                 ' starts from empty buffers.
                 objControlPort.DiscardInBuffer()
                 objControlPort.DiscardOutBuffer()
+                ' Mono raises no DataReceived event for a serial port; there the port is read on a timer.
+                If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso tmrMonoRead Is Nothing Then tmrMonoRead = New Timer(AddressOf MonoRead, New Object, 50, 50)
             Else
                 If strErrorMessage = "" Then strErrorMessage = "Unable to open radio control port"
                 If Not blnReportedRadioControlPortProblem Then
@@ -204,7 +206,7 @@ Partial Public Class Radio
             'Open Port with standard parameters
             objPTTPort = New SerialPort
             objPTTPort.WriteTimeout = 1000
-            objPTTPort.ReceivedBytesThreshold = 1
+            ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
             objPTTPort.BaudRate = intPTTBaud
             objPTTPort.DataBits = 8
             objPTTPort.Parity = Parity.None
@@ -284,6 +286,17 @@ Partial Public Class Radio
         End Try
 
     End Function
+
+    Private tmrMonoRead As Timer
+
+    Private Sub MonoRead(objState As Object)
+        SyncLock objState
+            Try
+                If objControlPort IsNot Nothing AndAlso objControlPort.IsOpen AndAlso objControlPort.BytesToRead > 0 Then OnRadioResponse(objControlPort, Nothing)
+            Catch
+            End Try
+        End SyncLock
+    End Sub
 
 #End Region
 

@@ -85,10 +85,7 @@ Partial Public Class TwArdopSession
         lblStatus.Text = "Initializing the Ardop TNC..."
 
         ' Restores the shared session window position and size.
-        Me.Top = intSessionTop
-        Me.Left = intSessionLeft
-        Me.Width = intSessionWidth
-        Me.Height = intSessionHeight
+        SetSessionWindow(Me, "Ardop", 730, 400)
 
         SetupFavoriteChannelList()
         If Not blnPeerToPeer Then

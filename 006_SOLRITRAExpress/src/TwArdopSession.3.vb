@@ -17,7 +17,7 @@ Partial Public Class TwArdopSession
     ''' and status. Only a successful CODEC TRUE leaves blnIsOpen True, and the status branch at the
     ''' end depends on it.
     ''' </summary>
-    Private Sub Ardop_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub Ardop_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
 
         ' strStep names the stage reached, so the Catch at the end can report which step threw.
         Dim strStep As String = "Starting"
@@ -206,7 +206,7 @@ Partial Public Class TwArdopSession
 
             ' The pattern gives space-separated two-digit fields in this order: day, month, year,
             ' hour, minute, second, all taken from UTC.
-            Dim strTime As String = Format(Date.UtcNow, "dd MM yy hh mm ss")
+            Dim strTime As String = Format(Date.UtcNow, "dd MM yy HH mm ss")
             TNCCommandToSend("DATETIME " & strTime)
 
             Call SendArdopBandwidthCommand(intChannelBandwidth)
@@ -346,7 +346,7 @@ Errexit:
             objSerialPort.WriteTimeout = 1000
 
             ' A threshold of 1 raises DataReceived as soon as a single byte arrives.
-            objSerialPort.ReceivedBytesThreshold = 1        ' Force to respond to any # of bytes - usually just one character
+            ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
             objSerialPort.BaudRate = intTwArdopSerialBaud
             objSerialPort.DataBits = 8
             objSerialPort.StopBits = StopBits.One
@@ -356,7 +356,7 @@ Errexit:
             ' RTS and DTR are both asserted.
             objSerialPort.RtsEnable = True
             objSerialPort.DtrEnable = True
-            objSerialPort.DiscardNull = False
+            ' DiscardNull stays at its default of False: Mono's setter throws.
 
             For i As Integer = 1 To 2
 

@@ -1,5 +1,5 @@
 ' TwArdopSession members that no numbered piece holds: sending host-mode frames, closing the serial
-' port and the radio, and the favourite and best-channel lists.
+' port and the radio, the favourite and best-channel lists, the poll timer and the form's closing.
 Imports System.IO.Ports
 Imports System.Threading
 
@@ -214,6 +214,96 @@ Partial Public Class TwArdopSession
             End Try
         Next
         blnRecomputeFavoritePaths = False
+    End Sub
+
+    ''' <summary>
+    ''' Runs on the form's thread every 100 ms: polls the TNC in host mode, enables Start once the
+    ''' TNC is ready, sends a scheduled disconnect, advances the best-channel scan, and hands the
+    ''' TNC's status, data and progress queues to the form and B2Protocol.
+    ''' </summary>
+    Private Sub tmrPoll_Tick(sender As Object, e As EventArgs) Handles tmrPoll.Tick
+        If Not blnActive Or blnFormClosing Then Exit Sub
+
+        ' Mono raises no DataReceived event for a serial port; there the port is read on this tick.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso objSerialPort IsNot Nothing AndAlso objSerialPort.IsOpen AndAlso objSerialPort.BytesToRead > 0 Then OnFrameDataReceived(objSerialPort, Nothing)
+        If Not Poll() Then Exit Sub
+
+        If Now >= dttEnableStart Then
+            dttEnableStart = Date.MaxValue
+            blnInitializingTNC = False
+            EnableStart(True)
+            Log("*** Ready to start calling." & vbCr)
+        End If
+
+        If dttDisconnect <> Date.MaxValue AndAlso (intPendingOutputBytes = 0 Or dttDisconnect < Now) Then
+            dttDisconnect = Date.MaxValue
+            TNCCommandToSend("DISCONNECT")
+        End If
+
+        While queTNCStatus.Count > 0
+            Dim strStatus As String = queTNCStatus.Dequeue.ToString
+            Select Case strStatus.Chars(0)
+                Case "A"c
+                    lblBusy.ForeColor = If(strStatus = "AChannel Busy", Color.Red, lblStatus.ForeColor)
+                    lblBusy.Text = strStatus.Substring(1)
+                Case "B"c
+                    lblBusy.Text = strStatus.Substring(1)
+                Case "C"c
+                    OnNewLinkStatus(strStatus.Substring(1))
+                Case "D"c
+                    OnNewConnection()
+                Case "F"c
+                    OnLinkFault(strStatus.Substring(1))
+            End Select
+        End While
+
+        ' Best-channel scan: Waiting lasts the settle time, Checking succeeds after the free time
+        ' without busy and enables Start; busy while Checking moves on to the next best channel.
+        If enmChannelSkipState = ChannelSkipState.Waiting AndAlso Now.Subtract(dttChannelSkip).TotalSeconds > intBestChanChannelSettleTime Then
+            enmChannelSkipState = ChannelSkipState.Checking
+            dttChannelSkip = Now
+            lblChannelScan.Text = "Checking free channel"
+        ElseIf enmChannelSkipState = ChannelSkipState.Checking Then
+            If Now.Subtract(dttChannelSkip).TotalSeconds > intBestChanFreeSeconds Then
+                enmChannelSkipState = ChannelSkipState.Idle
+                EnableStart(True)
+                lblChannelScan.Text = "Found free channel. Scanning completed.  Listen before transmitting."
+            ElseIf blnBusy Then
+                SelectNextBestChannel()
+            End If
+        End If
+
+        While queTNCData.Count > 0 And objB2Protocol IsNot Nothing
+            objB2Protocol.B2DataReceived(queTNCData.Dequeue)
+        End While
+
+        While queBufferStatus.Count > 0
+            lblProgress.Text = GetString(queBufferStatus.Dequeue, 0, -1)
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' Saves the channel fields for the session type, takes the TNC out of host mode and closes the
+    ''' port and the radio, and returns the main window to no session.
+    ''' </summary>
+    Private Sub TwArdopSession_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+        blnFormClosing = True
+        tmrPoll.Enabled = False
+        If objB2Protocol IsNot Nothing Then objB2Protocol.Close()
+        ArdopLog("Timewave PK-Link session form closing", True)
+        If Me.WindowState = FormWindowState.Normal Then SaveSessionWindow(Me, "Ardop")
+        Dim strKey As String = If(blnPeerToPeer, "Ardop P2P ", "Ardop SELSALOR ")
+        objINIFile.WriteString(CallsignAndQualifier, strKey & "Remote Callsign", txtRemoteCallsign.Text.Trim)
+        objINIFile.WriteString(CallsignAndQualifier, strKey & "Center Frequency", txtCenterFrequency.Text.Trim)
+        objINIFile.WriteInteger(CallsignAndQualifier, strKey & "Channel Bandwidth", intChannelBandwidth)
+        objINIFile.WriteString(CallsignAndQualifier, strKey & "Bearing", txtBearing.Text.Trim)
+        CloseSerialPort(True)
+        CloseRadio()
+        If objBestChannel IsNot Nothing Then objBestChannel.SaveChannelStats()
+        strCurrentSession = ""
+        objMain.UpdateMainStatusBar("No active session.", Nothing, False)
+        MainForeground()
+        blnActive = False
     End Sub
 
     Private Sub mnuBestChan_Click(sender As Object, e As EventArgs) Handles mnuBestChan.Click

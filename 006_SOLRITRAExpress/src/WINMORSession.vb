@@ -705,7 +705,7 @@ Public Class WINMORSession
 
 	End Sub
 
-	Private Sub WINMOR_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+	Private Sub WINMOR_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated, MyBase.Shown
 		System.Windows.Forms.Application.DoEvents()
 		Static blnInitializing As Boolean
 
@@ -965,7 +965,7 @@ InitDone:
 			If objRadio IsNot Nothing Then objRadio.CloseRadio()
 
 			strCurrentSession = ""
-			objMain.lblStatus.Text = "No active session..."
+			objMain.UpdateMainStatusBar("No active session...", Nothing, False)
 		End If
 		' Runs on every call, including the ignored second one.
 		blnActive = False

@@ -4,7 +4,7 @@ Imports Microsoft.DirectX.DirectSound
 
 Public Class WINMORSetup
 
-    Private objWINMOR As WINMORSession = TryCast(Globals.objSession, WINMORSession)
+    Private objWINMOR As WINMORSession = TryCast(Application.OpenForms("WINMORSession"), WINMORSession)
 
     ''' <summary>
     ''' Wraps DeviceInformation so ToString yields the trimmed description.

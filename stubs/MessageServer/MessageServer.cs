@@ -4,14 +4,18 @@
 // to the mailbox of every To:/Cc: addressee as <MID>.b2f (the uncompressed B2 message); the files in
 // the client's own mailbox are proposed to it and moved to "delivered" once it has taken them.
 // A file "password" in a mailbox makes that account ask for the secure login.
-// Usage: MessageServer.exe [port (8772)] [mailbox folder (./mailboxes)]
+// Given an SSL port (the program uses 8773), the same login and exchange are also served over TLS
+// there, with the certificate and key of a PKCS#12 file (no password).
+// Usage: MessageServer.exe [port (8772)] [mailbox folder (./mailboxes)] [SSL port] [certificate .pfx (MessageServer.pfx beside the exe)]
 using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
+using System.Net.Security;
 using System.Net.Sockets;
 using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
 using System.Text;
 using System.Threading;
 
@@ -25,13 +29,41 @@ static class MessageServer
         int port = args.Length > 0 ? int.Parse(args[0]) : 8772;
         mailRoot = Path.GetFullPath(args.Length > 1 ? args[1] : "mailboxes");
         Directory.CreateDirectory(mailRoot);
+        if (args.Length > 2)
+        {
+            var certificate = new X509Certificate2(args.Length > 3 ? args[3] : Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MessageServer.pfx"), "");
+            var sslListener = new TcpListener(IPAddress.Loopback, int.Parse(args[2]));
+            sslListener.Start();
+            Console.WriteLine("SSL on 127.0.0.1:" + args[2] + " as " + certificate.Subject);
+            new Thread(() => Serve(sslListener, certificate)) { IsBackground = true }.Start();
+        }
         var listener = new TcpListener(IPAddress.Loopback, port);
         listener.Start();
         Console.WriteLine("Message server stand-in on 127.0.0.1:" + port + ", mailboxes in " + mailRoot);
+        Serve(listener, null);
+    }
+
+    static void Serve(TcpListener listener, X509Certificate2 certificate)
+    {
         while (true)
         {
             var client = listener.AcceptTcpClient();
-            new Thread(() => { try { new Session(client).Run(); } catch (Exception e) { Console.WriteLine("*** " + e.Message); } finally { client.Close(); } }) { IsBackground = true }.Start();
+            new Thread(() =>
+            {
+                try
+                {
+                    Stream stream = client.GetStream();
+                    if (certificate != null)
+                    {
+                        var ssl = new SslStream(stream);
+                        ssl.AuthenticateAsServer(certificate);
+                        stream = ssl;
+                    }
+                    new Session(stream).Run();
+                }
+                catch (Exception e) { Console.WriteLine("*** " + e.Message); }
+                finally { client.Close(); }
+            }) { IsBackground = true }.Start();
         }
     }
 
@@ -48,7 +80,7 @@ static class MessageServer
     {
         readonly Stream s;
         string user = "";
-        public Session(TcpClient c) { s = new BufferedStream(c.GetStream()); }
+        public Session(Stream stream) { s = new BufferedStream(stream); }
 
         void Send(string text) { byte[] b = Latin1.GetBytes(text); s.Write(b, 0, b.Length); s.Flush(); Console.Write(text.Replace("\r", "\n")); }
 

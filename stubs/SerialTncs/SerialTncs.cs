@@ -3,7 +3,8 @@
 //   mode: with CRC after JHOST4 (WA8DED frames AA AA, channel, code, length, data, CRC-CCITT; AA
 //   stuffed as AA 00), as the Pactor form drives it over TCP (port "(TCP/IP)": every FF byte
 //   doubled on the wire), or plain after JHOST1 (channel, code, length, data), as the packet form
-//   drives it through a serial port (a pseudo-terminal linked by socat, as for the Kantronics). The
+//   drives it through a serial port (a pseudo-terminal linked by socat, as for the Kantronics);
+//   scsserial: the same PTC with FF not doubled, for the Pactor form on a serial port. The
 //   link's bytes come back as data frames when the host polls with G, its connect and disconnect
 //   as link messages, its state as the status frames on channel 254.
 // - kantronics: a Kantronics TNC's host mode (FEND-framed: type C command, D data, S report; port
@@ -16,10 +17,19 @@
 //   the Kantronics. A command is answered by its mnemonic (with the value when it asks for one:
 //   HOST is $01, CO alone gives the link status), sent data by an XX link report, a connect by
 //   the CONNECTED or DISCONNECTED report.
+// - pklink: a Timewave PK-Link ARDOP TNC: text commands (each answered by CMD) until JHOST4, then
+//   host mode with CRC frames as the SCS's (AA AA, channel, code, length, data, CRC; AA stuffed as
+//   AA 00): commands on channel 32 are answered by their echo; G on channel 255 names the channel
+//   with something waiting (33 for link messages, before 34 for data), G on 32 gets the link
+//   messages (NEWSTATE, CONNECTED, DISCONNECTED, BUFFER) as CR-ended lines, G on 33 the link's
+//   bytes (code 7: two length bytes, "ARQ", the bytes); data on channel 33 goes to the link. A
+//   host frame JHOST0 ends host mode. A call to the MYCALL of another PK-Link host of this
+//   stand-in links the two TNCs (peer to peer). Reached through a pseudo-terminal like the
+//   Kantronics.
 // A connect request opens a link to the remote station, the message-server stand-in's telnet
 // port, logged in as the TNC's MYCALL.
-// Usage: SerialTncs.exe [server=127.0.0.1:8772] [password=CMSTelnet] [scs=3000] [kantronics=8400]
-//        [timewave=8410]
+// Usage: SerialTncs.exe [server=127.0.0.1:8772] [password=CMSTelnet] [scs=3000] [scsserial=3001] [kantronics=8400]
+//        [timewave=8410] [pklink=8420]
 // The environment variable TNCHOSTS_SERVER=host:port sets the server's default.
 using System;
 using System.Collections.Generic;
@@ -56,14 +66,16 @@ static class SerialTncs
             else if (key == "password") Password = value;
             else tncs.Add(key + "=" + value);
         }
-        if (tncs.Count == 0) tncs.AddRange(new[] { "scs=3000", "kantronics=8400", "timewave=8410" });
+        if (tncs.Count == 0) tncs.AddRange(new[] { "scs=3000", "scsserial=3001", "kantronics=8400", "timewave=8410", "pklink=8420" });
         foreach (string tnc in tncs)
         {
             string kind = tnc.Split('=')[0];
             int port = int.Parse(tnc.Split('=')[1]);
-            if (kind == "scs") Listen(port, c => new ScsTnc(c).Run());
+            if (kind == "scs") Listen(port, c => new ScsTnc(c, true).Run());
+            else if (kind == "scsserial") Listen(port, c => new ScsTnc(c, false).Run());
             else if (kind == "kantronics") Listen(port, c => new KantronicsTnc(c).Run());
             else if (kind == "timewave") Listen(port, c => new TimewaveTnc(c).Run());
+            else if (kind == "pklink") Listen(port, c => new PkLinkTnc(c).Run());
             else throw new ArgumentException("Unknown TNC: " + kind);
             Log(kind + " TNC listening on 127.0.0.1:" + port);
         }
@@ -174,6 +186,7 @@ class ScsTnc
     readonly TcpClient host;
     readonly Stream stream;
     bool hostMode, crc, pac, escape, lastFF;
+    readonly bool doubledFF;
     string myCall = "", remoteCall = "";
     readonly StringBuilder line = new StringBuilder();
     readonly List<byte> frame = new List<byte>();
@@ -186,9 +199,10 @@ class ScsTnc
     readonly Queue<byte[]> received = new Queue<byte[]>();
     readonly Queue<byte[]> echoes = new Queue<byte[]>();
 
-    public ScsTnc(TcpClient host)
+    public ScsTnc(TcpClient host, bool doubledFF)
     {
         this.host = host;
+        this.doubledFF = doubledFF;
         stream = host.GetStream();
         SerialTncs.Log("SCS host connected");
     }
@@ -203,7 +217,7 @@ class ScsTnc
                 for (int i = 0; i < n; i++)
                 {
                     // Over TCP a doubled FF is one FF.
-                    if (buffer[i] == 0xFF && lastFF && crc) { lastFF = false; continue; }
+                    if (buffer[i] == 0xFF && lastFF && crc && doubledFF) { lastFF = false; continue; }
                     lastFF = buffer[i] == 0xFF;
                     if (hostMode) HostByte(buffer[i]); else TextByte(buffer[i]);
                 }
@@ -300,7 +314,7 @@ class ScsTnc
         return part;
     }
 
-    static int Crc(byte[] data, int offset, int length)
+    public static int Crc(byte[] data, int offset, int length)
     {
         int crc = 0xFFFF;
         for (int i = offset; i < offset + length; i++)
@@ -332,7 +346,7 @@ class ScsTnc
         {
             wire.Add(x);
             if (x == 0xAA) wire.Add(0);
-            if (x == 0xFF) wire.Add(0xFF);
+            if (x == 0xFF && doubledFF) wire.Add(0xFF);
         }
         Write(wire.ToArray());
     }
@@ -770,5 +784,255 @@ class TimewaveTnc
         if (l == null) return;
         l.Close();
         if (report) Report("DISCONNECTED");
+    }
+}
+
+// The Timewave PK-Link ARDOP TNC.
+class PkLinkTnc
+{
+    readonly TcpClient host;
+    readonly Stream stream;
+    bool hostMode, stuffed;
+    readonly StringBuilder line = new StringBuilder();
+    readonly List<byte> frame = new List<byte>();
+    ServerLink link;
+    // A call to the MYCALL of another PK-Link host of this stand-in links the two TNCs instead.
+    static readonly List<PkLinkTnc> tncs = new List<PkLinkTnc>();
+    PkLinkTnc peer;
+    string myCall = "", bandwidth = "2000";
+    // What the host fetches with G: link messages on channel 32, the link's bytes on channel 33.
+    readonly Queue<string> messages = new Queue<string>();
+    readonly Queue<byte[]> received = new Queue<byte[]>();
+
+    public PkLinkTnc(TcpClient host)
+    {
+        this.host = host;
+        stream = host.GetStream();
+        lock (tncs) tncs.Add(this);
+        SerialTncs.Log("PK-Link host connected");
+    }
+
+    public void Run()
+    {
+        var buffer = new byte[4096];
+        try
+        {
+            int n;
+            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
+                for (int i = 0; i < n; i++) Byte(buffer[i]);
+        }
+        catch (Exception) { }
+        SerialTncs.Log("PK-Link host closed the port");
+        lock (tncs) tncs.Remove(this);
+        Hangup(false);
+        host.Close();
+    }
+
+    void Write(byte[] data)
+    {
+        lock (stream)
+        {
+            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
+        }
+    }
+
+    // A host frame (AA AA ...) is read in either mode; other bytes are text command lines.
+    void Byte(byte b)
+    {
+        if (frame.Count < 2)
+        {
+            if (b == 0xAA) { frame.Add(b); return; }
+            frame.Clear();
+            if (b != 13) { if (b >= 32 && b < 127) line.Append((char)b); return; }
+            string text = line.ToString().Trim();
+            line.Length = 0;
+            SerialTncs.Log("PK-Link < " + text);
+            if (text.ToUpperInvariant().StartsWith("MYCALL ")) myCall = text.Substring(7).Trim();
+            if (text.ToUpperInvariant() == "JHOST4") { hostMode = true; return; }
+            Write(SerialTncs.Latin1.GetBytes("CMD\r"));
+            return;
+        }
+        if (stuffed)
+        {
+            stuffed = false;
+            if (b == 0) return;
+        }
+        stuffed = b == 0xAA;
+        frame.Add(b);
+        if (frame.Count >= 5 && frame.Count == frame[4] + 8)
+        {
+            byte[] f = frame.ToArray();
+            frame.Clear();
+            stuffed = false;
+            if (ScsTnc.Crc(f, 2, f.Length - 4) != (f[f.Length - 2] | f[f.Length - 1] << 8)) SerialTncs.Log("PK-Link frame with a bad CRC");
+            else
+            {
+                var data = new byte[f[4] + 1];
+                Array.Copy(f, 5, data, 0, data.Length);
+                Frame(f[2], f[3] & 0x7F, data);
+            }
+        }
+    }
+
+    // Code 0 alone, code 1 with a 00-ended text, code 7 with a length byte and data; CRC, AA stuffed.
+    void Reply(int channel, int code, byte[] data)
+    {
+        var body = new List<byte> { (byte)channel, (byte)code };
+        if (code == 1) { body.AddRange(data); body.Add(0); }
+        else if (code == 7) { body.Add((byte)(data.Length - 1)); body.AddRange(data); }
+        int crc = ScsTnc.Crc(body.ToArray(), 0, body.Count);
+        body.Add((byte)(crc & 0xFF));
+        body.Add((byte)(crc >> 8));
+        var wire = new List<byte> { 0xAA, 0xAA };
+        foreach (byte x in body)
+        {
+            wire.Add(x);
+            if (x == 0xAA) wire.Add(0);
+        }
+        Write(wire.ToArray());
+    }
+
+    void Message(string text)
+    {
+        SerialTncs.Log("PK-Link > " + text);
+        lock (messages) messages.Enqueue(text);
+    }
+
+    void Frame(int channel, int code, byte[] data)
+    {
+        string command = SerialTncs.Latin1.GetString(data).Trim();
+        if (channel == 33 && code == 0)
+        {
+            ServerLink l = link;
+            PkLinkTnc p = peer;
+            if (l != null) l.Send(data);
+            if (p != null) p.FromLink(data);
+            Reply(33, 0, new byte[0]);
+            Message("BUFFER 0");
+            return;
+        }
+        if (command == "JHOST0")
+        {
+            SerialTncs.Log("PK-Link < JHOST0");
+            if (hostMode) Reply(channel, 0, new byte[0]);
+            hostMode = false;
+            return;
+        }
+        if (!hostMode) return;
+        lock (messages)
+        {
+            if (command == "G" && channel == 255)
+            {
+                // Link messages go first, so the host hears of a link before its data.
+                if (messages.Count > 0) Reply(255, 1, new byte[] { 33 });
+                else if (received.Count > 0) Reply(255, 1, new byte[] { 34 });
+                else Reply(255, 0, new byte[0]);
+                return;
+            }
+            if (command == "G" && channel == 33)
+            {
+                if (received.Count == 0) { Reply(33, 0, new byte[0]); return; }
+                byte[] bytes = received.Dequeue();
+                var block = new byte[bytes.Length + 5];
+                block[0] = (byte)(bytes.Length + 3); block[1] = (byte)((bytes.Length + 3) >> 8);
+                block[2] = (byte)'A'; block[3] = (byte)'R'; block[4] = (byte)'Q';
+                Array.Copy(bytes, 0, block, 5, bytes.Length);
+                Reply(33, 7, block);
+                return;
+            }
+            if (command == "G")
+            {
+                var text = new StringBuilder();
+                while (messages.Count > 0) text.Append(messages.Dequeue() + "\r");
+                if (text.Length > 0) Reply(channel, 1, SerialTncs.Latin1.GetBytes(text.ToString())); else Reply(channel, 0, new byte[0]);
+                return;
+            }
+        }
+        if (channel != 32) { Reply(channel, 0, new byte[0]); return; }
+        SerialTncs.Log("PK-Link < " + command);
+        string[] words = command.ToUpperInvariant().Split(' ');
+        Reply(32, 1, SerialTncs.Latin1.GetBytes(command.ToUpperInvariant() + "\r"));
+        if (words[0] == "MYCALL" && words.Length > 1) myCall = words[1];
+        else if (words[0] == "ARQBW" && words.Length > 1) bandwidth = words[1].Replace("MAX", "");
+        else if (words[0] == "ARQCALL" && words.Length > 1)
+        {
+            string target = words[1];
+            new Thread(() => Call(target)) { IsBackground = true }.Start();
+        }
+        else if (words[0] == "DISCONNECT" || words[0] == "ABORT")
+        {
+            // What the link brought in is dropped with it.
+            lock (messages) received.Clear();
+            Hangup(true);
+        }
+    }
+
+    void Call(string target)
+    {
+        Message("NEWSTATE CONNECTING");
+        PkLinkTnc other;
+        lock (tncs) other = tncs.Find(t => t != this && t.hostMode && t.link == null && t.peer == null && SerialTncs.BaseCall(t.myCall) == SerialTncs.BaseCall(target));
+        if (other != null)
+        {
+            peer = other;
+            other.peer = this;
+            other.Message("NEWSTATE IRS");
+            other.Message("CONNECTED " + SerialTncs.BaseCall(myCall) + " " + bandwidth);
+            Message("NEWSTATE ISS");
+            Message("CONNECTED " + target + " " + bandwidth);
+            return;
+        }
+        ServerLink l;
+        try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
+        catch (Exception e)
+        {
+            SerialTncs.Log("PK-Link call to " + target + " failed: " + e.Message);
+            Message("DISCONNECTED");
+            Message("NEWSTATE DISC");
+            return;
+        }
+        link = l;
+        Message("NEWSTATE ISS");
+        Message("CONNECTED " + target + " " + bandwidth);
+        l.Start(FromLink, () =>
+        {
+            if (link != l) return;
+            SerialTncs.Log("PK-Link link closed by the remote station");
+            Hangup(true);
+        });
+    }
+
+    // The link's bytes, fetched by the host with G on channel 33.
+    void FromLink(byte[] data)
+    {
+        lock (messages)
+            for (int offset = 0; offset < data.Length; offset += 250)
+            {
+                var part = new byte[Math.Min(250, data.Length - offset)];
+                Array.Copy(data, offset, part, 0, part.Length);
+                received.Enqueue(part);
+            }
+    }
+
+    // Ends the link (a linked peer hears of it too); the host hears of it with its next G.
+    void Hangup(bool report)
+    {
+        ServerLink l = link;
+        PkLinkTnc p = peer;
+        link = null;
+        peer = null;
+        if (p != null)
+        {
+            p.peer = null;
+            p.Message("DISCONNECTED");
+            p.Message("NEWSTATE DISC");
+        }
+        else if (l == null) return;
+        else l.Close();
+        if (report)
+        {
+            Message("DISCONNECTED");
+            Message("NEWSTATE DISC");
+        }
     }
 }

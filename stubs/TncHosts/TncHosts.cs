@@ -5,10 +5,11 @@
 // calling station's callsign and then relays the bytes both ways, or another TNC of the same kind in
 // this program whose MYCALL is the called station and that listens (peer-to-peer between two copies
 // of the program).
-// Usage: TncHosts.exe [server=127.0.0.1:8772] [password=CMSTelnet] [ardop=8200[,8210]] [vara=8300]
-//        [winmor=8500] [kiss=8100]      (no TNC named: all four at these ports)
+// Usage: TncHosts.exe [server=127.0.0.1:8772] [password=CMSTelnet] [ardop=8200[,8210]] [vara=8300[,8310]]
+//        [winmor=8500] [kiss=8100[,8110]]      (no TNC named: all four at these ports)
 //        TncHosts.exe TCPIP <port> <host>  (the ARDOP TNC program's command line, for the copy the
 //        ARDOP session form starts as its TNC: an ARDOP TNC on <port>)
+//        TncHosts.exe <host> <port>  (the WINMOR TNC program's command line: a WINMOR TNC on <port>)
 // The environment variable TNCHOSTS_SERVER=host:port sets the server's default.
 using System;
 using System.Collections.Generic;
@@ -31,7 +32,24 @@ static class TncHosts
     {
         var tncs = new List<string>();
         // Started by the ARDOP session form in place of the ARDOP TNC program: TCPIP <port> <host>.
-        if (args.Length > 1 && args[0].ToUpperInvariant() == "TCPIP") args = new[] { "ardop=" + args[1] };
+        if (args.Length > 1 && args[0].ToUpperInvariant() == "TCPIP")
+        {
+            // Two copies of the program on one machine share one stand-in with two ARDOP TNCs: the
+            // copy a form starts for a port that one already serves leaves it to that one.
+            var probe = new TcpListener(IPAddress.Loopback, int.Parse(args[1]));
+            try { probe.Start(); probe.Stop(); }
+            catch (SocketException) { Log("ARDOP " + args[1] + " is served by another TNC stand-in"); return; }
+            args = new[] { "ardop=" + args[1] };
+        }
+        // Started by the WINMOR session form in place of the WINMOR TNC program: <host> <port>; as
+        // for ARDOP, a port that another stand-in already serves is left to that one.
+        else if (args.Length == 2 && args[0].IndexOf('=') < 0)
+        {
+            var probe = new TcpListener(IPAddress.Loopback, int.Parse(args[1]));
+            try { probe.Start(); probe.Stop(); }
+            catch (SocketException) { Log("WINMOR " + args[1] + " is served by another TNC stand-in"); return; }
+            args = new[] { "winmor=" + args[1] };
+        }
         string server = Environment.GetEnvironmentVariable("TNCHOSTS_SERVER");
         if (!string.IsNullOrEmpty(server)) args = new[] { "server=" + server }.Concat(args).ToArray();
         foreach (string arg in args)
@@ -549,6 +567,7 @@ class WinmorTnc : Tnc
             case "DISCONNECT":
             case "DIRTYDISCONNECT":
                 if (Linked) { Hangup(); LinkDown(); }
+                else Reply("DISCONNECTED");
                 break;
         }
         Reply("CMD");
@@ -600,13 +619,23 @@ class KissTnc : Tnc
     string local = "", remote = "";
     List<string> path = new List<string>();
 
+    // The KISS TNCs of this program share one radio channel: while another one has its host
+    // connected, a host's bytes go to that host as they are (peer-to-peer between two copies of the
+    // program, whose own AX.25 answers the call) and this TNC answers nothing itself.
+    static readonly List<KissTnc> channel = new List<KissTnc>();
+
     public KissTnc(int tcpPort) : base("KISS " + tcpPort)
     {
-        port = new HostPort(Name, tcpPort, null, FromHost, Hangup);
+        port = new HostPort(Name, tcpPort, () => Listening = true, FromHost, () => { Listening = false; Hangup(); });
+        lock (channel) channel.Add(this);
     }
 
     void FromHost(byte[] bytes)
     {
+        List<KissTnc> others;
+        lock (channel) others = channel.FindAll(t => t != this && t.Listening);
+        foreach (KissTnc other in others) other.port.Write(bytes);
+        if (others.Count > 0) return;
         foreach (byte b in bytes)
         {
             if (b == FEND)

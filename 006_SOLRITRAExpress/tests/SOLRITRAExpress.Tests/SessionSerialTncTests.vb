@@ -1,12 +1,12 @@
 ''' <summary>
-''' The Pactor and packet session forms, opened as the main window's Start Session does, driving
-''' their serial TNCs through the forms' own TNC classes against the serial-TNC stand-in
+''' The Pactor, packet and PK-Link session forms, opened as the main window's Start Session does,
+''' driving their serial TNCs through the forms' own TNC classes against the serial-TNC stand-in
 ''' (stubs/SerialTncs), with the message-server stand-in (stubs/MessageServer) behind the radio
 ''' link, both on free ports of this machine. The SCS PTC is reached over TCP as its setup offers;
-''' the packet TNCs (Kantronics, Timewave, the PTC in packet host mode) through a serial port, a
-''' pseudo-terminal that socat links to the stand-in, which Mono opens only with the stand-in's
-''' ptylines.so in LD_PRELOAD. Callsign N0CALL in a fresh program folder; the main window is never
-''' shown.
+''' the packet TNCs (Kantronics, Timewave, the PTC in packet host mode) and the PK-Link through a
+''' serial port, a pseudo-terminal that socat links to the stand-in, which Mono opens only with the
+''' stand-in's ptylines.so in LD_PRELOAD. Callsign N0CALL in a fresh program folder; the main window
+''' is never shown.
 ''' </summary>
 <Collection("Globals")>
 Public Class SessionSerialTncTests
@@ -221,6 +221,50 @@ Public Class SessionSerialTncTests
             Assert.Contains("*** Disconnected at", frmSession.txtPactorSession.Text)
             Assert.Equal(1, objExpressDatabase.CheckPendingOutboundMessages())
             Assert.False(objExpressDatabase.IsMIDInFolder("SERIALTNC01", "Inbox"))
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    ' The PK-Link session on the PK-Link stand-in through a pseudo-terminal, ready to call W1AW.
+    Private Function OpenPkLinkSession() As TwArdopSession
+        Dim strPort As String = Path.Combine(strFolder, "ttyPKL")
+        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("socat", "pty,link=" & strPort & ",raw,echo=0 tcp:127.0.0.1:" & StartSerialTncs("pklink").ToString) With {.UseShellExecute = False}))
+        Assert.True(WaitFor(Function() File.Exists(strPort), 10), "socat made no pseudo-terminal")
+        objINIFile.WriteString("TwArdop TNC", "Port", strPort)
+        objINIFile.WriteString(CallsignAndQualifier(), "Ardop SELSALOR Remote Callsign", "W1AW")
+        objINIFile.WriteString(CallsignAndQualifier(), "Ardop SELSALOR Center Frequency", "14105.000")
+        frmMain.cmbSessionType.Text = "Timewave PK-Link"
+        frmMain.StartSession()
+        Dim frmSession As TwArdopSession = CType(objSession, TwArdopSession)
+        Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 30), "the TNC was not ready")
+        Return frmSession
+    End Function
+
+    <Fact>
+    Public Sub PkLinkCallExchangesMessagesThroughThePkLinkTnc()
+        Dim frmSession As TwArdopSession = OpenPkLinkSession()
+        Try
+            frmSession.mnuStart.PerformClick()
+            Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder("SERIALTNC01", "Inbox"), 60), "no message received")
+            Assert.True(File.Exists(Path.Combine(strFolder, "mailboxes", "W1AW", strOutboxId & ".b2f")), "no message sent")
+            Assert.Equal(0, objExpressDatabase.CheckPendingOutboundMessages())
+            Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 30), "the link did not end")
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PkLinkCallThatReachesNoStationShowsTheFailure()
+        Dim frmSession As TwArdopSession = OpenPkLinkSession()
+        Try
+            lstProcesses(0).Kill()
+            lstProcesses(0).WaitForExit()
+            frmSession.mnuStart.PerformClick()
+            Assert.True(WaitFor(Function() frmSession.txtTwArdopSession.Text.Contains("*** Failure connecting to W1AW"), 30), "no failure shown")
+            Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 10), "Start stayed off")
+            Assert.Equal(1, objExpressDatabase.CheckPendingOutboundMessages())
         Finally
             CloseSession(frmSession)
         End Try

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The radio session forms, opened as the main window's Start Session does, against the TNC
 ''' stand-ins of stubs/TncHosts with the message-server stand-in (stubs/MessageServer) behind the
-''' radio link, both on free ports of this machine. The ARDOP form starts its TNC program itself,
+''' radio link, both on free ports of this machine. The ARDOP and WINMOR forms start their TNC program,
 ''' so a copy of the stand-in takes that program's place. Callsign N0CALL in a fresh program
 ''' folder; the main window is never shown.
 ''' </summary>
@@ -122,7 +122,8 @@ Public Class SessionTncTests
     Private Function StartCall(strType As String) As System.Windows.Forms.Form
         frmMain.cmbSessionType.Text = strType
         frmMain.StartSession()
-        Dim frmSession As System.Windows.Forms.Form = CType(objSession, System.Windows.Forms.Form)
+        ' The WINMOR form is no Session; it is found among the open forms.
+        Dim frmSession As System.Windows.Forms.Form = If(CType(objSession, System.Windows.Forms.Form), System.Windows.Forms.Application.OpenForms("WINMORSession"))
         Dim mnuStart As System.Windows.Forms.ToolStripItem = FindItem(frmSession, "mnuStart")
         Assert.True(WaitFor(Function() mnuStart.Enabled, 30), "the TNC was not ready")
         mnuStart.PerformClick()
@@ -223,6 +224,51 @@ Public Class SessionTncTests
             Assert.False(FindItem(frmSession, "mnuStart").Enabled)
         Finally
             CloseSession(frmSession)
+        End Try
+    End Sub
+
+    ' The WINMOR form starts "WINMOR TNC.exe <address> <port>"; a copy of the stand-in takes its
+    ' place. There is no sound device here: any name stands for one.
+    Private Function UseWinmorStandIn() As Integer
+        Dim intPort As Integer = FreePort()
+        File.Copy(Path.Combine(strStubs, "TncHosts", "bin", "Debug", "TncHosts.exe"), Path.Combine(strFolder, "WINMOR TNC.exe"))
+        objINIFile.WriteInteger("WINMOR TNC", "TCP Port", intPort)
+        objINIFile.WriteString("WINMOR TNC", "Capture Device", "Stand-in")
+        objINIFile.WriteString("WINMOR TNC", "Playback Device", "Stand-in")
+        objINIFile.WriteString("WINMOR SELSALOR", "Remote Callsign", "W1AW-10")
+        objINIFile.WriteString("WINMOR SELSALOR", "Center Frequency", "7102.500")
+        Return intPort
+    End Function
+
+    <Fact>
+    Public Sub WinmorCallExchangesMessagesThroughTheTnc()
+        UseWinmorStandIn()
+        Dim frmSession As System.Windows.Forms.Form = StartCall("WINMOR SELSALOR")
+        Try
+            AssertExchange(frmSession)
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    ' The port is held by a program that never answers CMD; the stand-in the form starts leaves it be.
+    <Fact>
+    Public Sub WinmorTncThatDoesNotAnswerLeavesStartOff()
+        Dim objSilent As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, UseWinmorStandIn())
+        objSilent.Start()
+        Try
+            frmMain.cmbSessionType.Text = "WINMOR SELSALOR"
+            frmMain.StartSession()
+            Dim frmSession As System.Windows.Forms.Form = System.Windows.Forms.Application.OpenForms("WINMORSession")
+            Try
+                Assert.True(WaitFor(Function() FindItem(frmSession, "lblStatus").Text = "TNC initialization failed", 30), "no failure shown")
+                Assert.Contains("*** Failure to open Command Port", frmSession.Controls.Find("txtWINMORSession", True)(0).Text)
+                Assert.False(FindItem(frmSession, "mnuStart").Enabled)
+            Finally
+                CloseSession(frmSession)
+            End Try
+        Finally
+            objSilent.Stop()
         End Try
     End Sub
 

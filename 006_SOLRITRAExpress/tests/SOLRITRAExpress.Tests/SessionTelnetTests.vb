@@ -1,0 +1,125 @@
+Imports System.Diagnostics
+
+''' <summary>
+''' The background telnet sends, started as the main window's Start Session does, against the
+''' message-server stand-in (stubs/MessageServer): Telnet Tortatra over SSL on port 8773, the port
+''' the code names (certificate made and trusted in Mono's store by .ci/run, CMS Host localhost),
+''' and Telnet P2P to a station of the P2P favorites. The web-service stand-in answers the
+''' Internet check. Callsign N0CALL in a fresh program folder; the main window is never shown.
+''' </summary>
+<Collection("Globals")>
+Public Class SessionTelnetTests
+    Implements IDisposable
+
+    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
+    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SessionTelnet" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly strMailboxes As String = Path.Combine(strFolder, "mailboxes")
+    Private ReadOnly intServerPort As Integer = FreePort()
+    Private ReadOnly frmMain As Main
+    Private ReadOnly lstProcesses As New List(Of Process)
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(strMailboxes, "N0CALL"))
+        strExecutionDirectory = strFolder & "\"
+        strMyCallsign = "N0CALL"
+        strMyCallsignQualifier = ""
+        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
+        Dim intWebPort As Integer = FreePort()
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & intWebPort.ToString & "/", "localhost")
+        objGlobalDatabase = New GlobalDatabase
+        objGlobalDatabase.Initialize()
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        objUsageStats = New UsageStats
+        frmMain = New Main
+        objMain = frmMain
+
+        StartStandIn("WebServices", intWebPort.ToString, intWebPort)
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & strMailboxes & """ 8773", 8773)
+        File.WriteAllText(Path.Combine(strMailboxes, "N0CALL", "SESSIONTEL01.b2f"),
+                          "Mid: SESSIONTEL01" & vbCrLf & "Date: 2026/12/18 12:00" & vbCrLf & "Type: Private" & vbCrLf & "From: W1AW" & vbCrLf &
+                          "To: N0CALL" & vbCrLf & "Subject: From W1AW" & vbCrLf & "Mbo: W1AW" & vbCrLf & "Body: 5" & vbCrLf & vbCrLf & "Hello" & vbCrLf)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' The background send ends after the last message; the stores close only then.
+        WaitFor(Function() lstBackgroundThreads.Count = 0, 30)
+        blnTelnetBackgroundSendOutbox = False
+        For Each objProcess In lstProcesses
+            If Not objProcess.HasExited Then objProcess.Kill()
+        Next
+        objExpressDatabase.Close()
+        objGlobalDatabase.Close()
+        frmMain.Dispose()
+        Try
+            Directory.Delete(strFolder, True)
+        Catch
+        End Try
+    End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        objListener.Start()
+        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
+        objListener.Stop()
+        Return intPort
+    End Function
+
+    ' Starts a stand-in and waits until it listens on the port.
+    Private Sub StartStandIn(strName As String, strArguments As String, intPort As Integer)
+        lstProcesses.Add(Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, strName, "bin", "Debug", strName & ".exe") & """ " & strArguments) With {.UseShellExecute = False}))
+        Assert.True(WaitFor(Function()
+                                Try
+                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
+                                    End Using
+                                    Return True
+                                Catch ex As System.Net.Sockets.SocketException
+                                    Return False
+                                End Try
+                            End Function, 20), strName & " did not start")
+    End Sub
+
+    Private Shared Function QueueOutboxMessage(blnPeerToPeer As Boolean) As String
+        Dim objMessage As New Message
+        With objMessage
+            .MessageDate = Date.UtcNow
+            .Sender = strMyCallsign
+            .Source = strMyCallsign
+            .Subject = "Over telnet"
+            .Body = "Test body"
+            .RoutingFlag = "C"
+            .PeerToPeer = blnPeerToPeer
+        End With
+        objMessage.AddAddress("W1AW")
+        Assert.True(objMessage.EncodeMime())
+        objExpressDatabase.SaveMessage(objMessage, "Outbox", False, False, False)
+        objExpressDatabase.SetMessageSendPending(objMessage.MessageId, True, True)
+        Return objMessage.MessageId
+    End Function
+
+    Private Sub StartSession(strType As String)
+        frmMain.cmbSessionType.Text = strType
+        frmMain.StartSession()
+    End Sub
+
+    <Fact>
+    Public Sub TelnetTortatraExchangesMessagesOverSsl()
+        ' TelnetSetup's "send outgoing messages" setting.
+        blnTelnetBackgroundSendOutbox = True
+        Dim strMid As String = QueueOutboxMessage(False)
+        StartSession("Telnet Tortatra")
+        Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder("SESSIONTEL01", "Inbox"), 60), "no message received")
+        Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder(strMid, "Sent Items"), 30), "no message sent")
+        Assert.True(File.Exists(Path.Combine(strMailboxes, "W1AW", strMid & ".b2f")))
+    End Sub
+
+    <Fact>
+    Public Sub TelnetP2PSendDeliversToTheStationsMailbox()
+        File.WriteAllText(strDataDirectory & "Telnet P2P Favorites.dat", "W1AW|127.0.0.1|" & intServerPort.ToString & "||0|True" & vbCrLf)
+        Dim strMid As String = QueueOutboxMessage(True)
+        StartSession("Telnet P2P")
+        Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder(strMid, "Sent Items"), 60), "no message sent")
+        Assert.True(File.Exists(Path.Combine(strMailboxes, "W1AW", strMid & ".b2f")))
+    End Sub
+
+End Class
