@@ -234,7 +234,7 @@ Public Class B2Protocol
         If enmState = B2State.Receiving Then RaiseEvent B2TransferBinary(False)
         If blnConnected Then RaiseEvent B2Log("*** B2 session ended after " & SessionTime.ToString & " s: " &
             intMessagesSent.ToString & " sent, " & intMessagesReceived.ToString & " received")
-        If intMessagesSent > 0 AndAlso objMain IsNot Nothing Then objMain.UpdateFolder("", "Outbox")
+        If intMessagesSent > 0 AndAlso objMain IsNot Nothing AndAlso objMain.IsHandleCreated Then objMain.UpdateFolder("", "Outbox")
         blnConnected = False
         enmState = B2State.Idle
         queIncoming.Clear()

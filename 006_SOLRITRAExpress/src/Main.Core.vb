@@ -47,7 +47,7 @@ Partial Public Class Main
 
         ' The web services and the message server's telnet host are settings (this machine unless set)
         objSELSALORInterop = New TortatraInterop.TortatraInterop(objINIFile.GetString("Properties", "Web Services URL", "http://127.0.0.1:8085/"),
-                                                                 objINIFile.GetString("Properties", "CMS Host", "127.0.0.1"))
+                                                                 objINIFile.GetString("Properties", "CMS Host", "localhost"))
         ' Fonts are stored as "name|size|style", colors by name
         fntText = ParseFont(objINIFile.GetString("Properties", "Font text", ""), txtMessage.Font)
         fntLists = ParseFont(objINIFile.GetString("Properties", "Font lists", ""), grdMessageList.Font)
@@ -240,6 +240,15 @@ Partial Public Class Main
         strWinmorRegistration = objINIFile.GetString(CallsignAndQualifier, "Registration Key", "")
         blnNeedRegistrationCheck = Not New RegistrationHelper().IsValidRegistrationKey(strMyCallsign, strWinmorRegistration)
         strAutoOpenSession = objINIFile.GetString(CallsignAndQualifier, "Auto Open Session", "(none)")
+        ' The telnet settings TelnetSetup saves
+        blnTelnetRelayLocal = objINIFile.GetBoolean(CallsignAndQualifier, "Telnet Relay Local Connection", blnTelnetRelayLocal)
+        blnTelnetBackgroundSendOutbox = objINIFile.GetBoolean(CallsignAndQualifier, "Telnet Background Send Outbox", blnTelnetBackgroundSendOutbox)
+        intSOLRITRARelayPort = objINIFile.GetInteger(CallsignAndQualifier, "SOLRITRA Relay Port", intSOLRITRARelayPort)
+        blnUseSOLRITRARelay = objINIFile.GetBoolean("Telnet", "Use SOLRITRA Relay", blnUseSOLRITRARelay)
+        strSOLRITRARelayHost = objINIFile.GetString("Telnet", "SOLRITRA Relay Host", strSOLRITRARelayHost)
+        strAutoConnectTelnet = objINIFile.GetString("Telnet", "AutoConnect", strAutoConnectTelnet)
+        intTelnetBackgroundMonitorTime = objINIFile.GetInteger(CallsignAndQualifier, "Telnet Background Monitor Time", intTelnetBackgroundMonitorTime)
+        intCurTelnetBackgroundTime = If(intTelnetBackgroundMonitorTime = -1, If(blnUseSOLRITRARelay And blnTelnetRelayLocal, 2, 16), intTelnetBackgroundMonitorTime)
 
         objExpressDatabase = New ExpressDatabase
         objExpressDatabase.Initialize(CallsignAndQualifier)
