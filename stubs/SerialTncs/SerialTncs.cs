@@ -6,7 +6,8 @@
 //   drives it through a serial port (a pseudo-terminal linked by socat, as for the Kantronics);
 //   scsserial: the same PTC with FF not doubled, for the Pactor form on a serial port. The
 //   link's bytes come back as data frames when the host polls with G, its connect and disconnect
-//   as link messages, its state as the status frames on channel 254.
+//   as link messages, its state as the status frames on channel 254. A call to the MYCALL of
+//   another SCS host of this stand-in in host mode with CRC links the two TNCs (peer to peer).
 // - kantronics: a Kantronics TNC's host mode (FEND-framed: type C command, D data, S report; port
 //   and stream bytes; FESC escapes), entered by "IN HOST" and RESET in command mode. The packet
 //   form reaches it through a serial port: a pseudo-terminal that socat links to this TCP port,
@@ -193,6 +194,8 @@ class ScsTnc
     bool stuffed;
     ServerLink link;
     bool connected;
+    static readonly List<ScsTnc> tncs = new List<ScsTnc>();
+    ScsTnc peer;
     // What the host fetches with G on channel 31: link messages first, then received data, then
     // the echo of the data it sent.
     readonly Queue<string> messages = new Queue<string>();
@@ -204,6 +207,7 @@ class ScsTnc
         this.host = host;
         this.doubledFF = doubledFF;
         stream = host.GetStream();
+        lock (tncs) tncs.Add(this);
         SerialTncs.Log("SCS host connected");
     }
 
@@ -224,6 +228,7 @@ class ScsTnc
         }
         catch (Exception) { }
         SerialTncs.Log("SCS host closed the port");
+        lock (tncs) tncs.Remove(this);
         Hangup(false);
         host.Close();
     }
@@ -358,7 +363,9 @@ class ScsTnc
         if (isData)
         {
             ServerLink l = link;
+            ScsTnc p = peer;
             if (l != null && connected) l.Send(data);
+            if (p != null) p.FromLink(data);
             // The packet host counts what it sent itself; only the Pactor host is echoed.
             if (crc) lock (messages) echoes.Enqueue(data);
             Reply(channel, 0, "");
@@ -412,6 +419,20 @@ class ScsTnc
     void Call(string target)
     {
         SerialTncs.Log("SCS calling " + target + " as " + myCall);
+        ScsTnc other;
+        lock (tncs) other = tncs.Find(t => t != this && t.hostMode && t.crc && !t.connected && SerialTncs.BaseCall(t.myCall) == SerialTncs.BaseCall(target));
+        if (other != null)
+        {
+            peer = other;
+            other.peer = this;
+            other.remoteCall = SerialTncs.BaseCall(myCall);
+            other.connected = true;
+            lock (other.messages) other.messages.Enqueue("CONNECTED to " + other.remoteCall);
+            remoteCall = target;
+            connected = true;
+            lock (messages) messages.Enqueue("CONNECTED to " + target);
+            return;
+        }
         ServerLink l;
         try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
         catch (Exception e)
@@ -424,12 +445,7 @@ class ScsTnc
         link = l;
         connected = true;
         lock (messages) messages.Enqueue("CONNECTED to " + target);
-        l.Start(data =>
-        {
-            lock (messages)
-                for (int offset = 0; offset < data.Length; offset += 256)
-                    received.Enqueue(Sub(data, offset, Math.Min(256, data.Length - offset)));
-        }, () =>
+        l.Start(FromLink, () =>
         {
             if (link != l) return;
             SerialTncs.Log("SCS link closed by the remote station");
@@ -437,12 +453,28 @@ class ScsTnc
         });
     }
 
-    // Ends the link; the host hears of it with its next G.
+    // The link's bytes, fetched by the host with G.
+    void FromLink(byte[] data)
+    {
+        lock (messages)
+            for (int offset = 0; offset < data.Length; offset += 256)
+                received.Enqueue(Sub(data, offset, Math.Min(256, data.Length - offset)));
+    }
+
+    // Ends the link (a linked peer hears of it too); the host hears of it with its next G.
     void Hangup(bool report)
     {
         ServerLink l = link;
+        ScsTnc p = peer;
         link = null;
+        peer = null;
         if (l != null) l.Close();
+        if (p != null && p.connected)
+        {
+            p.peer = null;
+            p.connected = false;
+            lock (p.messages) p.messages.Enqueue("DISCONNECTED fm " + p.remoteCall);
+        }
         if (connected && report) lock (messages) messages.Enqueue("DISCONNECTED fm " + remoteCall);
         connected = false;
     }

@@ -135,8 +135,8 @@ Public Class SessionP2PTests
     ' Starts TncHosts with its output kept, then the second copy with its session type opened at
     ' start; the TNC program the forms launch is a copy of the stand-in, which leaves a port that
     ' TncHosts serves to it.
-    Private Sub StartStations(strTncs As String, strSessionType As String, fncSettings As Action(Of INIFile))
-        Dim objTnc As New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "TncHosts", "bin", "Debug", "TncHosts.exe") & """ " & strTncs) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+    Private Sub StartStations(strTncs As String, strSessionType As String, fncSettings As Action(Of INIFile), Optional strStandIn As String = "TncHosts")
+        Dim objTnc As New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, strStandIn, "bin", "Debug", strStandIn & ".exe") & """ " & strTncs) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         objTnc.EnvironmentVariables("TNCHOSTS_SERVER") = "127.0.0.1:9"
         Dim objProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start(objTnc)
         AddHandler objProcess.OutputDataReceived, Sub(s, e)
@@ -222,6 +222,23 @@ Public Class SessionP2PTests
         fncSettings(objINIFile)
         objINIFile.WriteString(CallsignAndQualifier, "Packet P2P Remote Callsign", "W2XYZ")
         CallSecondCopy("Packet P2P", "KISS " & intAnswerer.ToString & " host connected")
+    End Sub
+
+    ' Both copies' PTCs are hosts of one SerialTncs stand-in (stubs/SerialTncs) over TCP.
+    <Fact>
+    Public Sub PactorP2PCallIsAnsweredByASecondCopy()
+        Dim intPort As Integer = FreePort()
+        Dim fncSettings As Action(Of INIFile) = Sub(objIni)
+                                                    objIni.WriteString("Pactor TNC", "Type", "PTC-IIusb")
+                                                    objIni.WriteString("Pactor TNC", "Port", "(TCP/IP)")
+                                                    objIni.WriteString("Pactor TNC", "IP Address", "127.0.0.1")
+                                                    objIni.WriteInteger("Pactor TNC", "IP Port", intPort)
+                                                End Sub
+        StartStations("scs=" & intPort.ToString, "Pactor P2P", fncSettings, "SerialTncs")
+        fncSettings(objINIFile)
+        objINIFile.WriteString(CallsignAndQualifier, "Pactor P2P Remote Callsign", "W2XYZ")
+        objINIFile.WriteString(CallsignAndQualifier, "Pactor P2P Center Frequency", "7102.500")
+        CallSecondCopy("Pactor P2P", "SCS < MYCALL W2XYZ")
     End Sub
 
 End Class
