@@ -25,7 +25,8 @@ Public Class DialogAutoSessionOpen
         ' The session types the main window offers
         cmbSession.Items.AddRange(New Object() {"(none)", "Telnet Tortatra", "Packet Tortatra", "Pactor Tortatra", "Robust Packet Tortatra", "Ardop Tortatra", "Vara HF Tortatra", "Vara FM Tortatra", "Iridium GO Tortatra",
             "Packet P2P", "Pactor P2P", "Robust Packet P2P", "Ardop P2P", "Vara HF P2P", "Vara FM P2P", "Telnet P2P",
-            "Pactor Radio-only", "Vara HF Radio-only", "Vara FM Radio-only", "Telnet Radio-only", "Telnet Post Office"})
+            "Pactor Radio-only", "Vara HF Radio-only", "Vara FM Radio-only", "Telnet Radio-only", "Telnet Post Office", "WINMOR SELSALOR", "WINMOR P2P"})
+        If blnEnableTwArdop Then cmbSession.Items.AddRange(New Object() {"Timewave PK-Link", "PK-Link P2P", "Timewave PK-Link Radio-only"})
         cmbSession.Text = objINIFile.GetString(CallsignAndQualifier(), "Auto Open Session", strAutoOpenSession)
         If cmbSession.SelectedIndex < 0 Then cmbSession.SelectedIndex = 0
     End Sub

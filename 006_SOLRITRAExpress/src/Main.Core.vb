@@ -57,6 +57,13 @@ Partial Public Class Main
         clrBackColorLists = Color.FromName(objINIFile.GetString("Properties", "Back color lists", "White"))
         DialogPreferences.ReadSettings()
         DialogMessageNotification.ReadSettings()
+        ' The GPS settings that PositionReport saves; the GPS opens where a port is set
+        strGPSSerialPort = objINIFile.GetString("GPS", "Serial Port", "None")
+        strGPSBaud = objINIFile.GetString("GPS", "Serial Baud", strGPSBaud)
+        strGPSIPaddress = objINIFile.GetString("GPS", "IP Address", strGPSIPaddress)
+        strGPSIPport = objINIFile.GetString("GPS", "IP Port", strGPSIPport)
+        blnUpdateGridSquareFromGPS = objINIFile.GetBoolean("GPS", "Update grid square from GPS", blnUpdateGridSquareFromGPS)
+        If strGPSSerialPort <> "None" Then objGPS.OpenGPS(strGPSSerialPort, strGPSBaud, strGPSIPaddress, strGPSIPport, False)
 
         ' The icons are not in the first commit: an empty image stands for them
         AttachmentsIcon.Image = New Bitmap(1, 1)
@@ -97,9 +104,6 @@ Partial Public Class Main
             strCallsign = CallsignAndQualifier()
         End If
 
-        ' The global store is opened once the callsign is known, as it creates that callsign's folders
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
         Dim strParts() As String = strCallsign.Split("."c)
         SetCallSign(strParts(0), If(strParts.Length > 1, strParts(1), ""))
         SetupCallSignList()
@@ -249,6 +253,30 @@ Partial Public Class Main
         strAutoConnectTelnet = objINIFile.GetString("Telnet", "AutoConnect", strAutoConnectTelnet)
         intTelnetBackgroundMonitorTime = objINIFile.GetInteger(CallsignAndQualifier, "Telnet Background Monitor Time", intTelnetBackgroundMonitorTime)
         intCurTelnetBackgroundTime = If(intTelnetBackgroundMonitorTime = -1, If(blnUseSOLRITRARelay And blnTelnetRelayLocal, 2, 16), intTelnetBackgroundMonitorTime)
+        ' The radio-only telnet settings TelnetSetupRadioOnly saves
+        intROTelnetBackgroundMonitorTime = objINIFile.GetInteger(CallsignAndQualifier, "Radio-only Telnet Background Monitor Time", intROTelnetBackgroundMonitorTime)
+        blnROTelnetBackgroundSendOutbox = objINIFile.GetBoolean(CallsignAndQualifier, "Radio-only Telnet Background Send Outbox", blnROTelnetBackgroundSendOutbox)
+        strRORMSRelayHost = objINIFile.GetString(CallsignAndQualifier, "Radio-only Telnet SOLRITRA Relay Host", strRORMSRelayHost)
+        intRORMSRelayPort = objINIFile.GetInteger(CallsignAndQualifier, "Radio-only Telnet SOLRITRA Relay Port", intRORMSRelayPort)
+        strROAutoConnectTelnet = objINIFile.GetString(CallsignAndQualifier, "Radio-only Telnet AutoConnect", strROAutoConnectTelnet)
+        ' The form settings DialogFormSettings saves
+        blnFormAutoOpen = objINIFile.GetBoolean("Forms", "Form auto open", blnFormAutoOpen)
+        blnFormAutoOpenReply = objINIFile.GetBoolean("Forms", "Form auto open reply", blnFormAutoOpenReply)
+        strFormServer = objINIFile.GetString("Forms", "Form input IP address", strFormServer)
+        strFormPort = objINIFile.GetString("Forms", "Form input port", strFormPort)
+        blnShowExpressAfterForm = objINIFile.GetBoolean("Forms", "Show Express after form submission", blnShowExpressAfterForm)
+        blnSendFormsAsPdf = objINIFile.GetBoolean(CallsignAndQualifier, "Send Forms As pdf", blnSendFormsAsPdf)
+        blnAttachFormXML = objINIFile.GetBoolean(CallsignAndQualifier, "Attach form XML files", blnAttachFormXML)
+        blnAttachFormXMLSMTP = objINIFile.GetBoolean(CallsignAndQualifier, "Attach form XML files SMTP", blnAttachFormXMLSMTP)
+        blnCheckReportsProximity = objINIFile.GetBoolean(CallsignAndQualifier, "Check form reports proximity", blnCheckReportsProximity)
+        ' The gateway channel lists ask for the callsign's own service codes, the ham code by default
+        strServiceCodes = objINIFile.GetString(CallsignAndQualifier, "Service Codes", strHamServiceCode)
+
+        ' The global store is opened once the callsign is known, as it creates that callsign's folders
+        If objGlobalDatabase Is Nothing Then
+            objGlobalDatabase = New GlobalDatabase
+            objGlobalDatabase.Initialize()
+        End If
 
         objExpressDatabase = New ExpressDatabase
         objExpressDatabase.Initialize(CallsignAndQualifier)
@@ -297,15 +325,21 @@ Partial Public Class Main
     Private Sub mnuProperties_Click(sender As Object, e As EventArgs) Handles mnuProperties.Click
 
         Dim strOldCallsign As String = CallsignAndQualifier()
+        Dim strOldPassword As String = strMyPassword
         Dim dlgSetup As New SiteProperties(False)
         If dlgSetup.ShowDialog() <> Windows.Forms.DialogResult.OK Then Exit Sub
         If CallsignAndQualifier() <> strOldCallsign Then
             objExpressDatabase.Close()
             objINIFile.ChangeCallSign(strOldCallsign, CallsignAndQualifier())
+        ElseIf String.Compare(strOldPassword, strMyPassword) <> 0 Then
+            ' The server knows the password it last registered: RegisterCallsign changes it, now or at the next start
+            If objINIFile.GetString(strOldCallsign, "Previous Password2", "") = "" Then WriteEncryptedINIString(strOldCallsign, "Previous Password2", strOldPassword)
+            objINIFile.WriteBoolean(strOldCallsign, "Need Account Update", True)
         End If
         SetSiteProperties(strMyCallsign, strMyCallsignQualifier)
         SetCallSign(strMyCallsign, strMyCallsignQualifier)
         SetupCallSignList()
+        If objINIFile.GetBoolean(CallsignAndQualifier, "Need Account Update", False) Then RegisterCallsign()
 
     End Sub
 
