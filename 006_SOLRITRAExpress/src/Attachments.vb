@@ -331,8 +331,7 @@ Public Overloads Sub View(ByVal strSelectedMessageID As String, ByRef aryAttachm
             Dim strHtmlFile As String = objMerge.FormToHtmlFile(ByteArrayToString(objAttachment.Image))
             If strHtmlFile <> "" Then strPath = strHtmlFile Else If objMerge.strLastError <> "" Then MsgBox(objMerge.strLastError)
         End If
-        ' Mono's shell starts no viewer for a document: xdg-open does, given a "/" path
-        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", strPath.Replace("\"c, "/"c)) Else Process.Start(strPath)
+        OpenDocument(strPath)
     End Sub
 
     ''' <summary>

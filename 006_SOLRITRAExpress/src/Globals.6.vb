@@ -338,6 +338,14 @@ Partial Public Module Globals
 
     End Sub
     ''' <summary>
+    ''' Opens a document in the program the desktop links to its type.
+    ''' </summary>
+    Public Sub OpenDocument(ByVal strPath As String)
+        ' Mono's shell starts no viewer for a document: xdg-open does, given a "/" path
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", strPath.Replace("\"c, "/"c)) Else Process.Start(strPath)
+    End Sub
+
+    ''' <summary>
     ''' Scans the machine-wide font list in the registry only; a match is any value name that starts
     ''' with the family name and points to a .ttf, .ttc or .otf file, so "Arial" is also satisfied
     ''' by entries such as "Arial Black".
@@ -350,10 +358,11 @@ Partial Public Module Globals
 
         fontFamilyName = fontFamilyName.Trim()
         Try
-            ' A missing key or an exception during the scan ends in False, the same result as a
-            ' font that is not found.
+            ' An exception during the scan ends in False, the same result as a font that is not
+            ' found.
             Using fontsKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Fonts")
-                If fontsKey Is Nothing Then Return False
+                ' Mono has no Windows font registry: there an installed family is accepted
+                If fontsKey Is Nothing Then Return FontFamily.Families.Any(Function(f) f.Name = fontFamilyName)
 
                 For Each fontValueName As String In fontsKey.GetValueNames()
                     ' Registry names can be like: "Tahoma (TrueType)" or "Tahoma Italic (TrueType)".

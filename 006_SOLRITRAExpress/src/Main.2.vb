@@ -750,9 +750,9 @@ Partial Public Class Main
 
     Private Sub mnuShowRevisionHistory_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuShowRevisionHistory.Click
         Try
-            ' Process.Start on a .txt file opens it in whatever program Windows associates with
-            ' that type; a launch failure is logged and shown.
-            Call Process.Start(strExecutionDirectory & "Tortatra_Express_Revision_History.txt")
+            ' The .txt file opens in whatever program the desktop associates with that type; a
+            ' launch failure is logged and shown.
+            Call OpenDocument(strExecutionDirectory & "Tortatra_Express_Revision_History.txt")
         Catch
             Exceptions("Main.mnuShowRevisionHistory_Click exception: " & Err.Description, True)
             MessageBox.Show("Windows error trying to launch program to display history .txt file: " & Err.Description, "Windows error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -773,7 +773,7 @@ Partial Public Class Main
             ofd.RestoreDirectory = True
             If ofd.ShowDialog() = DialogResult.OK Then
                 Try
-                    Process.Start(ofd.FileName)
+                    OpenDocument(ofd.FileName)
                 Catch
                     MsgBox(Err.Description, vbInformation)
                 End Try

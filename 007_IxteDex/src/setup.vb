@@ -84,6 +84,8 @@ Public Class Setup
             Case "Both" : intHandshake = 3
         End Select
 
+        intWriteTimeout = CType(txtWriteTimeout.Text, Integer)
+
         blnRTSEnabled = chkRTSEnable.Checked
         blnDTREnabled = chkDTREnable.Checked
         blnLocalEcho = chkLocalEcho.Checked

@@ -31,6 +31,7 @@ Public Class PortTests
         dlgSetup.Show()
         CType(dlgSetup.Controls.Find("rdoUseTCP", True)(0), RadioButton).Checked = True
         dlgSetup.Controls.Find("txtURL", True)(0).Text = "127.0.0.1:" & intPort
+        dlgSetup.Controls.Find("txtWriteTimeout", True)(0).Text = "2500"
         ' The designer names the Update button "btnUpdat".
         CType(dlgSetup.Controls.Find("btnUpdat", True)(0), Button).PerformClick()
 
@@ -38,6 +39,7 @@ Public Class PortTests
         Assert.True(objSaved.GetBoolean("Properties", "Use TCP", False))
         Assert.Equal("127.0.0.1", objSaved.GetString("Properties", "IP Address", ""))
         Assert.Equal(intPort, objSaved.GetInteger("Properties", "IP Port", 0))
+        Assert.Equal(2500, objSaved.GetInteger("Properties", "Write Timeout", 0))
 
         Dim objPort As New Port
         objPort.InitializePort()
