@@ -341,8 +341,8 @@ Partial Public Module Globals
     ''' Opens a document in the program the desktop links to its type.
     ''' </summary>
     Public Sub OpenDocument(ByVal strPath As String)
-        ' Mono's shell starts no viewer for a document: xdg-open does, given a "/" path
-        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", strPath.Replace("\"c, "/"c)) Else Process.Start(strPath)
+        ' Mono's shell starts no viewer for a document: xdg-open does, given a "/" path in quotes
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & strPath.Replace("\"c, "/"c) & """") Else Process.Start(strPath)
     End Sub
 
     ''' <summary>

@@ -167,8 +167,8 @@ Public Class Main
 
     Private Sub mnuViewLog_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuViewLog.Click
         If IO.File.Exists(strLog) Then
-            ' Mono's shell starts no viewer for a document: xdg-open does, given a "/" path
-            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", strLog.Replace("\"c, "/"c)) Else Process.Start(strLog)
+            ' Mono's shell starts no viewer for a document: xdg-open does, given a "/" path in quotes
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & strLog.Replace("\"c, "/"c) & """") Else Process.Start(strLog)
         End If
     End Sub
 

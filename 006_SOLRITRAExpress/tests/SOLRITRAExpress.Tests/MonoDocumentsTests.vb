@@ -67,10 +67,10 @@ Public Class MonoDocumentsTests
     <Fact>
     Public Sub ChosenLogOpensWithXdgOpen()
         Directory.CreateDirectory(strLogsDirectory)
-        File.WriteAllText(strLogsDirectory & "Sessions.log", "a session")
-        ClickAndAnswer(frmMain.mnuLogs, "Sessions.log")
+        File.WriteAllText(strLogsDirectory & "SOLRITRA Express 20261218.log", "a session")
+        ClickAndAnswer(frmMain.mnuLogs, "SOLRITRA Express 20261218.log")
         Assert.True(WaitFor(Function() File.Exists(strOpened), 10), "xdg-open was not started")
-        Assert.Equal(strFolder & "/N0CALL/Logs/Sessions.log", File.ReadAllText(strOpened).Trim)
+        Assert.Equal(strFolder & "/N0CALL/Logs/SOLRITRA Express 20261218.log", File.ReadAllText(strOpened).Trim)
     End Sub
 
     <Fact>

@@ -6,11 +6,11 @@ Public Class MainTests
 
     <Fact>
     Public Sub ViewLogOpensTheLogWithXdgOpen()
-        Dim strFolder As String = Path.Combine(Path.GetTempPath(), "IxteDexLog" & Guid.NewGuid.ToString("N"))
+        Dim strFolder As String = Path.Combine(Path.GetTempPath(), "IxteDex Log" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(strFolder)
         ' The desktop's opener stands in: it writes down the document it is given
         File.WriteAllText(strFolder & "/xdg-open", "#!/bin/sh" & vbLf & "echo ""$1"" > '" & strFolder & "/opened.txt'" & vbLf)
-        Process.Start("chmod", "+x " & strFolder & "/xdg-open").WaitForExit()
+        Process.Start("chmod", "+x """ & strFolder & "/xdg-open""").WaitForExit()
         Environment.SetEnvironmentVariable("PATH", strFolder & ":" & Environment.GetEnvironmentVariable("PATH"))
         strLog = strFolder & "\IxteDex.log"
         File.WriteAllText(strFolder & "/IxteDex.log", "received")
