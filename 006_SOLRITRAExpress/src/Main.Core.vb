@@ -869,13 +869,13 @@ Partial Public Class Main
             frmSession = New TelnetMESHSession
         ElseIf strType = "Iridium GO Tortatra" Then
             frmSession = New TelnetIridiumGoSession
-        ElseIf strType.StartsWith("Packet") OrElse strType.StartsWith("Vara FM") Then
+        ElseIf strType.StartsWith("Packet") Then
             If strType.EndsWith("P2P") Then frmSession = New PacketP2PSession Else frmSession = New PacketSELSALORSession
         ElseIf strType.StartsWith("Pactor") OrElse strType.StartsWith("Robust Packet") Then
             If strType.EndsWith("P2P") Then frmSession = New PactorP2PSession Else frmSession = New PactorSELSALORSession
         ElseIf strType.StartsWith("Ardop") Then
             frmSession = New ArdopSession
-        ElseIf strType.StartsWith("Vara HF") Then
+        ElseIf strType.StartsWith("Vara HF") OrElse strType.StartsWith("Vara FM") Then
             frmSession = New VaraSession
         ElseIf strType.StartsWith("Timewave PK-Link") OrElse strType = "PK-Link P2P" Then
             frmSession = New TwArdopSession

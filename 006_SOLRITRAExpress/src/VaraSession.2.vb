@@ -29,7 +29,7 @@ Partial Public Class VaraSession
             EnableStart(False)
 
             strProgress = "Set TNC type"
-            ' Vara is the default. A session name starting with "Mercury HF" or "Ultra HF"
+            ' Vara is the default. A session name starting with "Mercury HF", "Ultra HF" or "Vara FM"
             ' switches to that TNC's own settings section and default program path.
             strTNCname = "Vara"
             strVaraProgramFile = objINIFile.GetString("Vara TNC", "Vara Program File", "C:\VARA\Vara.exe")
@@ -40,13 +40,16 @@ Partial Public Class VaraSession
             ElseIf strCurrentSession.StartsWith("Ultra HF") Then
                 strTNCname = "Ultra"
                 strVaraProgramFile = objINIFile.GetString(strTNCname & " TNC", "Ultra Program File", "C:\Project-Ultra\ultra_tnc.exe")
+            ElseIf strCurrentSession.StartsWith("Vara FM") Then
+                strTNCname = "Vara FM"
+                strVaraProgramFile = objINIFile.GetString(strTNCname & " TNC", "Vara Program File", "C:\VARA FM\VaraFM.exe")
             End If
 
             strProgress = "Enable/disable menu items"
             ' The ending of the session name picks the mode. Tortatra and Radio-only behave the
             ' same here; Post Office drops auto-connect and best-channel; P2P hides bearing and
             ' quality.
-            If strCurrentSession.EndsWith("HF Tortatra") Or strCurrentSession.EndsWith("HF Radio-only") Then
+            If strCurrentSession.EndsWith(" Tortatra") Or strCurrentSession.EndsWith(" Radio-only") Then
                 blnPeerToPeer = False
                 mnuAutomaticConnection.Enabled = True
                 mnuBestChan.Enabled = True
@@ -62,7 +65,7 @@ Partial Public Class VaraSession
                 mnuChannelSelection.Enabled = True
                 mnuMap.Enabled = True
                 txtBandwidth.DropDownStyle = ComboBoxStyle.Simple
-            ElseIf strCurrentSession.EndsWith("HF P2P") Then
+            ElseIf strCurrentSession.EndsWith(" P2P") Then
                 blnPeerToPeer = True
                 mnuAutomaticConnection.Enabled = False
                 mnuBestChan.Enabled = False
@@ -191,6 +194,10 @@ Partial Public Class VaraSession
                     intVaraCommandPort = GetBoundedINIInteger("Ultra TNC", "TCP Port", 8300, 2000, 32000)
                     intVaraDataPort = intVaraCommandPort + 1
                     strVaraTNCAddress = objINIFile.GetString("Ultra TNC", "TNC Address", "127.0.0.1")
+                Case "Vara FM"
+                    intVaraCommandPort = GetBoundedINIInteger("Vara FM TNC", "TCP Port", 8300, 2000, 32000)
+                    intVaraDataPort = intVaraCommandPort + 1
+                    strVaraTNCAddress = objINIFile.GetString("Vara FM TNC", "TNC Address", "127.0.0.1")
             End Select
             ' The launch, log and compression flags always come from the "Vara TNC" section,
             ' whichever TNC is selected.
@@ -198,6 +205,15 @@ Partial Public Class VaraSession
             blnLaunchVaraShowTNC = objINIFile.GetBoolean("Vara TNC", "Launch Vara Show TNC", False)
             blnVaraLog = objINIFile.GetBoolean("Vara TNC", "Log Vara commands", False)
             blnVaraCompression = objINIFile.GetBoolean("Vara TNC", "Enable Compression", True)
+            ' Vara FM launches from its own section, as VaraFMSetup saves it, with its auto-connect keys.
+            If strTNCname = "Vara FM" Then
+                blnAutoLaunchVaraFM = objINIFile.GetBoolean("Vara FM TNC", "Auto Launch Vara FM", True)
+                blnLaunchVaraFMShowTNC = objINIFile.GetBoolean("Vara FM TNC", "Launch Vara FM Show TNC", False)
+                blnAutoLaunchVara = blnAutoLaunchVaraFM
+                blnLaunchVaraShowTNC = blnLaunchVaraFMShowTNC
+                strAutoConnectVaraFM = objINIFile.GetString(CallsignAndQualifier, "Vara FM " & If(blnPeerToPeer, "P2P", "SELSALOR") & " AutoConnect", "")
+                blnCallIfPendingVaraFM = objINIFile.GetBoolean(CallsignAndQualifier, "Vara FM " & If(blnPeerToPeer, "P2P", "SELSALOR") & " Call If Pending", False)
+            End If
 
             intAutoConnectInterval = objINIFile.GetInteger(CallsignAndQualifier, "Vara Auto-connect Interval", 0)
             dttLastAutoConnect = objINIFile.GetDateTime(CallsignAndQualifier, "Vara Last Auto-connect", #12:00:00 AM#)
@@ -260,7 +276,7 @@ Partial Public Class VaraSession
                 ' The window title and menus are worked out again here. This check uses
                 ' Contains("Post Office"), and any name that is not Tortatra, Radio-only or Post
                 ' Office is treated as P2P.
-                If strCurrentSession.EndsWith("HF Tortatra") Then
+                If strCurrentSession.EndsWith(" Tortatra") Then
                     Me.Text = " " & strTNCname & " HF Tortatra Session - " & strMyCallsign
                     blnPeerToPeer = False
                     mnuBestChan.Enabled = True
@@ -268,7 +284,7 @@ Partial Public Class VaraSession
                     mnuForecast.Enabled = True
                     mnuMap.Enabled = True
                     mnuChannelSelection.Enabled = True
-                ElseIf strCurrentSession.EndsWith("HF Radio-only") Then
+                ElseIf strCurrentSession.EndsWith(" Radio-only") Then
                     Me.Text = " " & strTNCname & " Radio-only Session - " & strMyCallsign
                     blnPeerToPeer = False
                     mnuBestChan.Enabled = True
@@ -294,6 +310,7 @@ Partial Public Class VaraSession
                     mnuChannelSelection.Enabled = False
 
                 End If
+                If strTNCname = "Vara FM" Then Me.Text = Me.Text.Replace(" HF", "")
 
                 strProgress = "Create Radio"
                 ' The radio object is created before the TNC starts, so the frequency step below
@@ -441,7 +458,8 @@ Partial Public Class VaraSession
         ' Without auto-launch, the TNC is assumed to be running already, and only the ports are
         ' opened.
         If blnAutoLaunchVara Then
-            strVaraProgramFile = FindVara()
+            ' FindVara looks for the Vara HF program; Vara FM keeps the program its setup names.
+            If strTNCname = "Vara" Then strVaraProgramFile = FindVara()
             ' FindVara's result replaces the configured path. An empty or missing file stops
             ' start-up, and the menus are re-enabled so the user can fix the setup.
             If strVaraProgramFile = "" OrElse File.Exists(strVaraProgramFile) = False Then

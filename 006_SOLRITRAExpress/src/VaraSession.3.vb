@@ -695,8 +695,17 @@ Partial Public Class VaraSession
     Private Sub mnuChannelSelection_Click(sender As System.Object, e As System.EventArgs) Handles mnuChannelSelection.Click
         If blnFormClosing Then Return
         ' The HF selector's result goes through SetChannel. The peer-to-peer selector's dialog
-        ' result is not used here.
-        If Not blnPeerToPeer Then
+        ' result is not used here. Vara FM picks from the packet selector's Vara FM channels
+        ' (frequency in kHz); a cancelled selector returns no callsign.
+        If strTNCname = "Vara FM" Then
+            Dim stcChannel As Globals.VHFChannel = New PacketSELSALORChannelSelector().ShowSelector(True)
+            If stcChannel.Callsign <> "" Then
+                txtRemoteCallsign.Text = stcChannel.Callsign
+                txtCenterFrequency.Text = Format(stcChannel.Frequency, "0.000")
+                txtBearing.Text = stcChannel.Bearing.ToString
+                txtDistance.Text = stcChannel.Range.ToString
+            End If
+        ElseIf Not blnPeerToPeer Then
             Dim objHFChannel As New HFChannelSelector
             Dim objChannel As Globals.HFChannel = objHFChannel.ShowSelector(Globals.intVara2300, Globals.intVara2300, objRadio)
             SetChannel(objChannel)

@@ -169,7 +169,8 @@ Partial Public Class VaraSession
                 ' Confirm U.S. legal frequency
                 Step_ = "U.S. check legal frequency"
 
-                If IsUSham(strMyCallsign) Then
+                ' The U.S. HF band plan does not apply to Vara FM.
+                If IsUSham(strMyCallsign) And strTNCname <> "Vara FM" Then
 
                     Dim dblDialFrequency As Double = ConvertStringToDouble(txtCenterFrequency.Text.Trim, "VaraHF 3")
                     ' For example, a current bandwidth of 2300 Hz is checked as 2320 Hz.
@@ -365,7 +366,8 @@ Partial Public Class VaraSession
         If Me Is Nothing Then Exit Sub ' Ensure that form actually exists.
         If blnFormClosing Then Exit Sub
 
-        Dim objSetup As New VaraSetup(strTNCname)
+        Dim objSetup As Form
+        If strTNCname = "Vara FM" Then objSetup = New VaraFMSetup(blnPeerToPeer) Else objSetup = New VaraSetup(strTNCname)
         If objSetup.ShowDialog = DialogResult.OK Then
             RestartSession(True)
         End If

@@ -97,7 +97,7 @@ Public Class SessionP2PTests
     End Sub
 
     ' A free port with the one above it free too, apart from the pair given.
-    Private Shared Function FreePort(Optional intTaken As Integer = 0) As Integer
+    Friend Shared Function FreePort(Optional intTaken As Integer = 0) As Integer
         Dim objRandom As New Random()
         Do
             Dim intPort As Integer = objRandom.Next(20000, 31999)
@@ -135,7 +135,7 @@ Public Class SessionP2PTests
     ' Starts TncHosts with its output kept, then the second copy with its session type opened at
     ' start; the TNC program the forms launch is a copy of the stand-in, which leaves a port that
     ' TncHosts serves to it.
-    Private Sub StartStations(strTncs As String, strSessionType As String, fncSettings As Action(Of INIFile), Optional strStandIn As String = "TncHosts")
+    Friend Sub StartStations(strTncs As String, strSessionType As String, fncSettings As Action(Of INIFile), Optional strStandIn As String = "TncHosts")
         Dim objTnc As New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, strStandIn, "bin", "Debug", strStandIn & ".exe") & """ " & strTncs) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         objTnc.EnvironmentVariables("TNCHOSTS_SERVER") = "127.0.0.1:9"
         Dim objProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start(objTnc)
@@ -160,7 +160,7 @@ Public Class SessionP2PTests
     ' Opens the session type as the main window's Start Session does and calls W2XYZ once the
     ' TNC port given has been told to listen with the command given; then the messages must have
     ' crossed and the link ended.
-    Private Sub CallSecondCopy(strSessionType As String, strListening As String)
+    Friend Sub CallSecondCopy(strSessionType As String, strListening As String)
         frmMain.cmbSessionType.Text = strSessionType
         frmMain.StartSession()
         Dim frmSession As System.Windows.Forms.Form = CType(objSession, System.Windows.Forms.Form)

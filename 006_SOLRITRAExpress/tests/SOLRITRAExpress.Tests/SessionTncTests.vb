@@ -119,7 +119,7 @@ Public Class SessionTncTests
 
     ' Opens the session type as the main window's Start Session does, waits until the form can
     ' call, and calls.
-    Private Function StartCall(strType As String) As System.Windows.Forms.Form
+    Friend Function StartCall(strType As String) As System.Windows.Forms.Form
         frmMain.cmbSessionType.Text = strType
         frmMain.StartSession()
         ' The WINMOR form is no Session; it is found among the open forms.
@@ -131,13 +131,13 @@ Public Class SessionTncTests
     End Function
 
     ' The main window was never shown; closed, it stays out of the way when a session closes.
-    Private Sub CloseSession(frmSession As System.Windows.Forms.Form)
+    Friend Sub CloseSession(frmSession As System.Windows.Forms.Form)
         frmMain.Dispose()
         frmSession.Close()
     End Sub
 
     ' The message waiting at the server comes in, the Outbox message goes out, the link ends.
-    Private Sub AssertExchange(frmSession As System.Windows.Forms.Form)
+    Friend Sub AssertExchange(frmSession As System.Windows.Forms.Form)
         Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder("SESSIONTNC01", "Inbox"), 60), "no message received")
         Assert.True(File.Exists(Path.Combine(strFolder, "mailboxes", "W1AW", strOutboxId & ".b2f")), "no message sent")
         Assert.Equal(0, objExpressDatabase.CheckPendingOutboundMessages())
@@ -146,7 +146,7 @@ Public Class SessionTncTests
     End Sub
 
     ' Starts the TNC stand-in for one kind of TNC on a free port and waits until it listens.
-    Private Function StartTncHosts(strKind As String) As Integer
+    Friend Function StartTncHosts(strKind As String) As Integer
         Dim intPort As Integer = FreePort()
         lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "TncHosts", "bin", "Debug", "TncHosts.exe") & """ " & strKind & "=" & intPort.ToString) With {.UseShellExecute = False}))
         Assert.True(WaitFor(Function()
