@@ -455,6 +455,7 @@ Public Class ExpressDatabase
                     Return
                 End If
 
+                objMessage.Unread = MessageUnread(strMessageId)
                 objGlobalDatabase.SaveMessage(objMessage, strNewFolder, True)
                 ' Deletes the personal register entry, its destination entries and its MIME file,
                 ' flushing the register when asked.
@@ -490,6 +491,7 @@ Public Class ExpressDatabase
                     Return
                 End If
 
+                objMessage.Unread = objGlobalDatabase.MessageUnread(strMessageId)
                 SaveMessage(objMessage, strNewFolder)
                 objGlobalDatabase.RemoveMessage(strMessageId, False)
                 If blnFlushRegistery Then WriteRegistryNoLock("RemoveMessage")

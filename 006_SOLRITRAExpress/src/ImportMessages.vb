@@ -164,7 +164,7 @@ Public Class ImportMessages
             ' Exceptions from here on, including Convert failures, are caught, logged and returned
             ' as the error text.
             Dim objMessage As Message = New Message(strMessageID)
-            objMessage.MIME = objXmlMsg.ValueOf("mime", "")
+            objMessage.MIME = System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("mime", ""))
             If objMessage.MIME Is Nothing OrElse objMessage.MIME = "" Then
                 Return "Missing mime block for message " & strMessageID
             End If

@@ -71,7 +71,7 @@ Public Class MergeFormVariables
             dicVar.Clear()
 
             Dim strVarName As String, strVarValue As String
-            Dim xmlMessage As XMLlib.XMLelement = New XMLlib.XMLclass().Parse(strXml)
+            Dim xmlMessage As XMLlib.XMLelement = New XMLlib.XMLclass().Parse(strXml, False)
 
             If xmlMessage Is Nothing Then Return "The form data is not correctly formed"
 

@@ -182,7 +182,7 @@ Public Class Message
             Next
 
             ' now let's get the array sized properly so that we can start inserting attachment bytes...
-            ReDim Preserve bytUncompressed(intFinalKickinBytesSize)
+            ReDim Preserve bytUncompressed(intFinalKickinBytesSize - 1)
 
             For Each att As Attachment In Attachments
                 ' Now insert a <CR><LF> and then the attachment

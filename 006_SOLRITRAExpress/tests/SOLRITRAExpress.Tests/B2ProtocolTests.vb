@@ -154,7 +154,7 @@ Public Class B2ProtocolTests
         Assert.True(objExpressDatabase.IsMIDInFolder(strMid, "Outbox"))
     End Sub
 
-    Private Shared Function FreePort() As Integer
+    Friend Shared Function FreePort() As Integer
         Dim objListener As New TcpListener(IPAddress.Loopback, 0)
         objListener.Start()
         Dim intPort As Integer = CType(objListener.LocalEndpoint, IPEndPoint).Port

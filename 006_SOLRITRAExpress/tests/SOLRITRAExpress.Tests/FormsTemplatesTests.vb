@@ -459,7 +459,7 @@ Public Class FormsTemplatesTests
     ''' Export, Next, OK, Update or Generate button, or answers a message box OK and keeps its text
     ''' in lstShown. A dialog still open after its button was pressed is closed.
     ''' </summary>
-    Private Class DialogAnswerer
+    Friend Class DialogAnswerer
         Implements IDisposable
 
         Public ReadOnly lstShown As New List(Of String)

@@ -1,0 +1,138 @@
+Imports System.Diagnostics
+Imports System.Text
+Imports System.Threading
+
+''' <summary>
+''' Messages exported and imported again, a received form, moves into and out of a global folder,
+''' and a B2 message with an attachment sent to the message server stand-in, in a fresh program
+''' folder with callsign N0CALL.
+''' </summary>
+<Collection("Globals")>
+Public Class ExportImportTests
+    Implements IDisposable
+
+    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "ExportImport" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly frmMain As Main
+
+    Public Sub New()
+        Directory.CreateDirectory(strFolder)
+        strExecutionDirectory = strFolder & "\"
+        strMyCallsign = "N0CALL"
+        strMyCallsignQualifier = ""
+        strCallSigns = "N0CALL"
+        strMyPassword = ""
+        strGlobalTemplatesDirectory = strExecutionDirectory & "Global Folders\Templates\"
+        strStandardTemplatesDirectory = strExecutionDirectory & "Standard Templates\"
+        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
+        objUsageStats = New UsageStats
+        objGlobalDatabase = New GlobalDatabase
+        objGlobalDatabase.Initialize()
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        frmMain = New Main
+        objMain = frmMain
+        frmMain.InitializeFolderLists()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        objExpressDatabase.Close()
+        objGlobalDatabase.Close()
+        frmMain.Dispose()
+        Try
+            Directory.Delete(strFolder, True)
+        Catch
+        End Try
+    End Sub
+
+    Private Shared Function NewMessage(strSubject As String, strBody As String) As Message
+        Dim objMessage As New Message
+        With objMessage
+            .MessageDate = Date.UtcNow
+            .Sender = "N0CALL"
+            .Source = "N0CALL"
+            .Subject = strSubject
+            .Body = strBody
+        End With
+        objMessage.AddAddress("W1AW")
+        Return objMessage
+    End Function
+
+    <Fact>
+    Public Sub ExportedMessageIsImportedAsItWas()
+        Dim objMessage As Message = NewMessage("Q&A <net>", "Fish & chips > <bread>")
+        Assert.True(objMessage.EncodeMime())
+        objExpressDatabase.SaveMessage(objMessage, "Inbox", False, True, False)
+        Dim strFile As String = strFolder & "/export.xml"
+        Using objAnswerer As New FormsTemplatesTests.DialogAnswerer With {.strFileName = strFile}
+            Call New ExportMessages().Export({New ExportMessage With {.strMessageId = objMessage.MessageId, .strFolderType = "Fixed", .strFolder = "Inbox"}}.ToList, True, True)
+            Call New ImportMessages().Import()
+            Assert.Contains("Number of messages imported = 1", String.Join("; ", objAnswerer.lstShown))
+        End Using
+        Dim objRead As New Message
+        Assert.True(objRead.GetMessage(objMessage.MessageId))
+        Assert.Equal("Q&A <net>", objRead.Subject)
+        Assert.Equal("Fish & chips > <bread>", objRead.Body)
+    End Sub
+
+    <Fact>
+    Public Sub ReceivedFormKeepsTheLinesOfAValue()
+        Directory.CreateDirectory(strStandardTemplatesDirectory)
+        File.WriteAllText(strStandardTemplatesDirectory & "Incident_Viewer.html", "<html><body><p>{incident}</p></body></html>")
+        Dim strXml As String = "<?xml version=""1.0""?><SOLRITRA_Express_Form><form_parameters><display_form>Incident_Viewer.html</display_form></form_parameters>" &
+            "<variables><incident>Flood at mill" & vbCrLf & "Road closed</incident></variables></SOLRITRA_Express_Form>"
+        Assert.Contains("<p>Flood at mill<br>Road closed</p>", File.ReadAllText(New MergeFormVariables().FormToHtmlFile(strXml)))
+    End Sub
+
+    <Fact>
+    Public Sub ReadMessageStaysReadInAndOutOfAGlobalFolder()
+        objGlobalDatabase.MakeGlobalFolder("Shared")
+        Dim objMessage As Message = NewMessage("Net report", "Read once")
+        objExpressDatabase.SaveMessage(objMessage, "Inbox", True, True, False)
+        objExpressDatabase.SetMessageUnread(objMessage.MessageId, False)
+
+        objExpressDatabase.ChangeFolder(objMessage.MessageId, "Shared")
+        Assert.True(objGlobalDatabase.IsMIDInFolder(objMessage.MessageId, "Shared"))
+        Assert.False(objExpressDatabase.MessageUnread(objMessage.MessageId))
+        objExpressDatabase.ChangeFolder(objMessage.MessageId, "Saved Items")
+        Assert.True(objExpressDatabase.IsMIDInFolder(objMessage.MessageId, "Saved Items"))
+        Assert.False(objExpressDatabase.MessageUnread(objMessage.MessageId))
+    End Sub
+
+    <Fact>
+    Public Sub B2MessageWithAttachmentEndsWithItsLastLine()
+        Dim strMailboxes As String = Path.Combine(strFolder, "mailboxes")
+        Directory.CreateDirectory(Path.Combine(strMailboxes, "N0CALL"))
+        Dim objMessage As Message = NewMessage("With a file", "See the file")
+        objMessage.Attachments.Add(New Attachment With {.FileName = "note.txt", .FileSize = 3, .Image = Encoding.ASCII.GetBytes("ABC")})
+        objMessage.RoutingFlag = "L"
+        objMessage.MessageServer = "TESTPO"
+        objExpressDatabase.SaveMessage(objMessage, "Outbox", True, False, False)
+
+        Dim intPort As Integer = B2ProtocolTests.FreePort()
+        Dim strServer As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe"))
+        Dim objListening As New ManualResetEvent(False)
+        Using objServer As Process = Process.Start(New ProcessStartInfo("mono", """" & strServer & """ " & intPort.ToString & " """ & strMailboxes & """") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+            AddHandler objServer.OutputDataReceived, Sub(s, e) objListening.Set()
+            objServer.BeginOutputReadLine()
+            Assert.True(objListening.WaitOne(30000), "message server stand-in did not start")
+            Try
+                Dim objStation As New TelnetStationClass(TelnetStationType.PostOffice, B2Protocol.B2SessionType.PostOffice, intPort.ToString)
+                objStation.strCallsign = "TESTPO"
+                objStation.strIPaddress = "127.0.0.1"
+                objStation.blnAutoSendMessages = True
+                Dim objTelnet As New TelnetMESHBackground(B2Protocol.B2SessionType.PostOffice)
+                Dim objSession = Tasks.Task.Run(Function() objTelnet.SendMessageToPostOffice("", objStation, False))
+                Assert.True(objSession.Wait(60000), "session did not end")
+                objTelnet.Close()
+            Finally
+                objServer.Kill()
+            End Try
+        End Using
+
+        Dim strStored As String = Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(strMailboxes, "W1AW", objMessage.MessageId & ".b2f")))
+        Assert.EndsWith(vbCrLf & "ABC" & vbCrLf, strStored, StringComparison.Ordinal)
+    End Sub
+
+End Class
