@@ -522,7 +522,7 @@ Public Class B2Protocol
                 Return SessionType.P2P
             Case B2SessionType.RadioOnly
                 Return SessionType.RadioOnly
-            Case B2SessionType.PostOffice
+            Case B2SessionType.PostOffice, B2SessionType.MESH
                 Return SessionType.PostOffice
             Case Else
                 Return SessionType.CMS

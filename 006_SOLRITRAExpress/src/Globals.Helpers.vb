@@ -183,7 +183,7 @@ Partial Public Module Globals
             Dim strFullRoot As String = Path.GetFullPath(strRoot.Replace("\"c, "/"c))
             If Not strFullRoot.EndsWith(Path.DirectorySeparatorChar) Then strFullRoot &= Path.DirectorySeparatorChar
             Dim strFull As String = Path.GetFullPath(Path.Combine(strFullRoot, strRelative.Replace("\"c, "/"c).TrimStart("/"c)))
-            If Not strFull.StartsWith(strFullRoot, StringComparison.OrdinalIgnoreCase) Then Return False
+            If Not (strFull & Path.DirectorySeparatorChar).StartsWith(strFullRoot, StringComparison.OrdinalIgnoreCase) Then Return False
             strCombined = strFull
             Return True
         Catch

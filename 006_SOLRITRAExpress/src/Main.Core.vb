@@ -811,6 +811,12 @@ Partial Public Class Main
         If blnPollTickActive Then Exit Sub
         blnPollTickActive = True
         Try
+            ' An installed update marked <restart> (Autoupdate) restarts the program into it
+            If blnAutoupdateRestart Then
+                blnAutoupdateRestart = False
+                Application.Restart()
+                Exit Try
+            End If
             If Date.UtcNow >= dttAutoSend Then StartAutomaticSend()
             If Date.UtcNow >= dttAutoSessionStart Then
                 dttAutoSessionStart = Date.MaxValue

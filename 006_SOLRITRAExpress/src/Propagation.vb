@@ -55,7 +55,7 @@ Public Class Propagation
                 intCount += 1
                 If intCount Mod 20 = 0 Then ShowStatus("Updating propagation estimates... " & intCount.ToString & " of " & strChannels.Length.ToString)
 
-                Dim intValues(,) As Integer = objPrediction.PredictPropagation(strMyGridSquare, strFields(1), dblFrequency / 1000.0, objParameters)
+                Dim intValues(,) As Integer = objPrediction.PredictPropagation(PredictionGridSquare(strMyGridSquare), PredictionGridSquare(strFields(1)), dblFrequency / 1000.0, objParameters)
                 If objPrediction.GetError() <> "" Then Continue For
                 Dim lstHours As New List(Of String)
                 For intHour As Integer = 0 To 23
@@ -81,6 +81,14 @@ Public Class Propagation
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' 003 converts six-character grid squares only: a four-character one is given as its centre
+    ''' subsquare (FN31 as FN31LL).
+    ''' </summary>
+    Public Shared Function PredictionGridSquare(strGridSquare As String) As String
+        Return If(strGridSquare.Trim.Length = 4, strGridSquare.Trim & "LL", strGridSquare)
+    End Function
 
     Private Sub ShowStatus(strText As String)
         If lblStatus Is Nothing Then Return

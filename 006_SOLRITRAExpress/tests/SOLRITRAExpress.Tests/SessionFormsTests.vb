@@ -103,7 +103,7 @@ Public Class SessionFormsTests
             .Source = strMyCallsign
             .Subject = "To the server"
             .MessageServer = strMessageServer
-            .RoutingFlag = "C"
+            .RoutingFlag = If(strMessageServer = strCMSMailServer, "C", "L")
             .Body = "Test body"
         End With
         objMessage.AddAddress("W1AW")
