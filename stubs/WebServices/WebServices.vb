@@ -1,7 +1,8 @@
 ' Stand-in for the message server's web services (an outside server that can't be had): an HTTP
 ' server on 127.0.0.1 that answers the routes the program calls with JSON, using the request and
 ' response classes of tortatra.cms.dto. Accounts, passwords, parameters, pickup stations and the
-' records posted are kept in memory for the run; update files are served from a folder it is given.
+' records posted are kept in memory for the run; update files are served from a folder it is given,
+' which also holds the gateway channels, hybrid stations and inquiry catalog it lists.
 ' Start: mono WebServices.exe [port, default 8085] [update folder]
 Imports System.IO
 Imports System.Net
@@ -150,12 +151,25 @@ Public Module WebServices
                 lstParams.Add(New ParamRecord With {.Timestamp = Date.UtcNow, .Callsign = Key(objRequest.Callsign), .Param = objRequest.Param, .Value = objRequest.Value})
                 objResponse = New RadioNetworkParamsAddResponse
             Case "/mps/add"
-                Dim objRequest = Read(Of MessagePickupStationAdd)(strBody)
+                Dim objRequest = Read(Of MessagePickupStationAdd)(objContext, strBody)
+                lstMPS.RemoveAll(Function(m) m.Callsign = Key(objRequest.Callsign) AndAlso m.MpsCallsign = Key(objRequest.MpsCallsign))
                 lstMPS.Add(New MessagePickupStationRecord With {.Timestamp = Date.UtcNow, .Callsign = Key(objRequest.Callsign), .MpsCallsign = Key(objRequest.MpsCallsign)})
                 objResponse = New MessagePickupStationAddResponse
             Case "/mps/get"
                 Dim strCallsign As String = Key(Read(Of MessagePickupStationGet)(strBody).Callsign)
                 objResponse = New MessagePickupStationGetResponse With {.MpsList = lstMPS.Where(Function(m) m.Callsign = strCallsign).ToList}
+            Case "/mps/list"
+                objResponse = New MessagePickupStationListResponse With {.MpsList = lstMPS.ToList}
+            Case "/mps/delete"
+                Dim strCallsign As String = Key(Read(Of MessagePickupStationDelete)(objContext, strBody).Callsign)
+                lstMPS.RemoveAll(Function(m) m.Callsign = strCallsign)
+                objResponse = New MessagePickupStationDeleteResponse
+            Case "/hybirdStation/list"
+                objResponse = New HybridStationListResponse With {.HybirdList = ReadRecords("hybrid.txt").Select(Function(f) New HybirdRecord With {
+                    .Callsign = f(0), .AutomaticForwarding = CBool(f(1)), .ManualForwarding = CBool(f(2))}).ToList}
+            Case "/inquiries/catalog"
+                objResponse = New InquiriesCatalogResponse With {.Inquiries = ReadRecords("catalog.txt").Select(Function(f) New InquiryRecord With {
+                    .Category = f(0), .InquiryId = f(1), .Subject = f(2), .SizeEstimate = CInt(f(3)), .Timestamp = Date.Parse(f(4))}).ToList}
             Case "/session/add"
                 lstSessions.Add(Read(Of SessionRecordAdd)(strBody))
                 objResponse = New SessionRecordAddResponse
@@ -205,6 +219,23 @@ Public Module WebServices
         objContext.Response.ContentType = "application/json"
         objContext.Response.OutputStream.Write(bytReply, 0, bytReply.Length)
     End Sub
+
+    ' The fields of the lines of a file of the update folder (hybrid.txt: Callsign|Automatic forwarding|Manual forwarding, True or
+    ' False; catalog.txt: Category|Inquiry id|Subject|Size estimate|Date), none if it is missing
+    Private Function ReadRecords(strName As String) As IEnumerable(Of String())
+        Dim strFile As String = Path.Combine(strUpdateFolder, strName)
+        Return If(File.Exists(strFile), File.ReadAllLines(strFile), New String() {}).Where(Function(l) l.Trim <> "").Select(Function(l) l.Split("|"c))
+    End Function
+
+    ' A request from its JSON body, or from the query string of a GET (each property of the request by its name, in any case)
+    Private Function Read(Of T As New)(objContext As HttpListenerContext, strBody As String) As T
+        If strBody <> "" Then Return Read(Of T)(strBody)
+        Dim objRequest As New T
+        For Each objProperty In GetType(T).GetProperties.Where(Function(p) objContext.Request.QueryString(p.Name) IsNot Nothing)
+            objProperty.SetValue(objRequest, objContext.Request.QueryString(objProperty.Name))
+        Next
+        Return objRequest
+    End Function
 
     Private Function Read(Of T)(strJson As String) As T
         Using objStream As New MemoryStream(Encoding.UTF8.GetBytes(strJson))
