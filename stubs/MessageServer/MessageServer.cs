@@ -78,11 +78,11 @@ static class MessageServer
 
     class Session
     {
-        readonly Stream s;
+        readonly Stream s, raw;   // reads buffered, writes straight through, so a write never meets buffered input
         string user = "";
-        public Session(Stream stream) { s = new BufferedStream(stream); }
+        public Session(Stream stream) { raw = stream; s = new BufferedStream(stream); }
 
-        void Send(string text) { byte[] b = Latin1.GetBytes(text); s.Write(b, 0, b.Length); s.Flush(); Console.Write(text.Replace("\r", "\n")); }
+        void Send(string text) { byte[] b = Latin1.GetBytes(text); raw.Write(b, 0, b.Length); raw.Flush(); Console.Write(text.Replace("\r", "\n")); }
 
         int Byte() { int b = s.ReadByte(); if (b < 0) throw new EndOfStreamException("link dropped"); return b; }
 
@@ -211,7 +211,7 @@ static class MessageServer
             {
                 char a = i < answer.Length ? answer[i] : '=';
                 if (a == '+' || a == '-') pending.Add(files[i]);
-                if (a == '+') { s.Write(blocks[i], 0, blocks[i].Length); s.Flush(); Console.WriteLine(">> " + blocks[i].Length + " bytes of " + files[i]); }
+                if (a == '+') { raw.Write(blocks[i], 0, blocks[i].Length); raw.Flush(); Console.WriteLine(">> " + blocks[i].Length + " bytes of " + files[i]); }
             }
             return true;
         }
