@@ -108,17 +108,20 @@ Partial Public Module Globals
         Return ""
     End Function
 
-    ' Rewrites SELSALOR Catalog.txt ("category|inquiry id|subject|size" a line) from the server's inquiry catalog; returns "" or the error
+    ' Rewrites SELSALOR Catalog.txt (the CATEGORY line, then category, inquiry id, subject, size and date in the fixed
+    ' columns the catalog dialog reads, as the catalog update by radio writes it) from the server's inquiry catalog; returns "" or the error
     Public Function UpdateCatalogListViaInternet() As String
         Dim strError As String = ""
         Dim objAnswer As JObject = WebServiceQuery("/inquiries/catalog?format=json&key=" & QueryValue(strWebServiceKey), strError)
         If objAnswer Is Nothing Then Return "Unable to get the catalog: " & strError
-        Dim sbdCatalog As New Text.StringBuilder
+        Dim strColumns As String = "{0,-12} {1,-16}{2,-62}{3,8}{4,-10}"
+        Dim sbdCatalog As New Text.StringBuilder(String.Format(strColumns, "CATEGORY", "INQUIRY", "DESCRIPTION", "SIZE", "DATE") & vbCrLf)
         For Each objRecord As JToken In If(objAnswer("Inquiries"), New JArray)
-            sbdCatalog.Append(CStr(objRecord("Category")) & "|" & CStr(objRecord("InquiryId")) & "|" & CStr(objRecord("Subject")) & "|" & CStr(objRecord("SizeEstimate")) & vbCrLf)
+            sbdCatalog.Append(String.Format(strColumns, Left(CStr(objRecord("Category")), 12), Left(CStr(objRecord("InquiryId")), 16), Left(CStr(objRecord("Subject")), 62),
+                CStr(objRecord("SizeEstimate")), CDate(objRecord("Timestamp")).ToString("yyyy/MM/dd")) & vbCrLf)
         Next
         Dim strCatalog As String = ""
-        strError = CleanCatalogFile(sbdCatalog.ToString, strCatalog, 0, 0)
+        strError = CleanCatalogUpdateMessage(sbdCatalog.ToString, strCatalog, 0, 0)
         If strError <> "" Then Return strError
         Try
             File.WriteAllText(strDataDirectory & "SELSALOR Catalog.txt", strCatalog)
