@@ -419,7 +419,7 @@ Public Class FormsTemplatesTests
     End Sub
 
     ' Starts the web-services stand-in on a free port with its update folder and points the program at it
-    Private Shared Function StartWebServices(strUpdateFolder As String) As Process
+    Friend Shared Function StartWebServices(strUpdateFolder As String) As Process
         Dim intPort As Integer = FreePort()
         Dim strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
         Dim objServer As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, "WebServices", "bin", "Debug", "WebServices.exe") & """ " & intPort.ToString & " """ & strUpdateFolder & """") With {.UseShellExecute = False})
@@ -459,7 +459,7 @@ Public Class FormsTemplatesTests
     ''' Export, Next, OK, Update or Generate button, or answers a message box OK and keeps its text
     ''' in lstShown. A dialog still open after its button was pressed is closed.
     ''' </summary>
-    Private Class DialogAnswerer
+    Friend Class DialogAnswerer
         Implements IDisposable
 
         Public ReadOnly lstShown As New List(Of String)
