@@ -114,7 +114,7 @@ Partial Public Module Globals
         Dim strError As String = ""
         Dim objAnswer As JObject = WebServiceQuery("/inquiries/catalog?format=json&key=" & QueryValue(strWebServiceKey), strError)
         If objAnswer Is Nothing Then Return "Unable to get the catalog: " & strError
-        Dim strColumns As String = "{0,-12} {1,-16}{2,-62}{3,8}{4,-10}"
+        Dim strColumns As String = "{0,-12} {1,-16}{2,-62}{3,-8}{4,-10}"
         Dim sbdCatalog As New Text.StringBuilder(String.Format(strColumns, "CATEGORY", "INQUIRY", "DESCRIPTION", "SIZE", "DATE") & vbCrLf)
         For Each objRecord As JToken In If(objAnswer("Inquiries"), New JArray)
             sbdCatalog.Append(String.Format(strColumns, Left(CStr(objRecord("Category")), 12), Left(CStr(objRecord("InquiryId")), 16), Left(CStr(objRecord("Subject")), 62),
