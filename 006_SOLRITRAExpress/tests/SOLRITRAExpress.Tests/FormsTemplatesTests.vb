@@ -419,7 +419,7 @@ Public Class FormsTemplatesTests
     End Sub
 
     ' Starts the web-services stand-in on a free port with its update folder and points the program at it
-    Private Shared Function StartWebServices(strUpdateFolder As String) As Process
+    Friend Shared Function StartWebServices(strUpdateFolder As String) As Process
         Dim intPort As Integer = FreePort()
         Dim strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
         Dim objServer As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, "WebServices", "bin", "Debug", "WebServices.exe") & """ " & intPort.ToString & " """ & strUpdateFolder & """") With {.UseShellExecute = False})
