@@ -231,7 +231,7 @@ Public Class B2Protocol
     End Sub
 
     Public Sub B2OnDisconnected()
-        If enmState = B2State.Receiving Then RaiseEvent B2TransferBinary(False)
+        If enmState = B2State.Receiving Or lstAwaitingAck.Count > 0 Then RaiseEvent B2TransferBinary(False)
         If blnConnected Then RaiseEvent B2Log("*** B2 session ended after " & SessionTime.ToString & " s: " &
             intMessagesSent.ToString & " sent, " & intMessagesReceived.ToString & " received")
         If intMessagesSent > 0 AndAlso objMain IsNot Nothing AndAlso objMain.IsHandleCreated Then objMain.UpdateFolder("", "Outbox")
@@ -412,14 +412,15 @@ Public Class B2Protocol
                 lstAwaitingAck.Add(objMessage)
             Next
             RaiseEvent B2SendingBinary(False)
-            RaiseEvent B2TransferBinary(False)
             RaiseEvent B2MsgTransfer(0, Globals.MsgTransferState.Idle)
             If blnRadio Then RaiseEvent B2ForceIRR()
         End If
     End Sub
 
     Private Sub ConfirmSent()
-        ' The remote side's next command shows it took the messages sent before it.
+        ' The remote side's next command shows it took the messages sent before it: the TNC has
+        ' echoed the binary blocks by then, and the binary transfer ends.
+        If lstAwaitingAck.Count > 0 Then RaiseEvent B2TransferBinary(False)
         For Each objMessage As Message In lstAwaitingAck
             objExpressDatabase.ChangeFolder(objMessage.MessageId, "Sent Items")
             objExpressDatabase.SetMessageEvent(objMessage, objMessage.MessageId, "Sent", Date.UtcNow, intFrequency)

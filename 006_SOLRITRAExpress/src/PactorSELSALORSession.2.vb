@@ -663,6 +663,13 @@ Partial Public Class PactorSELSALORSession
         Log(strText)
     End Sub
 
+    ''' <summary>
+    ''' While a binary transfer runs the echo of the sent blocks stays out of the session log.
+    ''' </summary>
+    Private Sub OnB2TransferBinary(blnValue As Boolean) Handles objB2Protocol.B2TransferBinary
+        blnBinaryTransfer = blnValue
+    End Sub
+
     Private Sub OnCheckTNCLinkDirection() Handles objTNC.CheckTNCLinkDirection
         If Me.InvokeRequired Then
             RunOnUiThread(New MethodInvoker(AddressOf OnCheckTNCLinkDirection))

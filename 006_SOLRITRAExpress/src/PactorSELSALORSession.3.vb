@@ -507,6 +507,34 @@ Partial Public Class PactorSELSALORSession
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Leaving the centre frequency shows it with three decimals; text that is no number becomes 0.000.
+    ''' </summary>
+    Private Sub txtCenterFrequency_Leave(sender As Object, e As EventArgs) Handles txtCenterFrequency.Leave
+        If Not IsNumeric(txtCenterFrequency.Text) Then
+            txtCenterFrequency.Text = "0"
+        End If
+        txtCenterFrequency.Text = Format(ConvertStringToDouble(txtCenterFrequency.Text, "PactorSELSALOR 5"), "0.000")
+    End Sub
+
+    ''' <summary>
+    ''' A centre frequency typed from 1800 kHz up to 450 MHz sets the dial, the centre minus the
+    ''' radio offset, and tunes B2Protocol and the radio; below that the dial is cleared. A favourite
+    ''' being applied tunes itself.
+    ''' </summary>
+    Private Sub txtCenterFrequency_TextChanged(sender As Object, e As EventArgs) Handles txtCenterFrequency.TextChanged
+        If blnFormClosing OrElse blnSelectingFavoriteChannel Then Exit Sub
+        Dim strCenterFreq As String = txtCenterFrequency.Text.Trim
+        If KHzToHz(strCenterFreq) < 1800000 Then
+            txtDialFrequency.Clear()
+        ElseIf KHzToHz(strCenterFreq) < 450000000 And objRadio IsNot Nothing Then
+            txtDialFrequency.Text = Format((KHzToHz(strCenterFreq) / 1000) - (objRadio.GetOffset / 1000), "0.000")
+            If objB2Protocol IsNot Nothing Then objB2Protocol.SetFrequency(txtCenterFrequency.Text)
+            objRadio.SetFrequency(KHzToHz(strCenterFreq), "", True, 0)
+            objRadio.USBMod = False
+        End If
+    End Sub
+
     Private Sub cmbFavoriteChannels_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbFavoriteChannels.SelectedIndexChanged
         SelectFavoriteChannel()
     End Sub

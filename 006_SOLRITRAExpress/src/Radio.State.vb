@@ -162,11 +162,37 @@ Partial Public Class Radio
     End Sub
 
     ''' <summary>
-    ''' The Micom frame format is not in the program, so a Micom radio is tuned by hand: this only
-    ''' logs the dial frequency the session wants.
+    ''' The Micom frame format is not in the program, so a Micom radio is tuned by hand: this logs
+    ''' the dial frequency the session wants, then waits for the radio's acknowledgement (SizeofACK
+    ''' bytes collected in bytMicomRcv) until MiTimer pops, and logs whether the radio answered.
     ''' </summary>
     Private Sub ProcessMicom(intHertz As Integer)
         RadioLog("Micom radio: set dial frequency by hand to " & ((intHertz - intOffset) / 1000).ToString("0.000") & " kHz")
+        SyncLock objMiTimerLock
+            If intMiTimerClosing = 1 Then Exit Sub
+            If MiTimer Is Nothing Then MiTimer = New System.Timers.Timer(1000) With {.AutoReset = False}
+            intMicomRcvIndex = 0
+            Timer2Popped = False
+            MiTimer.Stop()
+            MiTimer.Start()
+        End SyncLock
+        Do While Not Timer2Popped AndAlso intMicomRcvIndex < SizeofACK
+            Application.DoEvents()
+            Threading.Thread.Sleep(15)
+        Loop
+        If intMicomRcvIndex >= SizeofACK Then
+            RadioLog("Micom radio acknowledged")
+        Else
+            RadioLog("Micom radio did not answer")
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Ends the wait for a Micom acknowledgement; once the radio is closing it does nothing.
+    ''' </summary>
+    Private Sub MiTimer_Elapsed(sender As Object, e As System.Timers.ElapsedEventArgs) Handles MiTimer.Elapsed
+        If Threading.Interlocked.CompareExchange(intMiTimerClosing, 0, 0) = 1 Then Exit Sub
+        Timer2Popped = True
     End Sub
 
 End Class

@@ -216,6 +216,160 @@ Partial Public Class TwArdopSession
         blnRecomputeFavoritePaths = False
     End Sub
 
+    Private Sub cmbFavoriteChannels_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbFavoriteChannels.SelectedIndexChanged
+        If blnFavoritesInitialized Then SelectFavoriteChannel()
+    End Sub
+
+    Private Sub btnSelectFavorite_Click(sender As Object, e As EventArgs) Handles btnSelectFavorite.Click
+        If blnFormClosing Then Exit Sub
+        SelectFavoriteChannel()
+    End Sub
+
+    ''' <summary>
+    ''' Puts the callsign and centre frequency shown, with the channel bandwidth and the path
+    ''' quality, at the top of the favourites once confirmed, and rewrites the favourites file.
+    ''' </summary>
+    Private Sub btnAddToFavorites_Click(sender As Object, e As EventArgs) Handles btnAddToFavorites.Click
+        If blnFormClosing Then Exit Sub
+        Dim strCallsign As String = txtRemoteCallsign.Text
+        Dim strFrequency As String = txtCenterFrequency.Text
+        If strCallsign <> "" And strFrequency <> "" Then
+            Dim strChannel As String = FormatFavoriteChannel(strCallsign, strFrequency, intChannelBandwidth, LookupChannelPathQuality(strCallsign, strFrequency), "", "")
+            If CheckFavoriteEntry(cmbFavoriteChannels, strChannel) = False Then
+                If MessageBox.Show("Add " & StripPathQuality(strChannel) & " to favorites?", "Confirm adding favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
+                    cmbFavoriteChannels.Items.Insert(0, strChannel)
+                End If
+                cmbFavoriteChannels.Text = strChannel
+                StoreFavoriteChannelList()
+            Else
+                MessageBox.Show("You already have an entry for this channel in your favorites list")
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Removes the favourite shown once confirmed, applies the first one left and rewrites the file.
+    ''' </summary>
+    Private Sub btnRemoveFromFavorites_Click(sender As Object, e As EventArgs) Handles btnRemoveFromFavorites.Click
+        If blnFormClosing Then Exit Sub
+        If cmbFavoriteChannels.Items.Count = 0 Then Exit Sub
+        Dim strChannel As String = cmbFavoriteChannels.Text
+        If strChannel = "" Then Exit Sub
+        If MessageBox.Show("Remove " & StripPathQuality(strChannel) & " from favorites?", "Confirm removing favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
+            cmbFavoriteChannels.Items.Remove(cmbFavoriteChannels.SelectedItem)
+            If cmbFavoriteChannels.Items.Count > 0 Then
+                cmbFavoriteChannels.Text = cmbFavoriteChannels.Items(0).ToString
+                SelectFavoriteChannel()
+            Else
+                cmbFavoriteChannels.Text = ""
+            End If
+            StoreFavoriteChannelList()
+        End If
+    End Sub
+
+    Private Sub StoreFavoriteChannelList()
+        If blnPeerToPeer Then
+            StoreFavorites(cmbFavoriteChannels, "Ardop P2P Favorites.dat")
+        Else
+            StoreFavorites(cmbFavoriteChannels, "Ardop SELSALOR Favorites.dat")
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Applies the favourite in the combo box: its bandwidth when the TNC supports it, then the
+    ''' callsign, centre and dial frequency, bearing and quality, and tunes B2Protocol and the radio.
+    ''' </summary>
+    Private Sub SelectFavoriteChannel()
+        Dim strCallsign As String = "", strCenterFrequency As String = ""
+        Dim strRadioOne As String = "", strRadioTwo As String = ""
+        Dim intFavoriteBandwidth As Integer, intPathQuality As Integer
+        If cmbFavoriteChannels.Items.Count = 0 Or cmbFavoriteChannels.Text = "" Then Exit Sub
+        ParseFavoriteChannel(cmbFavoriteChannels.Text, strCallsign, strCenterFrequency, intFavoriteBandwidth, intPathQuality, strRadioOne, strRadioTwo)
+        If IsSupportedArdopBandwidth(intFavoriteBandwidth) Then
+            intChannelBandwidth = intFavoriteBandwidth
+            SendArdopBandwidthCommand(intChannelBandwidth)
+        End If
+        UpdateBandwidthControls()
+        txtRemoteCallsign.Text = strCallsign
+        blnSelectingFavoriteChannel = True
+        Try
+            txtCenterFrequency.Text = strCenterFrequency
+        Finally
+            blnSelectingFavoriteChannel = False
+        End Try
+        txtDialFrequency.Text = Format(ConvertStringToDouble(txtCenterFrequency.Text, "") - 1.5, "0.000")
+        txtBearing.Text = LookupChannelBearing(strCallsign)
+        SetPathQuality(intPathQuality)
+        If KHzToHz(txtCenterFrequency.Text) > 0 Then
+            If objB2Protocol IsNot Nothing Then objB2Protocol.SetFrequency(txtCenterFrequency.Text)
+            If objRadio IsNot Nothing Then
+                objRadio.SetFrequency(KHzToHz(txtCenterFrequency.Text), "", True, 0)
+                objRadio.USBMod = False
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Shows a path quality in its colours; a negative (unknown) quality empties the box.
+    ''' </summary>
+    Private Sub SetPathQuality(intQuality As Integer)
+        If intQuality >= 0 Then
+            txtQuality.Text = FormatPathQuality(intQuality)
+            txtQuality.ForeColor = SelectQualityForegroundColor(intQuality)
+            txtQuality.BackColor = SelectQualityBackgroundColor(intQuality)
+        Else
+            txtQuality.Text = ""
+            txtQuality.ForeColor = Color.Black
+            txtQuality.BackColor = Color.White
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Leaving the centre frequency shows it with three decimals; text that is no number becomes 0.000.
+    ''' </summary>
+    Private Sub txtCenterFrequency_Leave(sender As Object, e As EventArgs) Handles txtCenterFrequency.Leave
+        If Not IsNumeric(txtCenterFrequency.Text) Then txtCenterFrequency.Text = "0"
+        txtCenterFrequency.Text = Format(ConvertStringToDouble(txtCenterFrequency.Text, ""), "0.000")
+    End Sub
+
+    ''' <summary>
+    ''' A centre frequency typed from 1.8 MHz up to 450 MHz sets the dial 1.5 kHz lower and tunes
+    ''' B2Protocol and the radio; below that the dial is cleared. A favourite being applied tunes itself.
+    ''' </summary>
+    Private Sub txtCenterFrequency_TextChanged(sender As Object, e As EventArgs) Handles txtCenterFrequency.TextChanged
+        If blnSelectingFavoriteChannel Then Exit Sub
+        Dim strCenterFreq As String = txtCenterFrequency.Text.Trim
+        If KHzToHz(strCenterFreq) < 1800000 Then
+            txtDialFrequency.Clear()
+        ElseIf KHzToHz(strCenterFreq) < 450000000 Then
+            txtDialFrequency.Text = Format((KHzToHz(strCenterFreq) / 1000) - 1.5, "0.000")
+            If objB2Protocol IsNot Nothing Then objB2Protocol.SetFrequency(txtCenterFrequency.Text)
+            If objRadio IsNot Nothing Then
+                objRadio.SetFrequency(KHzToHz(strCenterFreq), "", True, 0)
+                objRadio.USBMod = False
+            End If
+        End If
+    End Sub
+
+    Private Sub txtDialFrequency_Click(sender As Object, e As EventArgs) Handles txtDialFrequency.Click
+        If blnFormClosing Then Exit Sub
+        txtCenterFrequency.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Leaving the callsign looks up its bearing and empties the quality, which was the last station's.
+    ''' </summary>
+    Private Sub txtRemoteCallsign_Leave(sender As Object, e As EventArgs) Handles txtRemoteCallsign.Leave
+        txtBearing.Text = LookupChannelBearing(txtRemoteCallsign.Text)
+        SetPathQuality(-1)
+    End Sub
+
+    Private Sub mnuBestChannelSetup_Click(sender As Object, e As EventArgs) Handles mnuBestChannelSetup.Click
+        If blnFormClosing Then Exit Sub
+        Dim objSetup As New BestChannelSetup("ARDOP")
+        If objSetup.ShowDialog() = DialogResult.OK Then LoadBestChannels()
+    End Sub
+
     ''' <summary>
     ''' Runs on the form's thread every 100 ms: polls the TNC in host mode, enables Start once the
     ''' TNC is ready, sends a scheduled disconnect, advances the best-channel scan, and hands the

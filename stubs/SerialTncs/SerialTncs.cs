@@ -196,8 +196,9 @@ class ScsTnc
     bool connected;
     static readonly List<ScsTnc> tncs = new List<ScsTnc>();
     ScsTnc peer;
-    // What the host fetches with G on channel 31: link messages first, then received data, then
-    // the echo of the data it sent.
+    // What the host fetches with G on channel 31: the echo of the data it sent first (a PTC reports
+    // sent data before the answer to it, or the end of the link, can arrive), then link messages,
+    // then received data.
     readonly Queue<string> messages = new Queue<string>();
     readonly Queue<byte[]> received = new Queue<byte[]>();
     readonly Queue<byte[]> echoes = new Queue<byte[]>();
@@ -391,9 +392,9 @@ class ScsTnc
         {
             lock (messages)
             {
+                if (echoes.Count > 0) { Reply(channel, 8, echoes.Dequeue()); return; }
                 if (messages.Count > 0) { Reply(channel, 3, "(" + channel + ") " + messages.Dequeue()); return; }
                 if (received.Count > 0) { Reply(channel, 7, received.Dequeue()); return; }
-                if (echoes.Count > 0) { Reply(channel, 8, echoes.Dequeue()); return; }
             }
             Reply(channel, 0, "");
         }
