@@ -181,18 +181,83 @@ class ServerLink
     public void Close() { client.Close(); }
 }
 
-// The SCS PTC over TCP.
-class ScsTnc
+// What the four TNCs share: the host's connection, read a byte at a time in command or in host
+// mode, its MYCALL and the one link to the remote station.
+abstract class SerialTnc
 {
+    protected readonly string Name;
     readonly TcpClient host;
     readonly Stream stream;
-    bool hostMode, crc, pac, escape, lastFF;
+    protected bool hostMode;
+    protected string myCall = "";
+    protected readonly StringBuilder line = new StringBuilder();
+    protected readonly List<byte> frame = new List<byte>();
+    protected ServerLink link;
+
+    protected SerialTnc(string name, TcpClient host)
+    {
+        Name = name;
+        this.host = host;
+        stream = host.GetStream();
+        SerialTncs.Log(name + " host connected");
+    }
+
+    public void Run()
+    {
+        var buffer = new byte[4096];
+        try
+        {
+            int n;
+            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
+                for (int i = 0; i < n; i++) Byte(buffer[i]);
+        }
+        catch (Exception) { }
+        SerialTncs.Log(Name + " host closed the port");
+        Closed();
+        Hangup(false);
+        host.Close();
+    }
+
+    protected virtual void Byte(byte b)
+    {
+        if (hostMode) HostByte(b); else TextByte(b);
+    }
+
+    protected abstract void TextByte(byte b);
+    protected abstract void HostByte(byte b);
+    protected virtual void Closed() { }
+    protected abstract void Hangup(bool report);
+
+    protected void Write(byte[] data)
+    {
+        lock (stream)
+        {
+            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
+        }
+    }
+
+    // A command line: the printable bytes until one of the end bytes; at its end the line, trimmed,
+    // else null.
+    protected string Line(byte b, string ends)
+    {
+        if (ends.IndexOf((char)b) < 0)
+        {
+            if (b >= 32 && b < 127) line.Append((char)b);
+            return null;
+        }
+        string text = line.ToString().Trim();
+        line.Length = 0;
+        return text;
+    }
+}
+
+// The SCS PTC over TCP.
+class ScsTnc : SerialTnc
+{
+    bool crc, pac, escape, lastFF;
     readonly bool doubledFF;
-    string myCall = "", remoteCall = "";
-    readonly StringBuilder line = new StringBuilder();
-    readonly List<byte> frame = new List<byte>();
+    string remoteCall = "";
     bool stuffed;
-    ServerLink link;
     bool connected;
     static readonly List<ScsTnc> tncs = new List<ScsTnc>();
     ScsTnc peer;
@@ -203,48 +268,28 @@ class ScsTnc
     readonly Queue<byte[]> received = new Queue<byte[]>();
     readonly Queue<byte[]> echoes = new Queue<byte[]>();
 
-    public ScsTnc(TcpClient host, bool doubledFF)
+    public ScsTnc(TcpClient host, bool doubledFF) : base("SCS", host)
     {
-        this.host = host;
         this.doubledFF = doubledFF;
-        stream = host.GetStream();
         lock (tncs) tncs.Add(this);
-        SerialTncs.Log("SCS host connected");
     }
 
-    public void Run()
+    protected override void Byte(byte b)
     {
-        var buffer = new byte[4096];
-        try
-        {
-            int n;
-            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
-                for (int i = 0; i < n; i++)
-                {
-                    // Over TCP a doubled FF is one FF.
-                    if (buffer[i] == 0xFF && lastFF && crc && doubledFF) { lastFF = false; continue; }
-                    lastFF = buffer[i] == 0xFF;
-                    if (hostMode) HostByte(buffer[i]); else TextByte(buffer[i]);
-                }
-        }
-        catch (Exception) { }
-        SerialTncs.Log("SCS host closed the port");
+        // Over TCP a doubled FF is one FF.
+        if (b == 0xFF && lastFF && crc && doubledFF) { lastFF = false; return; }
+        lastFF = b == 0xFF;
+        base.Byte(b);
+    }
+
+    protected override void Closed()
+    {
         lock (tncs) tncs.Remove(this);
-        Hangup(false);
-        host.Close();
-    }
-
-    void Write(byte[] data)
-    {
-        lock (stream)
-        {
-            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
-        }
     }
 
     // Command mode: every line gets the prompt, but for a line after ESC (a command of the packet
     // terminal); JHOST4 or JHOST1 starts host mode.
-    void TextByte(byte b)
+    protected override void TextByte(byte b)
     {
         if (b == 27)
         {
@@ -252,13 +297,8 @@ class ScsTnc
             escape = true;
             return;
         }
-        if (b != 13)
-        {
-            if (b >= 32 && b < 127) line.Append((char)b);
-            return;
-        }
-        string text = line.ToString().Trim();
-        line.Length = 0;
+        string text = Line(b, "\r");
+        if (text == null) return;
         bool prompt = !escape;
         escape = false;
         SerialTncs.Log("SCS < " + text);
@@ -278,7 +318,7 @@ class ScsTnc
 
     // Host mode: AA AA, then channel, code, length and length+1 bytes, then the CRC; after the
     // header an AA is followed by a stuffed 00.
-    void HostByte(byte b)
+    protected override void HostByte(byte b)
     {
         if (!crc)
         {
@@ -463,7 +503,7 @@ class ScsTnc
     }
 
     // Ends the link (a linked peer hears of it too); the host hears of it with its next G.
-    void Hangup(bool report)
+    protected override void Hangup(bool report)
     {
         ServerLink l = link;
         ScsTnc p = peer;
@@ -482,59 +522,20 @@ class ScsTnc
 }
 
 // The Kantronics TNC in host mode.
-class KantronicsTnc
+class KantronicsTnc : SerialTnc
 {
     const byte FEND = 0xC0, FESC = 0xDB, TFEND = 0xDC, TFESC = 0xDD;
-    readonly TcpClient host;
-    readonly Stream stream;
-    bool hostMode, hostInterface;
-    readonly StringBuilder line = new StringBuilder();
-    readonly List<byte> frame = new List<byte>();
-    ServerLink link;
-    string myCall = "";
+    bool hostInterface;
 
-    public KantronicsTnc(TcpClient host)
-    {
-        this.host = host;
-        stream = host.GetStream();
-        SerialTncs.Log("Kantronics host connected");
-    }
-
-    public void Run()
-    {
-        var buffer = new byte[4096];
-        try
-        {
-            int n;
-            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
-                for (int i = 0; i < n; i++)
-                    if (hostMode) HostByte(buffer[i]); else TextByte(buffer[i]);
-        }
-        catch (Exception) { }
-        SerialTncs.Log("Kantronics host closed the port");
-        Hangup(false);
-        host.Close();
-    }
-
-    void Write(byte[] data)
-    {
-        lock (stream)
-        {
-            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
-        }
-    }
+    public KantronicsTnc(TcpClient host) : base("Kantronics", host) { }
 
     // Command mode: each line (or the autobaud *) gets the prompt; RESET after INTFACE HOST comes
     // back in host mode, shown by two FENDs.
-    void TextByte(byte b)
+    protected override void TextByte(byte b)
     {
-        if (b != 13 && b != '*')
-        {
-            if (b >= 32 && b < 127) line.Append((char)b);
-            return;
-        }
-        string text = line.ToString().Trim().ToUpperInvariant();
-        line.Length = 0;
+        string text = Line(b, "\r*");
+        if (text == null) return;
+        text = text.ToUpperInvariant();
         SerialTncs.Log("Kantronics < " + text);
         string[] words = text.Split(' ');
         if (words[0] == "MYCALL" && words.Length > 1) myCall = words[1];
@@ -548,7 +549,7 @@ class KantronicsTnc
         else Write(SerialTncs.Latin1.GetBytes("\r\ncmd:"));
     }
 
-    void HostByte(byte b)
+    protected override void HostByte(byte b)
     {
         if (b != FEND) { frame.Add(b); return; }
         if (frame.Count == 0) return;
@@ -640,7 +641,7 @@ class KantronicsTnc
         });
     }
 
-    void Hangup(bool report)
+    protected override void Hangup(bool report)
     {
         ServerLink l = link;
         link = null;
@@ -651,58 +652,19 @@ class KantronicsTnc
 }
 
 // The AEA/Timewave TNC in host mode.
-class TimewaveTnc
+class TimewaveTnc : SerialTnc
 {
     const byte SOH = 0x01, DLE = 0x10, ETB = 0x17;
-    readonly TcpClient host;
-    readonly Stream stream;
-    bool hostMode, escaped, inFrame;
-    readonly StringBuilder line = new StringBuilder();
-    readonly List<byte> frame = new List<byte>();
-    ServerLink link;
-    string myCall = "";
+    bool escaped, inFrame;
 
-    public TimewaveTnc(TcpClient host)
-    {
-        this.host = host;
-        stream = host.GetStream();
-        SerialTncs.Log("Timewave host connected");
-    }
-
-    public void Run()
-    {
-        var buffer = new byte[4096];
-        try
-        {
-            int n;
-            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
-                for (int i = 0; i < n; i++)
-                    if (hostMode) HostByte(buffer[i]); else TextByte(buffer[i]);
-        }
-        catch (Exception) { }
-        SerialTncs.Log("Timewave host closed the port");
-        Hangup(false);
-        host.Close();
-    }
-
-    void Write(byte[] data)
-    {
-        lock (stream)
-        {
-            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
-        }
-    }
+    public TimewaveTnc(TcpClient host) : base("Timewave", host) { }
 
     // Command mode: each line, the autobaud * and Ctrl-C get the prompt; HOST ON starts host mode.
-    void TextByte(byte b)
+    protected override void TextByte(byte b)
     {
-        if (b != 13 && b != '*' && b != 3)
-        {
-            if (b >= 32 && b < 127) line.Append((char)b);
-            return;
-        }
-        string text = line.ToString().Trim().ToUpperInvariant();
-        line.Length = 0;
+        string text = Line(b, "\r*\x03");
+        if (text == null) return;
+        text = text.ToUpperInvariant();
         SerialTncs.Log("Timewave < " + text);
         string[] words = text.Split(' ');
         if (words[0] == "MYCALL" && words.Length > 1) myCall = words[1];
@@ -715,7 +677,7 @@ class TimewaveTnc
         Write(SerialTncs.Latin1.GetBytes("\r\ncmd:"));
     }
 
-    void HostByte(byte b)
+    protected override void HostByte(byte b)
     {
         if (!escaped && b == DLE) { escaped = true; return; }
         if (!escaped && b == SOH) { inFrame = true; frame.Clear(); return; }
@@ -810,7 +772,7 @@ class TimewaveTnc
         });
     }
 
-    void Hangup(bool report)
+    protected override void Hangup(bool report)
     {
         ServerLink l = link;
         link = null;
@@ -821,70 +783,51 @@ class TimewaveTnc
 }
 
 // The Timewave PK-Link ARDOP TNC.
-class PkLinkTnc
+class PkLinkTnc : SerialTnc
 {
-    readonly TcpClient host;
-    readonly Stream stream;
-    bool hostMode, stuffed;
-    readonly StringBuilder line = new StringBuilder();
-    readonly List<byte> frame = new List<byte>();
-    ServerLink link;
+    bool stuffed;
     // A call to the MYCALL of another PK-Link host of this stand-in links the two TNCs instead.
     static readonly List<PkLinkTnc> tncs = new List<PkLinkTnc>();
     PkLinkTnc peer;
-    string myCall = "", bandwidth = "2000";
+    string bandwidth = "2000";
     // What the host fetches with G: link messages on channel 32, the link's bytes on channel 33.
     readonly Queue<string> messages = new Queue<string>();
     readonly Queue<byte[]> received = new Queue<byte[]>();
 
-    public PkLinkTnc(TcpClient host)
+    public PkLinkTnc(TcpClient host) : base("PK-Link", host)
     {
-        this.host = host;
-        stream = host.GetStream();
         lock (tncs) tncs.Add(this);
-        SerialTncs.Log("PK-Link host connected");
     }
 
-    public void Run()
+    protected override void Closed()
     {
-        var buffer = new byte[4096];
-        try
-        {
-            int n;
-            while ((n = stream.Read(buffer, 0, buffer.Length)) > 0)
-                for (int i = 0; i < n; i++) Byte(buffer[i]);
-        }
-        catch (Exception) { }
-        SerialTncs.Log("PK-Link host closed the port");
         lock (tncs) tncs.Remove(this);
-        Hangup(false);
-        host.Close();
-    }
-
-    void Write(byte[] data)
-    {
-        lock (stream)
-        {
-            try { stream.Write(data, 0, data.Length); } catch (Exception) { }
-        }
     }
 
     // A host frame (AA AA ...) is read in either mode; other bytes are text command lines.
-    void Byte(byte b)
+    protected override void Byte(byte b)
     {
-        if (frame.Count < 2)
+        if (frame.Count >= 2) HostByte(b);
+        else if (b == 0xAA) frame.Add(b);
+        else
         {
-            if (b == 0xAA) { frame.Add(b); return; }
             frame.Clear();
-            if (b != 13) { if (b >= 32 && b < 127) line.Append((char)b); return; }
-            string text = line.ToString().Trim();
-            line.Length = 0;
-            SerialTncs.Log("PK-Link < " + text);
-            if (text.ToUpperInvariant().StartsWith("MYCALL ")) myCall = text.Substring(7).Trim();
-            if (text.ToUpperInvariant() == "JHOST4") { hostMode = true; return; }
-            Write(SerialTncs.Latin1.GetBytes("CMD\r"));
-            return;
+            TextByte(b);
         }
+    }
+
+    protected override void TextByte(byte b)
+    {
+        string text = Line(b, "\r");
+        if (text == null) return;
+        SerialTncs.Log("PK-Link < " + text);
+        if (text.ToUpperInvariant().StartsWith("MYCALL ")) myCall = text.Substring(7).Trim();
+        if (text.ToUpperInvariant() == "JHOST4") { hostMode = true; return; }
+        Write(SerialTncs.Latin1.GetBytes("CMD\r"));
+    }
+
+    protected override void HostByte(byte b)
+    {
         if (stuffed)
         {
             stuffed = false;
@@ -1048,7 +991,7 @@ class PkLinkTnc
     }
 
     // Ends the link (a linked peer hears of it too); the host hears of it with its next G.
-    void Hangup(bool report)
+    protected override void Hangup(bool report)
     {
         ServerLink l = link;
         PkLinkTnc p = peer;
