@@ -226,7 +226,6 @@ abstract class SerialTnc
     protected abstract void TextByte(byte b);
     protected abstract void HostByte(byte b);
     protected virtual void Closed() { }
-    protected abstract void Hangup(bool report);
 
     protected void Write(byte[] data)
     {
@@ -248,6 +247,77 @@ abstract class SerialTnc
         string text = line.ToString().Trim();
         line.Length = 0;
         return text;
+    }
+
+    // A connect request: the call runs on a thread of its own, the command is answered at once.
+    protected void StartCall(string target)
+    {
+        new Thread(() => Call(target)) { IsBackground = true }.Start();
+    }
+
+    protected abstract void Call(string target);
+
+    // Opens the link to the remote station, logged in as MYCALL; null when it does not answer.
+    protected ServerLink Dial(string target)
+    {
+        try { return new ServerLink(SerialTncs.BaseCall(myCall)); }
+        catch (Exception e)
+        {
+            SerialTncs.Log(Name + " call to " + target + " failed: " + e.Message);
+            return null;
+        }
+    }
+
+    // Once the host has heard of the link: the remote station's bytes go to FromLink until the
+    // station closes the link, which ends it.
+    protected void Relay(ServerLink l)
+    {
+        l.Start(FromLink, () =>
+        {
+            if (link != l) return;
+            SerialTncs.Log(Name + " link closed by the remote station");
+            Hangup(true);
+        });
+    }
+
+    protected abstract void FromLink(byte[] data);
+
+    protected void ToLink(byte[] data)
+    {
+        ServerLink l = link;
+        if (l != null) l.Send(data);
+    }
+
+    // Ends the link to the remote station: true when there was one.
+    protected bool Drop()
+    {
+        ServerLink l = link;
+        link = null;
+        if (l == null) return false;
+        l.Close();
+        return true;
+    }
+
+    // Ends the link; the host hears of it when report is set.
+    protected virtual void Hangup(bool report)
+    {
+        if (Drop() && report) LinkDown();
+    }
+
+    // Tells the host that the link has ended.
+    protected abstract void LinkDown();
+
+    // The parts of at most size bytes that data goes in.
+    protected static IEnumerable<byte[]> Parts(byte[] data, int size)
+    {
+        for (int offset = 0; offset < data.Length; offset += size) yield return Sub(data, offset, Math.Min(size, data.Length - offset));
+    }
+
+    protected static byte[] Sub(byte[] data, int offset, int length)
+    {
+        var part = new byte[length];
+        Array.Copy(data, offset, part, 0, length);
+        return part;
     }
 }
 
@@ -353,13 +423,6 @@ class ScsTnc : SerialTnc
         }
     }
 
-    static byte[] Sub(byte[] data, int offset, int length)
-    {
-        var part = new byte[length];
-        Array.Copy(data, offset, part, 0, length);
-        return part;
-    }
-
     public static int Crc(byte[] data, int offset, int length)
     {
         int crc = 0xFFFF;
@@ -403,9 +466,8 @@ class ScsTnc : SerialTnc
     {
         if (isData)
         {
-            ServerLink l = link;
             ScsTnc p = peer;
-            if (l != null && connected) l.Send(data);
+            if (connected) ToLink(data);
             if (p != null) p.FromLink(data);
             // The packet host counts what it sent itself; only the Pactor host is echoed.
             if (crc) lock (messages) echoes.Enqueue(data);
@@ -442,8 +504,7 @@ class ScsTnc : SerialTnc
         else if (upper.StartsWith("C "))
         {
             Reply(channel, 0, "");
-            string target = command.Substring(2).Trim().TrimStart('%', '!').ToUpperInvariant();
-            new Thread(() => Call(target)) { IsBackground = true }.Start();
+            StartCall(command.Substring(2).Trim().TrimStart('%', '!').ToUpperInvariant());
         }
         else if (upper == "D" || upper == "DD" || upper == "#DD")
         {
@@ -457,7 +518,7 @@ class ScsTnc : SerialTnc
         }
     }
 
-    void Call(string target)
+    protected override void Call(string target)
     {
         SerialTncs.Log("SCS calling " + target + " as " + myCall);
         ScsTnc other;
@@ -474,11 +535,9 @@ class ScsTnc : SerialTnc
             lock (messages) messages.Enqueue("CONNECTED to " + target);
             return;
         }
-        ServerLink l;
-        try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
-        catch (Exception e)
+        ServerLink l = Dial(target);
+        if (l == null)
         {
-            SerialTncs.Log("SCS call to " + target + " failed: " + e.Message);
             lock (messages) messages.Enqueue("DISCONNECTED fm " + target);
             return;
         }
@@ -486,38 +545,35 @@ class ScsTnc : SerialTnc
         link = l;
         connected = true;
         lock (messages) messages.Enqueue("CONNECTED to " + target);
-        l.Start(FromLink, () =>
-        {
-            if (link != l) return;
-            SerialTncs.Log("SCS link closed by the remote station");
-            Hangup(true);
-        });
+        Relay(l);
     }
 
     // The link's bytes, fetched by the host with G.
-    void FromLink(byte[] data)
+    protected override void FromLink(byte[] data)
     {
         lock (messages)
-            for (int offset = 0; offset < data.Length; offset += 256)
-                received.Enqueue(Sub(data, offset, Math.Min(256, data.Length - offset)));
+            foreach (byte[] part in Parts(data, 256)) received.Enqueue(part);
     }
 
     // Ends the link (a linked peer hears of it too); the host hears of it with its next G.
     protected override void Hangup(bool report)
     {
-        ServerLink l = link;
         ScsTnc p = peer;
-        link = null;
         peer = null;
-        if (l != null) l.Close();
+        Drop();
         if (p != null && p.connected)
         {
             p.peer = null;
             p.connected = false;
-            lock (p.messages) p.messages.Enqueue("DISCONNECTED fm " + p.remoteCall);
+            p.LinkDown();
         }
-        if (connected && report) lock (messages) messages.Enqueue("DISCONNECTED fm " + remoteCall);
+        if (connected && report) LinkDown();
         connected = false;
+    }
+
+    protected override void LinkDown()
+    {
+        lock (messages) messages.Enqueue("DISCONNECTED fm " + remoteCall);
     }
 }
 
@@ -568,11 +624,7 @@ class KantronicsTnc : SerialTnc
             if (f[i] == FESC && i + 1 < f.Length) { i++; payload.Add(f[i] == TFEND ? FEND : f[i] == TFESC ? FESC : f[i]); }
             else payload.Add(f[i]);
         }
-        if (f[0] == 'D')
-        {
-            ServerLink l = link;
-            if (l != null) l.Send(payload.ToArray());
-        }
+        if (f[0] == 'D') ToLink(payload.ToArray());
         else if (f[0] == 'C') Command(SerialTncs.Latin1.GetString(payload.ToArray()).Trim());
     }
 
@@ -605,50 +657,29 @@ class KantronicsTnc : SerialTnc
             return;
         }
         SerialTncs.Log("Kantronics < " + command);
-        if (upper.StartsWith("C "))
-        {
-            string target = upper.Substring(2).Trim().Split(' ')[0];
-            new Thread(() => Call(target)) { IsBackground = true }.Start();
-        }
+        if (upper.StartsWith("C ")) StartCall(upper.Substring(2).Trim().Split(' ')[0]);
         else if (upper == "D") Hangup(true);
     }
 
-    void Call(string target)
+    protected override void Call(string target)
     {
-        ServerLink l;
-        try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
-        catch (Exception e)
+        ServerLink l = Dial(target);
+        if (l == null)
         {
-            SerialTncs.Log("Kantronics call to " + target + " failed: " + e.Message);
             Report("*** retry count exceeded\r\n*** DISCONNECTED");
             return;
         }
         link = l;
         Report("*** CONNECTED to " + target);
-        l.Start(data =>
-        {
-            for (int offset = 0; offset < data.Length; offset += 256)
-            {
-                var part = new byte[Math.Min(256, data.Length - offset)];
-                Array.Copy(data, offset, part, 0, part.Length);
-                Frame('D', part);
-            }
-        }, () =>
-        {
-            if (link != l) return;
-            SerialTncs.Log("Kantronics link closed by the remote station");
-            Hangup(true);
-        });
+        Relay(l);
     }
 
-    protected override void Hangup(bool report)
+    protected override void FromLink(byte[] data)
     {
-        ServerLink l = link;
-        link = null;
-        if (l == null) return;
-        l.Close();
-        if (report) Report("*** DISCONNECTED");
+        foreach (byte[] part in Parts(data, 256)) Frame('D', part);
     }
+
+    protected override void LinkDown() { Report("*** DISCONNECTED"); }
 }
 
 // The AEA/Timewave TNC in host mode.
@@ -709,8 +740,7 @@ class TimewaveTnc : SerialTnc
     {
         if (type == 0x20)
         {
-            ServerLink l = link;
-            if (l != null) l.Send(data);
+            ToLink(data);
             Send(0x5F, "XX");
             return;
         }
@@ -730,11 +760,7 @@ class TimewaveTnc : SerialTnc
             return;
         }
         Send(0x4F, command == "HO" ? "HO$01" : mnemonic);
-        if (mnemonic == "CO")
-        {
-            string target = command.Substring(2).Trim().Split(' ')[0];
-            new Thread(() => Call(target)) { IsBackground = true }.Start();
-        }
+        if (mnemonic == "CO") StartCall(command.Substring(2).Trim().Split(' ')[0]);
         else if (mnemonic == "DI") Hangup(true);
     }
 
@@ -744,42 +770,25 @@ class TimewaveTnc : SerialTnc
         Send(0x50, text);
     }
 
-    void Call(string target)
+    protected override void Call(string target)
     {
-        ServerLink l;
-        try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
-        catch (Exception e)
+        ServerLink l = Dial(target);
+        if (l == null)
         {
-            SerialTncs.Log("Timewave call to " + target + " failed: " + e.Message);
-            Report("DISCONNECTED");
+            LinkDown();
             return;
         }
         link = l;
         Report("CONNECTED to " + target);
-        l.Start(data =>
-        {
-            for (int offset = 0; offset < data.Length; offset += 128)
-            {
-                var part = new byte[Math.Min(128, data.Length - offset)];
-                Array.Copy(data, offset, part, 0, part.Length);
-                Send(0x30, part);
-            }
-        }, () =>
-        {
-            if (link != l) return;
-            SerialTncs.Log("Timewave link closed by the remote station");
-            Hangup(true);
-        });
+        Relay(l);
     }
 
-    protected override void Hangup(bool report)
+    protected override void FromLink(byte[] data)
     {
-        ServerLink l = link;
-        link = null;
-        if (l == null) return;
-        l.Close();
-        if (report) Report("DISCONNECTED");
+        foreach (byte[] part in Parts(data, 128)) Send(0x30, part);
     }
+
+    protected override void LinkDown() { Report("DISCONNECTED"); }
 }
 
 // The Timewave PK-Link ARDOP TNC.
@@ -879,9 +888,8 @@ class PkLinkTnc : SerialTnc
         string command = SerialTncs.Latin1.GetString(data).Trim();
         if (channel == 33 && code == 0)
         {
-            ServerLink l = link;
             PkLinkTnc p = peer;
-            if (l != null) l.Send(data);
+            ToLink(data);
             if (p != null) p.FromLink(data);
             Reply(33, 0, new byte[0]);
             Message("BUFFER 0");
@@ -930,11 +938,7 @@ class PkLinkTnc : SerialTnc
         Reply(32, 1, SerialTncs.Latin1.GetBytes(command.ToUpperInvariant() + "\r"));
         if (words[0] == "MYCALL" && words.Length > 1) myCall = words[1];
         else if (words[0] == "ARQBW" && words.Length > 1) bandwidth = words[1].Replace("MAX", "");
-        else if (words[0] == "ARQCALL" && words.Length > 1)
-        {
-            string target = words[1];
-            new Thread(() => Call(target)) { IsBackground = true }.Start();
-        }
+        else if (words[0] == "ARQCALL" && words.Length > 1) StartCall(words[1]);
         else if (words[0] == "DISCONNECT" || words[0] == "ABORT")
         {
             // What the link brought in is dropped with it.
@@ -943,7 +947,7 @@ class PkLinkTnc : SerialTnc
         }
     }
 
-    void Call(string target)
+    protected override void Call(string target)
     {
         Message("NEWSTATE CONNECTING");
         PkLinkTnc other;
@@ -958,57 +962,44 @@ class PkLinkTnc : SerialTnc
             Message("CONNECTED " + target + " " + bandwidth);
             return;
         }
-        ServerLink l;
-        try { l = new ServerLink(SerialTncs.BaseCall(myCall)); }
-        catch (Exception e)
+        ServerLink l = Dial(target);
+        if (l == null)
         {
-            SerialTncs.Log("PK-Link call to " + target + " failed: " + e.Message);
-            Message("DISCONNECTED");
-            Message("NEWSTATE DISC");
+            LinkDown();
             return;
         }
         link = l;
         Message("NEWSTATE ISS");
         Message("CONNECTED " + target + " " + bandwidth);
-        l.Start(FromLink, () =>
-        {
-            if (link != l) return;
-            SerialTncs.Log("PK-Link link closed by the remote station");
-            Hangup(true);
-        });
+        Relay(l);
     }
 
     // The link's bytes, fetched by the host with G on channel 33.
-    void FromLink(byte[] data)
+    protected override void FromLink(byte[] data)
     {
         lock (messages)
-            for (int offset = 0; offset < data.Length; offset += 250)
-            {
-                var part = new byte[Math.Min(250, data.Length - offset)];
-                Array.Copy(data, offset, part, 0, part.Length);
-                received.Enqueue(part);
-            }
+            foreach (byte[] part in Parts(data, 250)) received.Enqueue(part);
     }
 
     // Ends the link (a linked peer hears of it too); the host hears of it with its next G.
     protected override void Hangup(bool report)
     {
-        ServerLink l = link;
         PkLinkTnc p = peer;
-        link = null;
         peer = null;
-        if (p != null)
+        if (p == null)
         {
-            p.peer = null;
-            p.Message("DISCONNECTED");
-            p.Message("NEWSTATE DISC");
+            base.Hangup(report);
+            return;
         }
-        else if (l == null) return;
-        else l.Close();
-        if (report)
-        {
-            Message("DISCONNECTED");
-            Message("NEWSTATE DISC");
-        }
+        link = null;
+        p.peer = null;
+        p.LinkDown();
+        if (report) LinkDown();
+    }
+
+    protected override void LinkDown()
+    {
+        Message("DISCONNECTED");
+        Message("NEWSTATE DISC");
     }
 }
