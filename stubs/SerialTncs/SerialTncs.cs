@@ -185,6 +185,7 @@ class ServerLink
 // mode, its MYCALL and the one link to the remote station.
 abstract class SerialTnc
 {
+    static readonly List<SerialTnc> all = new List<SerialTnc>();
     protected readonly string Name;
     readonly TcpClient host;
     readonly Stream stream;
@@ -199,6 +200,7 @@ abstract class SerialTnc
         Name = name;
         this.host = host;
         stream = host.GetStream();
+        lock (all) all.Add(this);
         SerialTncs.Log(name + " host connected");
     }
 
@@ -213,7 +215,7 @@ abstract class SerialTnc
         }
         catch (Exception) { }
         SerialTncs.Log(Name + " host closed the port");
-        Closed();
+        lock (all) all.Remove(this);
         Hangup(false);
         host.Close();
     }
@@ -225,7 +227,6 @@ abstract class SerialTnc
 
     protected abstract void TextByte(byte b);
     protected abstract void HostByte(byte b);
-    protected virtual void Closed() { }
 
     protected void Write(byte[] data)
     {
@@ -256,6 +257,13 @@ abstract class SerialTnc
     }
 
     protected abstract void Call(string target);
+
+    // For a peer-to-peer link: another TNC of this kind in host mode, free for a link, whose MYCALL
+    // is the called station.
+    protected T Station<T>(string target, Func<T, bool> free) where T : SerialTnc
+    {
+        lock (all) return (T)all.Find(t => t != this && t is T && t.hostMode && free((T)t) && SerialTncs.BaseCall(t.myCall) == SerialTncs.BaseCall(target));
+    }
 
     // Opens the link to the remote station, logged in as MYCALL; null when it does not answer.
     protected ServerLink Dial(string target)
@@ -329,7 +337,6 @@ class ScsTnc : SerialTnc
     string remoteCall = "";
     bool stuffed;
     bool connected;
-    static readonly List<ScsTnc> tncs = new List<ScsTnc>();
     ScsTnc peer;
     // What the host fetches with G on channel 31: the echo of the data it sent first (a PTC reports
     // sent data before the answer to it, or the end of the link, can arrive), then link messages,
@@ -341,7 +348,6 @@ class ScsTnc : SerialTnc
     public ScsTnc(TcpClient host, bool doubledFF) : base("SCS", host)
     {
         this.doubledFF = doubledFF;
-        lock (tncs) tncs.Add(this);
     }
 
     protected override void Byte(byte b)
@@ -350,11 +356,6 @@ class ScsTnc : SerialTnc
         if (b == 0xFF && lastFF && crc && doubledFF) { lastFF = false; return; }
         lastFF = b == 0xFF;
         base.Byte(b);
-    }
-
-    protected override void Closed()
-    {
-        lock (tncs) tncs.Remove(this);
     }
 
     // Command mode: every line gets the prompt, but for a line after ESC (a command of the packet
@@ -521,8 +522,7 @@ class ScsTnc : SerialTnc
     protected override void Call(string target)
     {
         SerialTncs.Log("SCS calling " + target + " as " + myCall);
-        ScsTnc other;
-        lock (tncs) other = tncs.Find(t => t != this && t.hostMode && t.crc && !t.connected && SerialTncs.BaseCall(t.myCall) == SerialTncs.BaseCall(target));
+        ScsTnc other = Station<ScsTnc>(target, t => t.crc && !t.connected);
         if (other != null)
         {
             peer = other;
@@ -796,22 +796,13 @@ class PkLinkTnc : SerialTnc
 {
     bool stuffed;
     // A call to the MYCALL of another PK-Link host of this stand-in links the two TNCs instead.
-    static readonly List<PkLinkTnc> tncs = new List<PkLinkTnc>();
     PkLinkTnc peer;
     string bandwidth = "2000";
     // What the host fetches with G: link messages on channel 32, the link's bytes on channel 33.
     readonly Queue<string> messages = new Queue<string>();
     readonly Queue<byte[]> received = new Queue<byte[]>();
 
-    public PkLinkTnc(TcpClient host) : base("PK-Link", host)
-    {
-        lock (tncs) tncs.Add(this);
-    }
-
-    protected override void Closed()
-    {
-        lock (tncs) tncs.Remove(this);
-    }
+    public PkLinkTnc(TcpClient host) : base("PK-Link", host) { }
 
     // A host frame (AA AA ...) is read in either mode; other bytes are text command lines.
     protected override void Byte(byte b)
@@ -950,8 +941,7 @@ class PkLinkTnc : SerialTnc
     protected override void Call(string target)
     {
         Message("NEWSTATE CONNECTING");
-        PkLinkTnc other;
-        lock (tncs) other = tncs.Find(t => t != this && t.hostMode && t.link == null && t.peer == null && SerialTncs.BaseCall(t.myCall) == SerialTncs.BaseCall(target));
+        PkLinkTnc other = Station<PkLinkTnc>(target, t => t.link == null && t.peer == null);
         if (other != null)
         {
             peer = other;
