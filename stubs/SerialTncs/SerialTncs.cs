@@ -327,6 +327,68 @@ abstract class SerialTnc
         Array.Copy(data, offset, part, 0, length);
         return part;
     }
+
+    // The host frames with CRC of the SCS and the PK-Link: AA AA, then channel, code, length and
+    // length+1 bytes, then the CRC; after the header an AA is followed by a stuffed 00.
+    bool stuffed;
+
+    // Reads a frame's bytes after its AA AA: the whole frame once it is in and its CRC holds, else null.
+    protected byte[] CrcFrameByte(byte b)
+    {
+        if (stuffed)
+        {
+            stuffed = false;
+            if (b == 0) return null;
+        }
+        stuffed = b == 0xAA;
+        frame.Add(b);
+        if (frame.Count < 5 || frame.Count != frame[4] + 8) return null;
+        byte[] f = frame.ToArray();
+        frame.Clear();
+        stuffed = false;
+        if (Crc(f, 2, f.Length - 4) == (f[f.Length - 2] | f[f.Length - 1] << 8)) return f;
+        SerialTncs.Log(Name + " frame with a bad CRC");
+        return null;
+    }
+
+    static int Crc(byte[] data, int offset, int length)
+    {
+        int crc = 0xFFFF;
+        for (int i = offset; i < offset + length; i++)
+        {
+            int value = data[i];
+            for (int bit = 0; bit < 8; bit++)
+            {
+                crc = ((crc ^ value) & 1) != 0 ? (crc >> 1) ^ 0x8408 : crc >> 1;
+                value >>= 1;
+            }
+        }
+        return ~crc & 0xFFFF;
+    }
+
+    // A reply frame's body: channel and code 0 alone, codes 1 to 5 with a 00-ended text, higher
+    // codes with a length byte and data.
+    protected static byte[] Body(int channel, int code, byte[] data)
+    {
+        var body = new List<byte> { (byte)channel, (byte)code };
+        if (code >= 1 && code <= 5) { body.AddRange(data); body.Add(0); }
+        else if (code > 5) { body.Add((byte)(data.Length - 1)); body.AddRange(data); }
+        return body.ToArray();
+    }
+
+    // Sends a body as a frame with CRC; doubledFF: every FF doubled on the wire as well.
+    protected void WriteCrcFrame(byte[] body, bool doubledFF)
+    {
+        int crc = Crc(body, 0, body.Length);
+        var wire = new List<byte> { 0xAA, 0xAA };
+        foreach (byte x in new List<byte>(body) { (byte)(crc & 0xFF), (byte)(crc >> 8) })
+        {
+            wire.Add(x);
+            if (x == 0xAA) wire.Add(0);
+            if (x == 0xFF && doubledFF) wire.Add(0xFF);
+        }
+        Write(wire.ToArray());
+    }
 }
 
 // The SCS PTC over TCP.
@@ -335,7 +397,6 @@ class ScsTnc : SerialTnc
     bool crc, pac, escape, lastFF;
     readonly bool doubledFF;
     string remoteCall = "";
-    bool stuffed;
     bool connected;
     ScsTnc peer;
     // What the host fetches with G on channel 31: the echo of the data it sent first (a PTC reports
@@ -407,58 +468,15 @@ class ScsTnc : SerialTnc
             if (b == 0xAA) frame.Add(b); else frame.Clear();
             return;
         }
-        if (stuffed)
-        {
-            stuffed = false;
-            if (b == 0) return;
-        }
-        stuffed = b == 0xAA;
-        frame.Add(b);
-        if (frame.Count >= 5 && frame.Count == frame[4] + 8)
-        {
-            byte[] f = frame.ToArray();
-            frame.Clear();
-            stuffed = false;
-            if (Crc(f, 2, f.Length - 4) != (f[f.Length - 2] | f[f.Length - 1] << 8)) SerialTncs.Log("SCS frame with a bad CRC");
-            else Frame(f[2], (f[3] & 0x7F) == 0, Sub(f, 5, f[4] + 1));
-        }
+        byte[] f = CrcFrameByte(b);
+        if (f != null) Frame(f[2], (f[3] & 0x7F) == 0, Sub(f, 5, f[4] + 1));
     }
 
-    public static int Crc(byte[] data, int offset, int length)
-    {
-        int crc = 0xFFFF;
-        for (int i = offset; i < offset + length; i++)
-        {
-            int value = data[i];
-            for (int bit = 0; bit < 8; bit++)
-            {
-                crc = ((crc ^ value) & 1) != 0 ? (crc >> 1) ^ 0x8408 : crc >> 1;
-                value >>= 1;
-            }
-        }
-        return ~crc & 0xFFFF;
-    }
-
-    // Sends one reply frame: code 0 alone, codes 1 to 5 with a 00-ended text, higher codes with a
-    // length byte and data.
+    // Sends one reply frame, with CRC after JHOST4.
     void Reply(int channel, int code, byte[] data)
     {
-        var body = new List<byte> { (byte)channel, (byte)code };
-        if (code >= 1 && code <= 5) { body.AddRange(data); body.Add(0); }
-        else if (code > 5) { body.Add((byte)(data.Length - 1)); body.AddRange(data); }
-        byte[] b = body.ToArray();
-        if (!this.crc) { Write(b); return; }
-        int crc = Crc(b, 0, b.Length);
-        body.Add((byte)(crc & 0xFF));
-        body.Add((byte)(crc >> 8));
-        var wire = new List<byte> { 0xAA, 0xAA };
-        foreach (byte x in body)
-        {
-            wire.Add(x);
-            if (x == 0xAA) wire.Add(0);
-            if (x == 0xFF && doubledFF) wire.Add(0xFF);
-        }
-        Write(wire.ToArray());
+        byte[] body = Body(channel, code, data);
+        if (crc) WriteCrcFrame(body, doubledFF); else Write(body);
     }
 
     void Reply(int channel, int code, string text) { Reply(channel, code, SerialTncs.Latin1.GetBytes(text)); }
@@ -794,7 +812,6 @@ class TimewaveTnc : SerialTnc
 // The Timewave PK-Link ARDOP TNC.
 class PkLinkTnc : SerialTnc
 {
-    bool stuffed;
     // A call to the MYCALL of another PK-Link host of this stand-in links the two TNCs instead.
     PkLinkTnc peer;
     string bandwidth = "2000";
@@ -828,45 +845,12 @@ class PkLinkTnc : SerialTnc
 
     protected override void HostByte(byte b)
     {
-        if (stuffed)
-        {
-            stuffed = false;
-            if (b == 0) return;
-        }
-        stuffed = b == 0xAA;
-        frame.Add(b);
-        if (frame.Count >= 5 && frame.Count == frame[4] + 8)
-        {
-            byte[] f = frame.ToArray();
-            frame.Clear();
-            stuffed = false;
-            if (ScsTnc.Crc(f, 2, f.Length - 4) != (f[f.Length - 2] | f[f.Length - 1] << 8)) SerialTncs.Log("PK-Link frame with a bad CRC");
-            else
-            {
-                var data = new byte[f[4] + 1];
-                Array.Copy(f, 5, data, 0, data.Length);
-                Frame(f[2], f[3] & 0x7F, data);
-            }
-        }
+        byte[] f = CrcFrameByte(b);
+        if (f != null) Frame(f[2], f[3] & 0x7F, Sub(f, 5, f[4] + 1));
     }
 
     // Code 0 alone, code 1 with a 00-ended text, code 7 with a length byte and data; CRC, AA stuffed.
-    void Reply(int channel, int code, byte[] data)
-    {
-        var body = new List<byte> { (byte)channel, (byte)code };
-        if (code == 1) { body.AddRange(data); body.Add(0); }
-        else if (code == 7) { body.Add((byte)(data.Length - 1)); body.AddRange(data); }
-        int crc = ScsTnc.Crc(body.ToArray(), 0, body.Count);
-        body.Add((byte)(crc & 0xFF));
-        body.Add((byte)(crc >> 8));
-        var wire = new List<byte> { 0xAA, 0xAA };
-        foreach (byte x in body)
-        {
-            wire.Add(x);
-            if (x == 0xAA) wire.Add(0);
-        }
-        Write(wire.ToArray());
-    }
+    void Reply(int channel, int code, byte[] data) { WriteCrcFrame(Body(channel, code, data), false); }
 
     void Message(string text)
     {
