@@ -88,7 +88,7 @@ Public Overloads Sub View(ByVal strSelectedMessageID As String, ByRef aryAttachm
             End Try
 
             ' Keeps the last path segment only, so "C:\Docs\a.txt" is stored as "a.txt".
-            strLastAttachmentPath = objFileOpenDialog.FileName.Split("\"c)
+            strLastAttachmentPath = objFileOpenDialog.FileName.Split("\"c, "/"c)
             strFileNameForNewAttachment = strLastAttachmentPath(strLastAttachmentPath.Length - 1)
             objNewAttachment = New Attachment
             objNewAttachment.FileName = strFileNameForNewAttachment
@@ -98,7 +98,7 @@ Public Overloads Sub View(ByVal strSelectedMessageID As String, ByRef aryAttachm
 
             ' Keeps the folder with its trailing backslash, so "C:\Docs\a.txt" becomes "C:\Docs\".
             ' This is remembered per callsign for the next Add or Save.
-            index = strNewAttachment.LastIndexOf("\"c)
+            index = strNewAttachment.LastIndexOfAny({"\"c, "/"c})
             If index > 0 Then strNewAttachment = strNewAttachment.Substring(0, index + 1)
             objINIFile.WriteString(strMyCallsign, "Last Attachment Directory", strNewAttachment)
             objINIFile.Flush()
@@ -309,6 +309,7 @@ Public Overloads Sub View(ByVal strSelectedMessageID As String, ByRef aryAttachm
                 Next
                 objExpressDatabase.SetMessageAttachmentsOpened(strMessageID, True)
 
+                Call Directory.CreateDirectory(strExecutionDirectory & "MMTemp")
                 bWriter = New BinaryWriter(File.Open(TempAttachmentPath(objAttachment.FileName), FileMode.Create))
                 bWriter.Write(objAttachment.Image)
                 bWriter.Close()

@@ -73,6 +73,7 @@ Public Class DialogFormDataReport
     Private Sub ShowMap()
         Dim frm As FormSet = GetFormSet(True)
         If frm Is Nothing Then Return
+        objFormData.SetupFilterSelections(frm)
         strMapProvider = cmbMapProvider.Text
         objINIFile.WriteString(CallsignAndQualifier, "Map Provider", strMapProvider)
         If strMapProvider = strNoInternetMap Then

@@ -186,6 +186,7 @@ Public Class FormData
 
         End If
 
+        SetupColumns(objFormSet)
         Return objFormSet
 
     End Function

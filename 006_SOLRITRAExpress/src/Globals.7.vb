@@ -848,12 +848,12 @@ Partial Public Module Globals
         strError = UpdateCatalogListViaInternet()
         ' String.Contains is an ordinal substring test that Option Compare Text does not affect.
         ' MARS is tested first, so a list holding both codes gets the MARS archive.
-        If strServiceCode.Contains(strMARSServiceCode) Then
+        If strMARSServiceCode <> "" AndAlso strServiceCode.Contains(strMARSServiceCode) Then
             strZipFileName = strExecutionDirectory + "Def_SOLRITRA_Channels_MARS.zip"
             ' The service code doubles as the archive password, matching what
             ' ExtractDefaultSOLRITRAChannels uses to open it. The ham archive gets no password.
             strPassword = strMARSServiceCode
-        ElseIf strServiceCode.Contains(strSHARESServiceCode) Then
+        ElseIf strSHARESServiceCode <> "" AndAlso strServiceCode.Contains(strSHARESServiceCode) Then
             strZipFileName = strExecutionDirectory + "Def_SOLRITRA_Channels_SHARES.zip"
             strPassword = strSHARESServiceCode
         Else

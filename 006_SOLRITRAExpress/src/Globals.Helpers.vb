@@ -163,8 +163,9 @@ Partial Public Module Globals
         Return lstFiles
     End Function
 
-    ' Finds a template by file name in the callsign's, the global and the standard templates, in that order
+    ' Finds a template by file name in the callsign's, the global and the standard templates, in that order; a path that exists is used as given
     Public Function FindTemplateFile(strFileName As String) As FileDescriptor
+        If File.Exists(strFileName) Then Return New FileDescriptor With {.FullPath = strFileName, .Name = StripFolder(strFileName), .Type = Path.GetExtension(strFileName).TrimStart("."c), .Text = Path.GetFileNameWithoutExtension(StripFolder(strFileName))}
         If Not strFileName.Contains(".") Then strFileName &= ".txt"
         For Each strFolder As String In {strExecutionDirectory & CallsignAndQualifier() & "\Templates\", strGlobalTemplatesDirectory, strStandardTemplatesDirectory}
             If strFolder = "" OrElse Not Directory.Exists(strFolder) Then Continue For

@@ -2399,7 +2399,7 @@ SkipRouteType:
 
             Dim aryFileParts() As String
 
-            aryFileParts = strFile.Split("\"c)
+            aryFileParts = strFile.Split("\"c, "/"c)
             Dim strJustFileName As String = aryFileParts(aryFileParts.Length - 1)
 
             Dim stcAttachment As New Attachment()
