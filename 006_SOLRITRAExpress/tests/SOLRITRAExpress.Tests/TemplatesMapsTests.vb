@@ -1,6 +1,6 @@
 ''' <summary>
-''' Templates read from their full path, and the maps of a message's origin and of a form report,
-''' run in a fresh program folder with callsign N0CALL.
+''' Templates read from their full path, the maps of a message's origin and of a form report, and
+''' the default channel files, run in a fresh program folder with callsign N0CALL.
 ''' </summary>
 <Collection("Globals")>
 Public Class TemplatesMapsTests
@@ -72,6 +72,15 @@ Public Class TemplatesMapsTests
         dlgReport.cmbFormName.Text = "Damage"
         Assert.Equal(1, ShownPins(AddressOf dlgReport.btnDisplayMap.PerformClick))
         dlgReport.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DefaultChannelFilesAreMadeWithNoMarsOrSharesCode()
+        ' The menu item's call, with the channel data in place and no web services reached
+        For Each strFile As String In {"SOLRITRA Channels.dat", "MPS Available.dat", "Tortatra Queries.txt"}
+            File.WriteAllText(strDataDirectory & strFile, "")
+        Next
+        Assert.Equal("Created " & strExecutionDirectory & "Def_SOLRITRA_Channels_Ham.zip", MakeDefaultSOLRITRAChannelsFile("PUBLIC"))
     End Sub
 
     ' Runs the click and counts the pins of the map it opens, then closes the map
