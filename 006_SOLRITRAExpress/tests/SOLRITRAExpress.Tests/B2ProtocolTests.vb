@@ -1,6 +1,4 @@
 Imports System.Diagnostics
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Text
 Imports System.Threading
 
@@ -153,13 +151,5 @@ Public Class B2ProtocolTests
         Assert.Equal(0, objRemote.objB2.TotalMessagesSent)
         Assert.True(objExpressDatabase.IsMIDInFolder(strMid, "Outbox"))
     End Sub
-
-    Friend Shared Function FreePort() As Integer
-        Dim objListener As New TcpListener(IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
 
 End Class

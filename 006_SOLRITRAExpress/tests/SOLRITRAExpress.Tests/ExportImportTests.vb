@@ -109,7 +109,7 @@ Public Class ExportImportTests
         objMessage.MessageServer = "TESTPO"
         objExpressDatabase.SaveMessage(objMessage, "Outbox", True, False, False)
 
-        Dim intPort As Integer = B2ProtocolTests.FreePort()
+        Dim intPort As Integer = FreePort()
         Dim strServer As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe"))
         Dim objListening As New ManualResetEvent(False)
         Using objServer As Process = Process.Start(New ProcessStartInfo("mono", """" & strServer & """ " & intPort.ToString & " """ & strMailboxes & """") With {

@@ -431,14 +431,6 @@ Public Class FormsTemplatesTests
         Return objServer
     End Function
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
     ' Posts the body as a browser does, trying again until the form server listens
     Private Shared Sub PostForm(strBody As String)
         For intTry As Integer = 1 To 100

@@ -62,14 +62,6 @@ Public Class SerialPortTests
         Next
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
     Private Sub Start(strProgram As String, strArguments As String)
         lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(strProgram, strArguments) With {.UseShellExecute = False}))
     End Sub

@@ -79,8 +79,6 @@ Public Class SessionFormsTests
         Assert.True(WaitFor(fncListening, 10), strProject & " did not start")
     End Sub
 
-    ' Runs the forms' timers until the condition holds or the seconds pass.
-
     ' Opens the session type as the main window's Start Session does.
     Private Function OpenSession(strType As String) As System.Windows.Forms.Form
         frmMain.cmbSessionType.Text = strType

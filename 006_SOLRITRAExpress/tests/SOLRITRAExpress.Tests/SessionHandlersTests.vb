@@ -64,14 +64,6 @@ Public Class SessionHandlersTests
         Next
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
     Private Sub StartProcess(strFile As String, strArguments As String)
         lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(strFile, strArguments) With {.UseShellExecute = False}))
     End Sub

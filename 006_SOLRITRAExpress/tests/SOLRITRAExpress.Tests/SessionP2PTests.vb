@@ -96,26 +96,6 @@ Public Class SessionP2PTests
         End Try
     End Sub
 
-    ' A free port with the one above it free too, apart from the pair given.
-    Friend Shared Function FreePort(Optional intTaken As Integer = 0) As Integer
-        Dim objRandom As New Random()
-        Do
-            Dim intPort As Integer = objRandom.Next(20000, 31999)
-            If Math.Abs(intPort - intTaken) < 2 Then Continue Do
-            Dim objFirst As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort)
-            Dim objSecond As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort + 1)
-            Try
-                objFirst.Start()
-                objSecond.Start()
-                Return intPort
-            Catch ex As System.Net.Sockets.SocketException
-            Finally
-                objFirst.Stop()
-                objSecond.Stop()
-            End Try
-        Loop
-    End Function
-
     Private Shared Function FindItem(frmForm As System.Windows.Forms.Form, strName As String) As System.Windows.Forms.ToolStripItem
         For Each objControl As System.Windows.Forms.Control In frmForm.Controls
             If TypeOf objControl Is System.Windows.Forms.ToolStrip Then

@@ -91,16 +91,6 @@ Public Class SessionSerialTncTests
         Next
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
-    ' Runs the forms' timers until the condition holds or the seconds pass.
-
     ' Starts the serial-TNC stand-in with one TNC on a free port and waits until it listens.
     Private Function StartSerialTncs(strKind As String) As Integer
         Dim intPort As Integer = FreePort()

@@ -57,14 +57,6 @@ Public Class SessionTelnetTests
         End Try
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
     ' Starts a stand-in and waits until it listens on the port.
     Private Sub StartStandIn(strName As String, strArguments As String, intPort As Integer)
         lstProcesses.Add(Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, strName, "bin", "Debug", strName & ".exe") & """ " & strArguments) With {.UseShellExecute = False}))

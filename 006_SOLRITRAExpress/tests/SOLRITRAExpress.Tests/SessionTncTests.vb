@@ -86,27 +86,6 @@ Public Class SessionTncTests
         Next
     End Sub
 
-    ' A free port and the one above it, in the range the TNC settings allow (2000 to 32000).
-    Private Shared Function FreePort() As Integer
-        Dim objRandom As New Random()
-        Do
-            Dim intPort As Integer = objRandom.Next(20000, 31999)
-            Dim objFirst As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort)
-            Dim objSecond As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort + 1)
-            Try
-                objFirst.Start()
-                objSecond.Start()
-                Return intPort
-            Catch ex As System.Net.Sockets.SocketException
-            Finally
-                objFirst.Stop()
-                objSecond.Stop()
-            End Try
-        Loop
-    End Function
-
-    ' Runs the forms' timers until the condition holds or the seconds pass.
-
     Private Shared Function FindItem(frmForm As System.Windows.Forms.Form, strName As String) As System.Windows.Forms.ToolStripItem
         For Each objControl As System.Windows.Forms.Control In frmForm.Controls
             If TypeOf objControl Is System.Windows.Forms.ToolStrip Then

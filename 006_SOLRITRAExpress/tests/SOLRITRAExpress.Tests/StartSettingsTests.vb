@@ -48,14 +48,6 @@ Public Class StartSettingsTests
         End Try
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
     Private Function StandInOutput() As String
         SyncLock sbdStandIns
             Return sbdStandIns.ToString

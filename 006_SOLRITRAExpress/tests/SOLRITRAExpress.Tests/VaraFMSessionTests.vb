@@ -26,8 +26,8 @@ Public Class VaraFMSessionTests
     <Fact>
     Public Sub VaraFMP2PCallIsAnsweredByASecondCopy()
         Using objP2P As New SessionP2PTests
-            Dim intCaller As Integer = SessionP2PTests.FreePort()
-            Dim intAnswerer As Integer = SessionP2PTests.FreePort(intCaller)
+            Dim intCaller As Integer = FreePort()
+            Dim intAnswerer As Integer = FreePort(intCaller)
             Dim fncSettings As Action(Of INIFile) = Sub(objIni)
                                                         objIni.WriteBoolean("Vara FM TNC", "Auto Launch Vara FM", False)
                                                         objIni.WriteInteger("Vara FM TNC", "TCP Port", If(objIni Is objINIFile, intCaller, intAnswerer))
