@@ -110,13 +110,7 @@ Public Class ExportImportTests
         objExpressDatabase.SaveMessage(objMessage, "Outbox", True, False, False)
 
         Dim intPort As Integer = FreePort()
-        Dim strServer As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe"))
-        Dim objListening As New ManualResetEvent(False)
-        Using objServer As Process = Process.Start(New ProcessStartInfo("mono", """" & strServer & """ " & intPort.ToString & " """ & strMailboxes & """") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True})
-            AddHandler objServer.OutputDataReceived, Sub(s, e) objListening.Set()
-            objServer.BeginOutputReadLine()
-            Assert.True(objListening.WaitOne(30000), "message server stand-in did not start")
+        Using objServer As Process = StartStandIn("MessageServer", intPort.ToString & " """ & strMailboxes & """", intPort, Nothing)
             Try
                 Dim objStation As New TelnetStationClass(TelnetStationType.PostOffice, B2Protocol.B2SessionType.PostOffice, intPort.ToString)
                 objStation.strCallsign = "TESTPO"

@@ -421,8 +421,7 @@ Public Class FormsTemplatesTests
     ' Starts the web-services stand-in on a free port with its update folder and points the program at it
     Friend Shared Function StartWebServices(strUpdateFolder As String) As Process
         Dim intPort As Integer = FreePort()
-        Dim strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
-        Dim objServer As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, "WebServices", "bin", "Debug", "WebServices.exe") & """ " & intPort.ToString & " """ & strUpdateFolder & """") With {.UseShellExecute = False})
+        Dim objServer As Process = StartStandIn("WebServices", intPort.ToString & " """ & strUpdateFolder & """", 0, Nothing)
         objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & intPort.ToString & "/", "127.0.0.1")
         For intTry As Integer = 1 To 50
             If objSELSALORInterop.TestInternet("test") Then Exit For

@@ -10,7 +10,6 @@ Public Class PostOfficeUpdateTests
     Implements IDisposable
 
     Private Shared ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(strProgram, "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "PostOfficeUpdate" & Guid.NewGuid.ToString("N"))
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of Process)
@@ -44,25 +43,6 @@ Public Class PostOfficeUpdateTests
         End Try
     End Sub
 
-    ' Starts a stand-in of stubs/ on a free port with the arguments given; returns the port.
-    Private Function StartStandIn(strName As String, strArguments As String) As Integer
-        Dim objListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, Net.IPEndPoint).Port
-        objListener.Stop()
-        lstProcesses.Add(Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, strName, "bin", "Debug", strName & ".exe") & """ " & intPort.ToString & " " & strArguments) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), strName & " did not start")
-        Return intPort
-    End Function
-
     ' A message to strTo in the Outbox for the post office W1AW-10, with the routing flag given.
     Private Function PostMessage(strTo As String, strRoutingFlag As String) As String
         Dim objMessage As New Message
@@ -84,7 +64,8 @@ Public Class PostOfficeUpdateTests
 
     <Fact>
     Public Sub TelnetPostOfficeSendsThePostOfficeMessage()
-        Dim intPort As Integer = StartStandIn("MessageServer", """" & Path.Combine(strFolder, "mailboxes") & """")
+        Dim intPort As Integer = FreePort()
+        StartStandIn("MessageServer", intPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", intPort, lstProcesses)
         File.WriteAllText(strDataDirectory & "Telnet PostOffice Favorites.dat", "W1AW-10|127.0.0.1|" & intPort.ToString & vbCrLf)
         Dim strPostOffice As String = PostMessage("W1AW", "L")
         Dim strTortatra As String = PostMessage("K1ABC", "C")
@@ -121,7 +102,8 @@ Public Class PostOfficeUpdateTests
             objZip.AddEntry("Notes.txt", "new notes")
             objZip.Save(Path.Combine(strUpdates, "SOLRITRA Express_0-0-0-0_99-0-0-0.zip"))
         End Using
-        Dim intPort As Integer = StartStandIn("WebServices", """" & strUpdates & """")
+        Dim intPort As Integer = FreePort()
+        StartStandIn("WebServices", intPort.ToString & " """ & strUpdates & """", intPort, lstProcesses)
         Dim objCopyIni As New INIFile(strCopy & "\SOLRITRA Express.ini")
         objCopyIni.WriteString("Properties", "Callsign", "N0CALL")
         objCopyIni.WriteString("Properties", "Web Services URL", "http://127.0.0.1:" & intPort.ToString & "/")

@@ -11,7 +11,6 @@
 Public Class SerialPortTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SerialPort" & Guid.NewGuid.ToString("N"))
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
@@ -78,17 +77,8 @@ Public Class SerialPortTests
     Public Sub PactorCallThroughASerialPortExchangesMessages()
         Dim intServerPort As Integer = FreePort()
         Dim intTncPort As Integer = FreePort()
-        Start("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """")
-        Start("mono", """" & Path.Combine(strStubs, "SerialTncs", "bin", "Debug", "SerialTncs.exe") & """ server=127.0.0.1:" & intServerPort.ToString & " scsserial=" & intTncPort.ToString)
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intTncPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), "the TNC stand-in did not start")
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", 0, lstProcesses)
+        StartStandIn("SerialTncs", "server=127.0.0.1:" & intServerPort.ToString & " scsserial=" & intTncPort.ToString, intTncPort, lstProcesses)
 
         ' One message waits for N0CALL at the server, in the B2 message form; one waits in the Outbox.
         Directory.CreateDirectory(Path.Combine(strFolder, "mailboxes", "N0CALL"))

@@ -10,7 +10,6 @@
 Public Class SessionFormsTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
@@ -65,18 +64,8 @@ Public Class SessionFormsTests
 
     ' Starts a stand-in of stubs/ once no other run holds its port, and waits until it listens there.
     Private Sub StartStandIn(strProject As String, intPort As Integer, strArguments As String)
-        Dim fncListening As Func(Of Boolean) = Function()
-                                                   Try
-                                                       Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                                       End Using
-                                                       Return True
-                                                   Catch ex As System.Net.Sockets.SocketException
-                                                       Return False
-                                                   End Try
-                                               End Function
-        Assert.True(WaitFor(Function() Not fncListening(), 120), "port " & intPort.ToString & " is held by another run")
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, strProject, "bin", "Debug", strProject & ".exe") & """ " & intPort.ToString & " " & strArguments) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(fncListening, 10), strProject & " did not start")
+        Assert.True(WaitFor(Function() Not PortAnswers(intPort), 120), "port " & intPort.ToString & " is held by another run")
+        SessionWaits.StartStandIn(strProject, intPort.ToString & " " & strArguments, intPort, lstProcesses)
     End Sub
 
     ' Opens the session type as the main window's Start Session does.

@@ -11,7 +11,6 @@
 Public Class SessionHandlersTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
@@ -73,16 +72,7 @@ Public Class SessionHandlersTests
     Private Function StartSerialTncs(strKind As String, intServerPort As Integer) As Integer
         Dim intPort As Integer = FreePort()
         Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
-        StartProcess("mono", """" & Path.Combine(strStubs, "SerialTncs", "bin", "Debug", "SerialTncs.exe") & """ " & strKind & "=" & intPort.ToString)
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), "the TNC stand-in did not start")
+        StartStandIn("SerialTncs", strKind & "=" & intPort.ToString, intPort, lstProcesses)
         Return intPort
     End Function
 
@@ -195,7 +185,7 @@ Public Class SessionHandlersTests
     <Fact>
     Public Sub PactorLogShowsNoBinaryOfTheMessagesSent()
         Dim intServerPort As Integer = FreePort()
-        StartProcess("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """")
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", 0, lstProcesses)
         ' Six messages go in two batches of proposals: the second batch is echoed after the
         ' compressed blocks of the first.
         For intMessage As Integer = 1 To 6

@@ -11,7 +11,6 @@ Public Class SessionP2PTests
     Implements IDisposable
 
     Private Shared ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(strProgram, "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SessionP2P" & Guid.NewGuid.ToString("N"))
     Private ReadOnly strSecond As String = Path.Combine(strFolder, "second")
     Private ReadOnly frmMain As Main
@@ -116,16 +115,7 @@ Public Class SessionP2PTests
     ' start; the TNC program the forms launch is a copy of the stand-in, which leaves a port that
     ' TncHosts serves to it.
     Friend Sub StartStations(strTncs As String, strSessionType As String, fncSettings As Action(Of INIFile), Optional strStandIn As String = "TncHosts")
-        Dim objTnc As New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, strStandIn, "bin", "Debug", strStandIn & ".exe") & """ " & strTncs) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        objTnc.EnvironmentVariables("TNCHOSTS_SERVER") = "127.0.0.1:9"
-        Dim objProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start(objTnc)
-        AddHandler objProcess.OutputDataReceived, Sub(s, e)
-                                                      SyncLock sbdTncLog
-                                                          sbdTncLog.AppendLine(e.Data)
-                                                      End SyncLock
-                                                  End Sub
-        objProcess.BeginOutputReadLine()
-        lstProcesses.Add(objProcess)
+        StartStandIn(strStandIn, strTncs, 0, lstProcesses, sbdTncLog, "127.0.0.1:9")
         Assert.True(WaitFor(Function() TncLog.Contains("Remote station"), 10), "the TNC stand-in did not start")
         For Each strCopy As String In {strFolder, strSecond}
             File.Copy(Path.Combine(strStubs, "TncHosts", "bin", "Debug", "TncHosts.exe"), Path.Combine(strCopy, strArdopProgramName))

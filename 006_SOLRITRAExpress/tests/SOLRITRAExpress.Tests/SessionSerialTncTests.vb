@@ -12,7 +12,6 @@
 Public Class SessionSerialTncTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
@@ -44,7 +43,7 @@ Public Class SessionSerialTncTests
 
         ' The TNC stand-in finds the message server through this setting.
         Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """") With {.UseShellExecute = False}))
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", 0, lstProcesses)
 
         ' One message waits for N0CALL at the server, in the B2 message form; one waits in the Outbox.
         Directory.CreateDirectory(Path.Combine(strFolder, "mailboxes", "N0CALL"))
@@ -94,16 +93,7 @@ Public Class SessionSerialTncTests
     ' Starts the serial-TNC stand-in with one TNC on a free port and waits until it listens.
     Private Function StartSerialTncs(strKind As String) As Integer
         Dim intPort As Integer = FreePort()
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "SerialTncs", "bin", "Debug", "SerialTncs.exe") & """ " & strKind & "=" & intPort.ToString) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), "the TNC stand-in did not start")
+        StartStandIn("SerialTncs", strKind & "=" & intPort.ToString, intPort, lstProcesses)
         Return intPort
     End Function
 

@@ -11,7 +11,6 @@ Imports System.Diagnostics
 Public Class SessionTelnetTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SessionTelnet" & Guid.NewGuid.ToString("N"))
     Private ReadOnly strMailboxes As String = Path.Combine(strFolder, "mailboxes")
     Private ReadOnly intServerPort As Integer = FreePort()
@@ -34,8 +33,8 @@ Public Class SessionTelnetTests
         frmMain = New Main
         objMain = frmMain
 
-        StartStandIn("WebServices", intWebPort.ToString, intWebPort)
-        StartStandIn("MessageServer", intServerPort.ToString & " """ & strMailboxes & """ 8773", 8773)
+        StartStandIn("WebServices", intWebPort.ToString, intWebPort, lstProcesses)
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & strMailboxes & """ 8773", 8773, lstProcesses)
         File.WriteAllText(Path.Combine(strMailboxes, "N0CALL", "SESSIONTEL01.b2f"),
                           "Mid: SESSIONTEL01" & vbCrLf & "Date: 2026/12/18 12:00" & vbCrLf & "Type: Private" & vbCrLf & "From: W1AW" & vbCrLf &
                           "To: N0CALL" & vbCrLf & "Subject: From W1AW" & vbCrLf & "Mbo: W1AW" & vbCrLf & "Body: 5" & vbCrLf & vbCrLf & "Hello" & vbCrLf)
@@ -55,20 +54,6 @@ Public Class SessionTelnetTests
             Directory.Delete(strFolder, True)
         Catch
         End Try
-    End Sub
-
-    ' Starts a stand-in and waits until it listens on the port.
-    Private Sub StartStandIn(strName As String, strArguments As String, intPort As Integer)
-        lstProcesses.Add(Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, strName, "bin", "Debug", strName & ".exe") & """ " & strArguments) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 20), strName & " did not start")
     End Sub
 
     Private Shared Function QueueOutboxMessage(blnPeerToPeer As Boolean) As String

@@ -13,7 +13,6 @@ Public Class StartSettingsTests
     Implements IDisposable
 
     Private Shared ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(strProgram, "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "StartSettings" & Guid.NewGuid.ToString("N"))
     Private ReadOnly lstProcesses As New List(Of Process)
     Private ReadOnly sbdStandIns As New Text.StringBuilder
@@ -52,30 +51,6 @@ Public Class StartSettingsTests
         SyncLock sbdStandIns
             Return sbdStandIns.ToString
         End SyncLock
-    End Function
-
-    ' Starts a stand-in on a free port (its first argument) with its output kept; returns the port.
-    Private Function StartStandIn(strName As String, strArguments As String) As Integer
-        Dim intPort As Integer = FreePort()
-        Dim objInfo As New ProcessStartInfo("mono", """" & Path.Combine(strStubs, strName, "bin", "Debug", strName & ".exe") & """ " & intPort.ToString & " " & strArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Dim objProcess As Process = Process.Start(objInfo)
-        AddHandler objProcess.OutputDataReceived, Sub(s, e)
-                                                      SyncLock sbdStandIns
-                                                          sbdStandIns.AppendLine(e.Data)
-                                                      End SyncLock
-                                                  End Sub
-        objProcess.BeginOutputReadLine()
-        lstProcesses.Add(objProcess)
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 20), strName & " did not start")
-        Return intPort
     End Function
 
     ' Starts the program from a copy of its folder with the settings written so far, as a user starts it.
@@ -141,7 +116,9 @@ Public Class StartSettingsTests
 
     <Fact>
     Public Sub StartMakesNoFoldersOfItsOwnInTheProgramFolder()
-        objINIFile.WriteString("Properties", "Web Services URL", "http://127.0.0.1:" & StartStandIn("WebServices", "").ToString & "/")
+        Dim intPort As Integer = FreePort()
+        StartStandIn("WebServices", intPort.ToString, intPort, lstProcesses, sbdStandIns)
+        objINIFile.WriteString("Properties", "Web Services URL", "http://127.0.0.1:" & intPort.ToString & "/")
         StartProgram()
 
         ' The program asks the web services only once its callsign's stores are open
@@ -156,7 +133,8 @@ Public Class StartSettingsTests
     Public Sub TelnetRadioOnlyOpenedAtStartSendsTheOutbox()
         Dim strMailboxes As String = Path.Combine(strFolder, "mailboxes")
         Directory.CreateDirectory(Path.Combine(strMailboxes, "N0CALL"))
-        Dim intPort As Integer = StartStandIn("MessageServer", """" & strMailboxes & """")
+        Dim intPort As Integer = FreePort()
+        StartStandIn("MessageServer", intPort.ToString & " """ & strMailboxes & """", intPort, lstProcesses, sbdStandIns)
         objINIFile.WriteString("N0CALL", "Auto Open Session", "Telnet Radio-only")
         objINIFile.WriteBoolean("N0CALL", "Radio-only Telnet Background Send Outbox", True)
         objINIFile.WriteString("N0CALL", "Radio-only Telnet SOLRITRA Relay Host", "127.0.0.1")
@@ -204,7 +182,9 @@ Public Class StartSettingsTests
     <Fact>
     Public Sub ChannelUpdateGetsTheGatewaysOfTheHamServiceCode()
         File.WriteAllLines(Path.Combine(strFolder, "channels.txt"), {"W1GW|FN42|7101000|11|00-23|PUBLIC", "W3GW|FM19|7102000|11|00-23|EMCOMM"})
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & StartStandIn("WebServices", """" & strFolder & """").ToString & "/", "127.0.0.1")
+        Dim intPort As Integer = FreePort()
+        StartStandIn("WebServices", intPort.ToString & " """ & strFolder & """", intPort, lstProcesses, sbdStandIns)
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & intPort.ToString & "/", "127.0.0.1")
         SelectN0CALL()
 
         Assert.True(New UpdatePropagation().DoUpdate())
@@ -215,7 +195,9 @@ Public Class StartSettingsTests
 
     <Fact>
     Public Sub PasswordChangedInSitePropertiesIsChangedOnTheServer()
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & StartStandIn("WebServices", "").ToString & "/", "127.0.0.1")
+        Dim intPort As Integer = FreePort()
+        StartStandIn("WebServices", intPort.ToString, intPort, lstProcesses, sbdStandIns)
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & intPort.ToString & "/", "127.0.0.1")
         Assert.Equal("", objSELSALORInterop.AccountAdd("N0CALL", "Oldpass12"))
         InitializeExpressPasswordEncryptionSeed()
         StorePassword("N0CALL", "Oldpass12")

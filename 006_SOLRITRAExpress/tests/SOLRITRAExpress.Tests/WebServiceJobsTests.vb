@@ -95,9 +95,7 @@ Public Class WebServiceJobsTests
         Dim strMailboxes As String = Path.Combine(strFolder, "mailboxes")
         Directory.CreateDirectory(Path.Combine(strMailboxes, "N0CALL"))
         File.WriteAllText(Path.Combine(strMailboxes, "N0CALL", "password"), "secret")
-        Dim strStandIn As String = Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe")
-        lstProcesses.Add(Process.Start(New ProcessStartInfo("mono", """" & strStandIn & """ 8772 """ & strMailboxes & """ 8773") With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function() Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties().GetActiveTcpListeners().Any(Function(p) p.Port = 8773), 20))
+        StartStandIn("MessageServer", "8772 """ & strMailboxes & """ 8773", 8773, lstProcesses)
 
         objSELSALORInterop.CMSHost = "localhost"   ' the certificate's name (Mono matches no IP address)
         ' The Outbox message is proposed with the login, so it waits at the server when the password is refused
