@@ -14,30 +14,15 @@ Public Class B2ProtocolTests
     Private ReadOnly strRoot As String
 
     Public Sub New()
-        strRoot = Path.Combine(Path.GetTempPath(), "B2Protocol" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strRoot)
-        strExecutionDirectory = strRoot & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strRoot = OpenProgramFolder("B2Protocol")
         strMyGridSquare = "FN31PR"
         strMyPassword = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
         objUsageStats = New UsageStats
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize(strMyCallsign)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
         strMyPassword = ""
-        Try
-            Directory.Delete(strRoot, True)
-        Catch
-        End Try
+        CloseProgramFolder(strRoot, Nothing, Nothing)
     End Sub
 
     Private Shared Function QueueOutboxMessage(strServer As String) As String

@@ -11,38 +11,23 @@ Imports System.Threading
 Public Class ExportImportTests
     Implements IDisposable
 
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "ExportImport" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
 
     Public Sub New()
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strFolder = OpenProgramFolder("ExportImport")
         strCallSigns = "N0CALL"
         strMyPassword = ""
         strGlobalTemplatesDirectory = strExecutionDirectory & "Global Folders\Templates\"
         strStandardTemplatesDirectory = strExecutionDirectory & "Standard Templates\"
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
         objUsageStats = New UsageStats
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         frmMain = New Main
         objMain = frmMain
         frmMain.InitializeFolderLists()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, Nothing, frmMain)
     End Sub
 
     Private Shared Function NewMessage(strSubject As String, strBody As String) As Message

@@ -10,32 +10,16 @@ Public Class MainJobsTests
     Private ReadOnly frmMain As Main
 
     Public Sub New()
-        strFolder = Path.Combine(Path.GetTempPath(), "MainJobs" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strFolder = OpenProgramFolder("MainJobs")
         strGlobalTemplatesDirectory = strExecutionDirectory & "Global Folders\Templates\"
         strStandardTemplatesDirectory = strExecutionDirectory & "Standard Templates\"
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         frmMain = New Main
         objMain = frmMain
         frmMain.InitializeFolderLists()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, Nothing, frmMain)
     End Sub
 
     Private Function FindControl(Of T As System.Windows.Forms.Control)(strName As String) As T

@@ -10,37 +10,19 @@ Public Class PostOfficeUpdateTests
     Implements IDisposable
 
     Private Shared ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "PostOfficeUpdate" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of Process)
 
     Public Sub New()
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
+        strFolder = OpenProgramFolder("PostOfficeUpdate")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     ' A message to strTo in the Outbox for the post office W1AW-10, with the routing flag given.

@@ -11,23 +11,14 @@
 Public Class SerialPortTests
     Implements IDisposable
 
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SerialPort" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
     Private ReadOnly lstDialogs As New List(Of String)
     Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
 
     Public Sub New()
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
+        strFolder = OpenProgramFolder("SerialPort")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -39,16 +30,7 @@ Public Class SerialPortTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         tmrDialogs.Stop()
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     ' A message box a form raises is closed as the operator would, and noted.
@@ -76,7 +58,7 @@ Public Class SerialPortTests
     <Fact>
     Public Sub PactorCallThroughASerialPortExchangesMessages()
         Dim intServerPort As Integer = FreePort()
-        Dim intTncPort As Integer = FreePort()
+        Dim intTncPort As Integer = FreePort(intServerPort)
         StartStandIn("MessageServer", intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", 0, lstProcesses)
         StartStandIn("SerialTncs", "server=127.0.0.1:" & intServerPort.ToString & " scsserial=" & intTncPort.ToString, intTncPort, lstProcesses)
 

@@ -83,16 +83,7 @@ Public Class SessionP2PTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         tmrDialogs.Stop()
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     Private Shared Function FindItem(frmForm As System.Windows.Forms.Form, strName As String) As System.Windows.Forms.ToolStripItem

@@ -11,24 +11,18 @@ Imports System.Diagnostics
 Public Class SessionTelnetTests
     Implements IDisposable
 
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SessionTelnet" & Guid.NewGuid.ToString("N"))
-    Private ReadOnly strMailboxes As String = Path.Combine(strFolder, "mailboxes")
+    Private ReadOnly strFolder As String
+    Private ReadOnly strMailboxes As String
     Private ReadOnly intServerPort As Integer = FreePort()
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of Process)
 
     Public Sub New()
+        strFolder = OpenProgramFolder("SessionTelnet")
+        strMailboxes = Path.Combine(strFolder, "mailboxes")
         Directory.CreateDirectory(Path.Combine(strMailboxes, "N0CALL"))
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        Dim intWebPort As Integer = FreePort()
+        Dim intWebPort As Integer = FreePort(intServerPort)
         objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & intWebPort.ToString & "/", "localhost")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -44,16 +38,7 @@ Public Class SessionTelnetTests
         ' The background send ends after the last message; the stores close only then.
         WaitFor(Function() lstBackgroundThreads.Count = 0, 30)
         blnTelnetBackgroundSendOutbox = False
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     Private Shared Function QueueOutboxMessage(blnPeerToPeer As Boolean) As String

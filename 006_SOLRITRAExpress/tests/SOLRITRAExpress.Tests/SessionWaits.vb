@@ -1,6 +1,6 @@
 ''' <summary>
 ''' What the test classes share: waits for a session form's state while the window messages are
-''' pumped, free ports of this machine, and the stand-ins of stubs/.
+''' pumped, free ports of this machine, the stand-ins of stubs/, and a fresh program folder.
 ''' </summary>
 Public Module SessionWaits
     Public ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
@@ -16,6 +16,39 @@ Public Module SessionWaits
     End Function
 
     Private ReadOnly objRandom As New Random()
+
+    ' A fresh program folder under the temp folder, made current with callsign N0CALL as the
+    ' program's start makes it, its stores open, the web services on a closed port.
+    Public Function OpenProgramFolder(strName As String) As String
+        Dim strFolder As String = Path.Combine(Path.GetTempPath(), strName & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(strFolder)
+        strExecutionDirectory = strFolder & "\"
+        strMyCallsign = "N0CALL"
+        strMyCallsignQualifier = ""
+        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
+        objGlobalDatabase = New GlobalDatabase
+        objGlobalDatabase.Initialize()
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        Return strFolder
+    End Function
+
+    ' Ends the processes given, closes the stores and the main window given, and deletes the folder.
+    Public Sub CloseProgramFolder(strFolder As String, lstProcesses As List(Of Diagnostics.Process), frmMain As Main)
+        If lstProcesses IsNot Nothing Then
+            For Each objProcess In lstProcesses
+                If Not objProcess.HasExited Then objProcess.Kill()
+            Next
+        End If
+        objExpressDatabase.Close()
+        objGlobalDatabase.Close()
+        If frmMain IsNot Nothing Then frmMain.Dispose()
+        Try
+            Directory.Delete(strFolder, True)
+        Catch
+        End Try
+    End Sub
 
     ' A free port with the one above it free too, in the range the TNC settings allow (2000 to
     ' 32000), apart from the pair given.

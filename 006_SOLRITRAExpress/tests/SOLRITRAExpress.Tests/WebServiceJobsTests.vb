@@ -11,22 +11,14 @@ Imports System.Diagnostics
 Public Class WebServiceJobsTests
     Implements IDisposable
 
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "WebServiceJobs" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of Process)
 
     Public Sub New()
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strFolder = OpenProgramFolder("WebServiceJobs")
         strMyPassword = "secret"
         strServiceCodes = "PUBLIC"
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -39,16 +31,7 @@ Public Class WebServiceJobsTests
     Public Sub Dispose() Implements IDisposable.Dispose
         WaitFor(Function() lstBackgroundThreads.Count = 0, 30)
         blnTelnetBackgroundSendOutbox = False
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     <Fact>
