@@ -9,7 +9,6 @@
 Public Class PostOfficeUpdateTests
     Implements IDisposable
 
-    Private Shared ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of Process)
@@ -76,9 +75,7 @@ Public Class PostOfficeUpdateTests
         Dim strUpdates As String = Path.Combine(strFolder, "updates")
         Directory.CreateDirectory(strCopy)
         Directory.CreateDirectory(strUpdates)
-        For Each strFile As String In Directory.GetFiles(strProgram)
-            File.Copy(strFile, Path.Combine(strCopy, Path.GetFileName(strFile)))
-        Next
+        CopyProgram(strCopy)
         Using objZip As New Ionic.Zip.ZipFile
             objZip.AddEntry("Target.dat", "Notes.txt?. ; the new notes" & vbCrLf & "<restart>" & vbCrLf)
             objZip.AddEntry("Notes.txt", "new notes")

@@ -10,7 +10,6 @@
 Public Class SessionP2PTests
     Implements IDisposable
 
-    Private Shared ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
     Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SessionP2P" & Guid.NewGuid.ToString("N"))
     Private ReadOnly strSecond As String = Path.Combine(strFolder, "second")
     Private ReadOnly frmMain As Main
@@ -23,9 +22,7 @@ Public Class SessionP2PTests
         objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
         ' The second copy's folder, with its settings and a P2P message for N0CALL in its Outbox
         Directory.CreateDirectory(strSecond)
-        For Each strFile As String In Directory.GetFiles(strProgram)
-            File.Copy(strFile, Path.Combine(strSecond, Path.GetFileName(strFile)))
-        Next
+        CopyProgram(strSecond)
         strAnswererId = UseCopy(strSecond, "W2XYZ", "N0CALL")
         objINIFile.WriteString("Properties", "Callsign", "W2XYZ")
         objINIFile.WriteString("Properties", "Web Services URL", "http://127.0.0.1:9/")

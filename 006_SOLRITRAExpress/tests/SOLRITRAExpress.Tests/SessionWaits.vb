@@ -1,9 +1,11 @@
 ''' <summary>
 ''' What the test classes share: waits for a session form's state while the window messages are
-''' pumped, free ports of this machine, the stand-ins of stubs/, and a fresh program folder.
+''' pumped, free ports of this machine, the stand-ins of stubs/, a fresh program folder and its
+''' clean-up, and copies of the program.
 ''' </summary>
 Public Module SessionWaits
-    Public ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
+    Public ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
+    Public ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(strProgram, "..", "..", "..", "..", "..", "stubs"))
 
     Public Function WaitFor(fncCondition As Func(Of Boolean), intSeconds As Integer) As Boolean
         Dim dttLimit As Date = Now.AddSeconds(intSeconds)
@@ -33,6 +35,13 @@ Public Module SessionWaits
         objExpressDatabase.Initialize("N0CALL")
         Return strFolder
     End Function
+
+    ' Copies the program's files to the folder, for a copy of the program run as a process of its own.
+    Public Sub CopyProgram(strCopy As String)
+        For Each strFile As String In Directory.GetFiles(strProgram)
+            File.Copy(strFile, Path.Combine(strCopy, Path.GetFileName(strFile)))
+        Next
+    End Sub
 
     ' Ends the processes given, closes the stores and the main window given, and deletes the folder.
     Public Sub CloseProgramFolder(strFolder As String, lstProcesses As List(Of Diagnostics.Process), frmMain As Main)

@@ -12,7 +12,6 @@ Imports System.Diagnostics
 Public Class StartSettingsTests
     Implements IDisposable
 
-    Private Shared ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
     Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "StartSettings" & Guid.NewGuid.ToString("N"))
     Private ReadOnly lstProcesses As New List(Of Process)
     Private ReadOnly sbdStandIns As New Text.StringBuilder
@@ -55,9 +54,7 @@ Public Class StartSettingsTests
 
     ' Starts the program from a copy of its folder with the settings written so far, as a user starts it.
     Private Sub StartProgram()
-        For Each strFile As String In Directory.GetFiles(strProgram)
-            File.Copy(strFile, Path.Combine(strFolder, Path.GetFileName(strFile)))
-        Next
+        CopyProgram(strFolder)
         objINIFile.Flush()
         lstProcesses.Add(Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strFolder, "SOLRITRAExpress.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = strFolder}))
     End Sub
