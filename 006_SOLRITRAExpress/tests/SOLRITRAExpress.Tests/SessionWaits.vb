@@ -17,8 +17,6 @@ Public Module SessionWaits
         Return True
     End Function
 
-    Private ReadOnly objRandom As New Random()
-
     ' A fresh program folder under the temp folder, made current with callsign N0CALL as the
     ' program's start makes it, its stores open, the web services on a closed port.
     Public Function OpenProgramFolder(strName As String) As String
@@ -58,6 +56,8 @@ Public Module SessionWaits
         Catch
         End Try
     End Sub
+
+    Private ReadOnly objRandom As New Random()
 
     ' A free port with the one above it free too, in the range the TNC settings allow (2000 to
     ' 32000), apart from the pair given.
