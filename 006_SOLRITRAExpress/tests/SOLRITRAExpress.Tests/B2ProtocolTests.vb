@@ -1,6 +1,4 @@
 Imports System.Diagnostics
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Text
 Imports System.Threading
 
@@ -16,30 +14,15 @@ Public Class B2ProtocolTests
     Private ReadOnly strRoot As String
 
     Public Sub New()
-        strRoot = Path.Combine(Path.GetTempPath(), "B2Protocol" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strRoot)
-        strExecutionDirectory = strRoot & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strRoot = OpenProgramFolder("B2Protocol")
         strMyGridSquare = "FN31PR"
         strMyPassword = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
         objUsageStats = New UsageStats
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize(strMyCallsign)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
         strMyPassword = ""
-        Try
-            Directory.Delete(strRoot, True)
-        Catch
-        End Try
+        CloseProgramFolder(strRoot, Nothing, Nothing)
     End Sub
 
     Private Shared Function QueueOutboxMessage(strServer As String) As String
@@ -68,14 +51,7 @@ Public Class B2ProtocolTests
         Dim strMid As String = QueueOutboxMessage("TESTPO")
 
         Dim intPort As Integer = FreePort()
-        Dim strServer As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe"))
-        Dim objInfo As New ProcessStartInfo("mono", """" & strServer & """ " & intPort.ToString & " """ & strMailboxes & """") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True}
-        Dim objListening As New ManualResetEvent(False)
-        Using objServer As Process = Process.Start(objInfo)
-            AddHandler objServer.OutputDataReceived, Sub(s, e) objListening.Set()
-            objServer.BeginOutputReadLine()
-            Assert.True(objListening.WaitOne(30000), "message server stand-in did not start")
+        Using objServer As Process = StartStandIn("MessageServer", intPort.ToString & " """ & strMailboxes & """", intPort, Nothing)
             Try
                 Dim objStation As New TelnetStationClass(TelnetStationType.PostOffice, B2Protocol.B2SessionType.PostOffice, intPort.ToString)
                 objStation.strCallsign = "TESTPO"
@@ -153,13 +129,5 @@ Public Class B2ProtocolTests
         Assert.Equal(0, objRemote.objB2.TotalMessagesSent)
         Assert.True(objExpressDatabase.IsMIDInFolder(strMid, "Outbox"))
     End Sub
-
-    Friend Shared Function FreePort() As Integer
-        Dim objListener As New TcpListener(IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
 
 End Class

@@ -11,38 +11,23 @@ Imports System.Threading
 Public Class ExportImportTests
     Implements IDisposable
 
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "ExportImport" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
 
     Public Sub New()
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strFolder = OpenProgramFolder("ExportImport")
         strCallSigns = "N0CALL"
         strMyPassword = ""
         strGlobalTemplatesDirectory = strExecutionDirectory & "Global Folders\Templates\"
         strStandardTemplatesDirectory = strExecutionDirectory & "Standard Templates\"
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
         objUsageStats = New UsageStats
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         frmMain = New Main
         objMain = frmMain
         frmMain.InitializeFolderLists()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, Nothing, frmMain)
     End Sub
 
     Private Shared Function NewMessage(strSubject As String, strBody As String) As Message
@@ -109,14 +94,8 @@ Public Class ExportImportTests
         objMessage.MessageServer = "TESTPO"
         objExpressDatabase.SaveMessage(objMessage, "Outbox", True, False, False)
 
-        Dim intPort As Integer = B2ProtocolTests.FreePort()
-        Dim strServer As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe"))
-        Dim objListening As New ManualResetEvent(False)
-        Using objServer As Process = Process.Start(New ProcessStartInfo("mono", """" & strServer & """ " & intPort.ToString & " """ & strMailboxes & """") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True})
-            AddHandler objServer.OutputDataReceived, Sub(s, e) objListening.Set()
-            objServer.BeginOutputReadLine()
-            Assert.True(objListening.WaitOne(30000), "message server stand-in did not start")
+        Dim intPort As Integer = FreePort()
+        Using objServer As Process = StartStandIn("MessageServer", intPort.ToString & " """ & strMailboxes & """", intPort, Nothing)
             Try
                 Dim objStation As New TelnetStationClass(TelnetStationType.PostOffice, B2Protocol.B2SessionType.PostOffice, intPort.ToString)
                 objStation.strCallsign = "TESTPO"

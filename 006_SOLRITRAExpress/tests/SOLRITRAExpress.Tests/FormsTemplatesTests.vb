@@ -11,21 +11,11 @@ Public Class FormsTemplatesTests
     Private ReadOnly frmMain As Main
 
     Public Sub New()
-        strFolder = Path.Combine(Path.GetTempPath(), "FormsTemplates" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strFolder = OpenProgramFolder("FormsTemplates")
         strCallSigns = "N0CALL"
         strMyGridSquare = "FN31PR"
         strGlobalTemplatesDirectory = strExecutionDirectory & "Global Folders\Templates\"
         strStandardTemplatesDirectory = strExecutionDirectory & "Standard Templates\"
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         objFormData = New FormData
         frmMain = New Main
         objMain = frmMain
@@ -33,13 +23,7 @@ Public Class FormsTemplatesTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, Nothing, frmMain)
     End Sub
 
     Private Function SaveInboxMessage(strSubject As String) As Message
@@ -421,22 +405,13 @@ Public Class FormsTemplatesTests
     ' Starts the web-services stand-in on a free port with its update folder and points the program at it
     Friend Shared Function StartWebServices(strUpdateFolder As String) As Process
         Dim intPort As Integer = FreePort()
-        Dim strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
-        Dim objServer As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, "WebServices", "bin", "Debug", "WebServices.exe") & """ " & intPort.ToString & " """ & strUpdateFolder & """") With {.UseShellExecute = False})
+        Dim objServer As Process = StartStandIn("WebServices", intPort.ToString & " """ & strUpdateFolder & """", 0, Nothing)
         objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & intPort.ToString & "/", "127.0.0.1")
         For intTry As Integer = 1 To 50
             If objSELSALORInterop.TestInternet("test") Then Exit For
             Threading.Thread.Sleep(100)
         Next
         Return objServer
-    End Function
-
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
     End Function
 
     ' Posts the body as a browser does, trying again until the form server listens

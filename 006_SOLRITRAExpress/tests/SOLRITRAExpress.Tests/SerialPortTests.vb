@@ -11,24 +11,14 @@
 Public Class SerialPortTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SerialPort" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
     Private ReadOnly lstDialogs As New List(Of String)
     Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
 
     Public Sub New()
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
+        strFolder = OpenProgramFolder("SerialPort")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -40,16 +30,7 @@ Public Class SerialPortTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         tmrDialogs.Stop()
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     ' A message box a form raises is closed as the operator would, and noted.
@@ -61,14 +42,6 @@ Public Class SerialPortTests
             End If
         Next
     End Sub
-
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
 
     Private Sub Start(strProgram As String, strArguments As String)
         lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(strProgram, strArguments) With {.UseShellExecute = False}))
@@ -85,18 +58,9 @@ Public Class SerialPortTests
     <Fact>
     Public Sub PactorCallThroughASerialPortExchangesMessages()
         Dim intServerPort As Integer = FreePort()
-        Dim intTncPort As Integer = FreePort()
-        Start("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """")
-        Start("mono", """" & Path.Combine(strStubs, "SerialTncs", "bin", "Debug", "SerialTncs.exe") & """ server=127.0.0.1:" & intServerPort.ToString & " scsserial=" & intTncPort.ToString)
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intTncPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), "the TNC stand-in did not start")
+        Dim intTncPort As Integer = FreePort(intServerPort)
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", 0, lstProcesses)
+        StartStandIn("SerialTncs", "server=127.0.0.1:" & intServerPort.ToString & " scsserial=" & intTncPort.ToString, intTncPort, lstProcesses)
 
         ' One message waits for N0CALL at the server, in the B2 message form; one waits in the Outbox.
         Directory.CreateDirectory(Path.Combine(strFolder, "mailboxes", "N0CALL"))

@@ -10,7 +10,6 @@
 Public Class SessionFormsTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
@@ -18,17 +17,7 @@ Public Class SessionFormsTests
     Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
 
     Public Sub New()
-        strFolder = Path.Combine(Path.GetTempPath(), "SessionForms" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
+        strFolder = OpenProgramFolder("SessionForms")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -41,16 +30,7 @@ Public Class SessionFormsTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         tmrDialogs.Stop()
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     ' A message box a form raises is closed as the operator would, and noted.
@@ -65,21 +45,9 @@ Public Class SessionFormsTests
 
     ' Starts a stand-in of stubs/ once no other run holds its port, and waits until it listens there.
     Private Sub StartStandIn(strProject As String, intPort As Integer, strArguments As String)
-        Dim fncListening As Func(Of Boolean) = Function()
-                                                   Try
-                                                       Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                                       End Using
-                                                       Return True
-                                                   Catch ex As System.Net.Sockets.SocketException
-                                                       Return False
-                                                   End Try
-                                               End Function
-        Assert.True(WaitFor(Function() Not fncListening(), 120), "port " & intPort.ToString & " is held by another run")
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, strProject, "bin", "Debug", strProject & ".exe") & """ " & intPort.ToString & " " & strArguments) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(fncListening, 10), strProject & " did not start")
+        Assert.True(WaitFor(Function() Not PortAnswers(intPort), 120), "port " & intPort.ToString & " is held by another run")
+        SessionWaits.StartStandIn(strProject, intPort.ToString & " " & strArguments, intPort, lstProcesses)
     End Sub
-
-    ' Runs the forms' timers until the condition holds or the seconds pass.
 
     ' Opens the session type as the main window's Start Session does.
     Private Function OpenSession(strType As String) As System.Windows.Forms.Form

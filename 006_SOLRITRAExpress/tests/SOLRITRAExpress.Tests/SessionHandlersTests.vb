@@ -11,7 +11,6 @@
 Public Class SessionHandlersTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
@@ -19,17 +18,7 @@ Public Class SessionHandlersTests
     Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
 
     Public Sub New()
-        strFolder = Path.Combine(Path.GetTempPath(), "SessionHandlers" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
+        strFolder = OpenProgramFolder("SessionHandlers")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -42,16 +31,7 @@ Public Class SessionHandlersTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         tmrDialogs.Stop()
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     ' A question a form asks is answered OK, and noted by its title.
@@ -64,14 +44,6 @@ Public Class SessionHandlersTests
         Next
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
     Private Sub StartProcess(strFile As String, strArguments As String)
         lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(strFile, strArguments) With {.UseShellExecute = False}))
     End Sub
@@ -81,16 +53,7 @@ Public Class SessionHandlersTests
     Private Function StartSerialTncs(strKind As String, intServerPort As Integer) As Integer
         Dim intPort As Integer = FreePort()
         Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
-        StartProcess("mono", """" & Path.Combine(strStubs, "SerialTncs", "bin", "Debug", "SerialTncs.exe") & """ " & strKind & "=" & intPort.ToString)
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), "the TNC stand-in did not start")
+        StartStandIn("SerialTncs", strKind & "=" & intPort.ToString, intPort, lstProcesses)
         Return intPort
     End Function
 
@@ -203,7 +166,7 @@ Public Class SessionHandlersTests
     <Fact>
     Public Sub PactorLogShowsNoBinaryOfTheMessagesSent()
         Dim intServerPort As Integer = FreePort()
-        StartProcess("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """")
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", 0, lstProcesses)
         ' Six messages go in two batches of proposals: the second batch is echoed after the
         ' compressed blocks of the first.
         For intMessage As Integer = 1 To 6

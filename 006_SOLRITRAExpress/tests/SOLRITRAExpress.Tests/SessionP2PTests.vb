@@ -10,8 +10,6 @@
 Public Class SessionP2PTests
     Implements IDisposable
 
-    Private Shared ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(strProgram, "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SessionP2P" & Guid.NewGuid.ToString("N"))
     Private ReadOnly strSecond As String = Path.Combine(strFolder, "second")
     Private ReadOnly frmMain As Main
@@ -24,9 +22,7 @@ Public Class SessionP2PTests
         objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
         ' The second copy's folder, with its settings and a P2P message for N0CALL in its Outbox
         Directory.CreateDirectory(strSecond)
-        For Each strFile As String In Directory.GetFiles(strProgram)
-            File.Copy(strFile, Path.Combine(strSecond, Path.GetFileName(strFile)))
-        Next
+        CopyProgram(strSecond)
         strAnswererId = UseCopy(strSecond, "W2XYZ", "N0CALL")
         objINIFile.WriteString("Properties", "Callsign", "W2XYZ")
         objINIFile.WriteString("Properties", "Web Services URL", "http://127.0.0.1:9/")
@@ -84,37 +80,8 @@ Public Class SessionP2PTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         tmrDialogs.Stop()
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
-
-    ' A free port with the one above it free too, apart from the pair given.
-    Friend Shared Function FreePort(Optional intTaken As Integer = 0) As Integer
-        Dim objRandom As New Random()
-        Do
-            Dim intPort As Integer = objRandom.Next(20000, 31999)
-            If Math.Abs(intPort - intTaken) < 2 Then Continue Do
-            Dim objFirst As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort)
-            Dim objSecond As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort + 1)
-            Try
-                objFirst.Start()
-                objSecond.Start()
-                Return intPort
-            Catch ex As System.Net.Sockets.SocketException
-            Finally
-                objFirst.Stop()
-                objSecond.Stop()
-            End Try
-        Loop
-    End Function
 
     Private Shared Function FindItem(frmForm As System.Windows.Forms.Form, strName As String) As System.Windows.Forms.ToolStripItem
         For Each objControl As System.Windows.Forms.Control In frmForm.Controls
@@ -136,16 +103,7 @@ Public Class SessionP2PTests
     ' start; the TNC program the forms launch is a copy of the stand-in, which leaves a port that
     ' TncHosts serves to it.
     Friend Sub StartStations(strTncs As String, strSessionType As String, fncSettings As Action(Of INIFile), Optional strStandIn As String = "TncHosts")
-        Dim objTnc As New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, strStandIn, "bin", "Debug", strStandIn & ".exe") & """ " & strTncs) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        objTnc.EnvironmentVariables("TNCHOSTS_SERVER") = "127.0.0.1:9"
-        Dim objProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start(objTnc)
-        AddHandler objProcess.OutputDataReceived, Sub(s, e)
-                                                      SyncLock sbdTncLog
-                                                          sbdTncLog.AppendLine(e.Data)
-                                                      End SyncLock
-                                                  End Sub
-        objProcess.BeginOutputReadLine()
-        lstProcesses.Add(objProcess)
+        StartStandIn(strStandIn, strTncs, 0, lstProcesses, sbdTncLog, "127.0.0.1:9")
         Assert.True(WaitFor(Function() TncLog.Contains("Remote station"), 10), "the TNC stand-in did not start")
         For Each strCopy As String In {strFolder, strSecond}
             File.Copy(Path.Combine(strStubs, "TncHosts", "bin", "Debug", "TncHosts.exe"), Path.Combine(strCopy, strArdopProgramName))

@@ -12,7 +12,6 @@
 Public Class SessionSerialTncTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
@@ -22,17 +21,7 @@ Public Class SessionSerialTncTests
     Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
 
     Public Sub New()
-        strFolder = Path.Combine(Path.GetTempPath(), "SessionSerialTnc" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
+        strFolder = OpenProgramFolder("SessionSerialTnc")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -44,7 +33,7 @@ Public Class SessionSerialTncTests
 
         ' The TNC stand-in finds the message server through this setting.
         Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """") With {.UseShellExecute = False}))
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", 0, lstProcesses)
 
         ' One message waits for N0CALL at the server, in the B2 message form; one waits in the Outbox.
         Directory.CreateDirectory(Path.Combine(strFolder, "mailboxes", "N0CALL"))
@@ -69,16 +58,7 @@ Public Class SessionSerialTncTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         tmrDialogs.Stop()
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     ' A message box a form raises is closed as the operator would, and noted.
@@ -91,29 +71,10 @@ Public Class SessionSerialTncTests
         Next
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
-    ' Runs the forms' timers until the condition holds or the seconds pass.
-
     ' Starts the serial-TNC stand-in with one TNC on a free port and waits until it listens.
     Private Function StartSerialTncs(strKind As String) As Integer
         Dim intPort As Integer = FreePort()
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "SerialTncs", "bin", "Debug", "SerialTncs.exe") & """ " & strKind & "=" & intPort.ToString) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), "the TNC stand-in did not start")
+        StartStandIn("SerialTncs", strKind & "=" & intPort.ToString, intPort, lstProcesses)
         Return intPort
     End Function
 

@@ -11,31 +11,24 @@ Imports System.Diagnostics
 Public Class SessionTelnetTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "SessionTelnet" & Guid.NewGuid.ToString("N"))
-    Private ReadOnly strMailboxes As String = Path.Combine(strFolder, "mailboxes")
+    Private ReadOnly strFolder As String
+    Private ReadOnly strMailboxes As String
     Private ReadOnly intServerPort As Integer = FreePort()
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of Process)
 
     Public Sub New()
+        strFolder = OpenProgramFolder("SessionTelnet")
+        strMailboxes = Path.Combine(strFolder, "mailboxes")
         Directory.CreateDirectory(Path.Combine(strMailboxes, "N0CALL"))
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        Dim intWebPort As Integer = FreePort()
+        Dim intWebPort As Integer = FreePort(intServerPort)
         objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:" & intWebPort.ToString & "/", "localhost")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
 
-        StartStandIn("WebServices", intWebPort.ToString, intWebPort)
-        StartStandIn("MessageServer", intServerPort.ToString & " """ & strMailboxes & """ 8773", 8773)
+        StartStandIn("WebServices", intWebPort.ToString, intWebPort, lstProcesses)
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & strMailboxes & """ 8773", 8773, lstProcesses)
         File.WriteAllText(Path.Combine(strMailboxes, "N0CALL", "SESSIONTEL01.b2f"),
                           "Mid: SESSIONTEL01" & vbCrLf & "Date: 2026/12/18 12:00" & vbCrLf & "Type: Private" & vbCrLf & "From: W1AW" & vbCrLf &
                           "To: N0CALL" & vbCrLf & "Subject: From W1AW" & vbCrLf & "Mbo: W1AW" & vbCrLf & "Body: 5" & vbCrLf & vbCrLf & "Hello" & vbCrLf)
@@ -45,38 +38,7 @@ Public Class SessionTelnetTests
         ' The background send ends after the last message; the stores close only then.
         WaitFor(Function() lstBackgroundThreads.Count = 0, 30)
         blnTelnetBackgroundSendOutbox = False
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
-    End Sub
-
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, System.Net.IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
-    ' Starts a stand-in and waits until it listens on the port.
-    Private Sub StartStandIn(strName As String, strArguments As String, intPort As Integer)
-        lstProcesses.Add(Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(strStubs, strName, "bin", "Debug", strName & ".exe") & """ " & strArguments) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 20), strName & " did not start")
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     Private Shared Function QueueOutboxMessage(blnPeerToPeer As Boolean) As String

@@ -9,7 +9,6 @@
 Public Class SessionTncTests
     Implements IDisposable
 
-    Private Shared ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs"))
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
@@ -19,17 +18,7 @@ Public Class SessionTncTests
     Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
 
     Public Sub New()
-        strFolder = Path.Combine(Path.GetTempPath(), "SessionTnc" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
+        strFolder = OpenProgramFolder("SessionTnc")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -37,7 +26,7 @@ Public Class SessionTncTests
 
         ' The TNC stand-ins, also the one a form starts, find the message server through this setting.
         Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "MessageServer", "bin", "Debug", "MessageServer.exe") & """ " & intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """") With {.UseShellExecute = False}))
+        StartStandIn("MessageServer", intServerPort.ToString & " """ & Path.Combine(strFolder, "mailboxes") & """", 0, lstProcesses)
 
         ' One message waits for N0CALL at the server, in the B2 message form; one waits in the Outbox.
         Directory.CreateDirectory(Path.Combine(strFolder, "mailboxes", "N0CALL"))
@@ -62,16 +51,7 @@ Public Class SessionTncTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         tmrDialogs.Stop()
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     ' A dialog the form raises (the offer to update propagation estimates after ten seconds, a
@@ -85,27 +65,6 @@ Public Class SessionTncTests
             End If
         Next
     End Sub
-
-    ' A free port and the one above it, in the range the TNC settings allow (2000 to 32000).
-    Private Shared Function FreePort() As Integer
-        Dim objRandom As New Random()
-        Do
-            Dim intPort As Integer = objRandom.Next(20000, 31999)
-            Dim objFirst As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort)
-            Dim objSecond As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort + 1)
-            Try
-                objFirst.Start()
-                objSecond.Start()
-                Return intPort
-            Catch ex As System.Net.Sockets.SocketException
-            Finally
-                objFirst.Stop()
-                objSecond.Stop()
-            End Try
-        Loop
-    End Function
-
-    ' Runs the forms' timers until the condition holds or the seconds pass.
 
     Private Shared Function FindItem(frmForm As System.Windows.Forms.Form, strName As String) As System.Windows.Forms.ToolStripItem
         For Each objControl As System.Windows.Forms.Control In frmForm.Controls
@@ -148,16 +107,7 @@ Public Class SessionTncTests
     ' Starts the TNC stand-in for one kind of TNC on a free port and waits until it listens.
     Friend Function StartTncHosts(strKind As String) As Integer
         Dim intPort As Integer = FreePort()
-        lstProcesses.Add(System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, "TncHosts", "bin", "Debug", "TncHosts.exe") & """ " & strKind & "=" & intPort.ToString) With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
-                                    End Using
-                                    Return True
-                                Catch ex As System.Net.Sockets.SocketException
-                                    Return False
-                                End Try
-                            End Function, 10), "the TNC stand-in did not start")
+        StartStandIn("TncHosts", strKind & "=" & intPort.ToString, intPort, lstProcesses)
         Return intPort
     End Function
 

@@ -1,7 +1,12 @@
 ''' <summary>
-''' Waits for a session form's state while the window messages are pumped, as the session tests need.
+''' What the test classes share: waits for a session form's state while the window messages are
+''' pumped, free ports of this machine, the stand-ins of stubs/, a fresh program folder and its
+''' clean-up, and copies of the program.
 ''' </summary>
 Public Module SessionWaits
+    Public ReadOnly strProgram As String = Path.GetDirectoryName(GetType(Main).Assembly.Location)
+    Public ReadOnly strStubs As String = Path.GetFullPath(Path.Combine(strProgram, "..", "..", "..", "..", "..", "stubs"))
+
     Public Function WaitFor(fncCondition As Func(Of Boolean), intSeconds As Integer) As Boolean
         Dim dttLimit As Date = Now.AddSeconds(intSeconds)
         Do Until fncCondition()
@@ -10,5 +15,97 @@ Public Module SessionWaits
             Threading.Thread.Sleep(20)
         Loop
         Return True
+    End Function
+
+    ' A fresh program folder under the temp folder, made current with callsign N0CALL as the
+    ' program's start makes it, its stores open, the web services on a closed port.
+    Public Function OpenProgramFolder(strName As String) As String
+        Dim strFolder As String = Path.Combine(Path.GetTempPath(), strName & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(strFolder)
+        strExecutionDirectory = strFolder & "\"
+        strMyCallsign = "N0CALL"
+        strMyCallsignQualifier = ""
+        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
+        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
+        objGlobalDatabase = New GlobalDatabase
+        objGlobalDatabase.Initialize()
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        Return strFolder
+    End Function
+
+    ' Copies the program's files to the folder, for a copy of the program run as a process of its own.
+    Public Sub CopyProgram(strCopy As String)
+        For Each strFile As String In Directory.GetFiles(strProgram)
+            File.Copy(strFile, Path.Combine(strCopy, Path.GetFileName(strFile)))
+        Next
+    End Sub
+
+    ' Ends the processes given, closes the stores and the main window given, and deletes the folder.
+    Public Sub CloseProgramFolder(strFolder As String, lstProcesses As List(Of Diagnostics.Process), frmMain As Main)
+        If lstProcesses IsNot Nothing Then
+            For Each objProcess In lstProcesses
+                If Not objProcess.HasExited Then objProcess.Kill()
+            Next
+        End If
+        objExpressDatabase.Close()
+        objGlobalDatabase.Close()
+        If frmMain IsNot Nothing Then frmMain.Dispose()
+        Try
+            Directory.Delete(strFolder, True)
+        Catch
+        End Try
+    End Sub
+
+    Private ReadOnly objRandom As New Random()
+
+    ' A free port with the one above it free too, in the range the TNC settings allow (2000 to
+    ' 32000), apart from the pair given.
+    Public Function FreePort(Optional intTaken As Integer = 0) As Integer
+        Do
+            Dim intPort As Integer = objRandom.Next(20000, 31999)
+            If Math.Abs(intPort - intTaken) < 2 Then Continue Do
+            Dim objFirst As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort)
+            Dim objSecond As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, intPort + 1)
+            Try
+                objFirst.Start()
+                objSecond.Start()
+                Return intPort
+            Catch ex As System.Net.Sockets.SocketException
+            Finally
+                objFirst.Stop()
+                objSecond.Stop()
+            End Try
+        Loop
+    End Function
+
+    Public Function PortAnswers(intPort As Integer) As Boolean
+        Try
+            Using objClient As New System.Net.Sockets.TcpClient("127.0.0.1", intPort)
+            End Using
+            Return True
+        Catch ex As System.Net.Sockets.SocketException
+            Return False
+        End Try
+    End Function
+
+    ' Starts stubs/<strName> under Mono with the arguments, kept in lstProcesses if one is given, its
+    ' output in sbdOutput if one is given and strServer as its message server if one is given, and
+    ' waits until intPort answers, unless it is 0.
+    Public Function StartStandIn(strName As String, strArguments As String, intPort As Integer, lstProcesses As List(Of Diagnostics.Process), Optional sbdOutput As Text.StringBuilder = Nothing, Optional strServer As String = Nothing) As Diagnostics.Process
+        Dim objInfo As New Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(strStubs, strName, "bin", "Debug", strName & ".exe") & """ " & strArguments) With {.UseShellExecute = False, .RedirectStandardOutput = sbdOutput IsNot Nothing}
+        If strServer IsNot Nothing Then objInfo.EnvironmentVariables("TNCHOSTS_SERVER") = strServer
+        Dim objProcess As Diagnostics.Process = Diagnostics.Process.Start(objInfo)
+        If sbdOutput IsNot Nothing Then
+            AddHandler objProcess.OutputDataReceived, Sub(s, e)
+                                                          SyncLock sbdOutput
+                                                              sbdOutput.AppendLine(e.Data)
+                                                          End SyncLock
+                                                      End Sub
+            objProcess.BeginOutputReadLine()
+        End If
+        If lstProcesses IsNot Nothing Then lstProcesses.Add(objProcess)
+        If intPort <> 0 Then Assert.True(WaitFor(Function() PortAnswers(intPort), 30), strName & " did not start")
+        Return objProcess
     End Function
 End Module

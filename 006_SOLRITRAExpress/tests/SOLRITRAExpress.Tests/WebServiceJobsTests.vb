@@ -11,22 +11,14 @@ Imports System.Diagnostics
 Public Class WebServiceJobsTests
     Implements IDisposable
 
-    Private ReadOnly strFolder As String = Path.Combine(Path.GetTempPath(), "WebServiceJobs" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of Process)
 
     Public Sub New()
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strFolder = OpenProgramFolder("WebServiceJobs")
         strMyPassword = "secret"
         strServiceCodes = "PUBLIC"
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
@@ -39,16 +31,7 @@ Public Class WebServiceJobsTests
     Public Sub Dispose() Implements IDisposable.Dispose
         WaitFor(Function() lstBackgroundThreads.Count = 0, 30)
         blnTelnetBackgroundSendOutbox = False
-        For Each objProcess In lstProcesses
-            If Not objProcess.HasExited Then objProcess.Kill()
-        Next
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
     <Fact>
@@ -95,9 +78,7 @@ Public Class WebServiceJobsTests
         Dim strMailboxes As String = Path.Combine(strFolder, "mailboxes")
         Directory.CreateDirectory(Path.Combine(strMailboxes, "N0CALL"))
         File.WriteAllText(Path.Combine(strMailboxes, "N0CALL", "password"), "secret")
-        Dim strStandIn As String = Path.Combine(Path.GetDirectoryName(GetType(Main).Assembly.Location), "..", "..", "..", "..", "..", "stubs", "MessageServer", "bin", "Debug", "MessageServer.exe")
-        lstProcesses.Add(Process.Start(New ProcessStartInfo("mono", """" & strStandIn & """ 8772 """ & strMailboxes & """ 8773") With {.UseShellExecute = False}))
-        Assert.True(WaitFor(Function() Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties().GetActiveTcpListeners().Any(Function(p) p.Port = 8773), 20))
+        StartStandIn("MessageServer", "8772 """ & strMailboxes & """ 8773", 8773, lstProcesses)
 
         objSELSALORInterop.CMSHost = "localhost"   ' the certificate's name (Mono matches no IP address)
         ' The Outbox message is proposed with the login, so it waits at the server when the password is refused
