@@ -10,21 +10,11 @@ Public Class TemplatesMapsTests
     Private ReadOnly frmMain As Main
 
     Public Sub New()
-        strFolder = Path.Combine(Path.GetTempPath(), "TemplatesMaps" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(strFolder)
-        strExecutionDirectory = strFolder & "\"
-        strMyCallsign = "N0CALL"
-        strMyCallsignQualifier = ""
+        strFolder = OpenProgramFolder("TemplatesMaps")
         strCallSigns = "N0CALL"
         strMyGridSquare = "FN31PR"
         strGlobalTemplatesDirectory = strExecutionDirectory & "Global Folders\Templates\"
         strStandardTemplatesDirectory = strExecutionDirectory & "Standard Templates\"
-        objINIFile = New INIFile(strExecutionDirectory & "SOLRITRA Express.ini")
-        objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
-        objGlobalDatabase = New GlobalDatabase
-        objGlobalDatabase.Initialize()
-        objExpressDatabase = New ExpressDatabase
-        objExpressDatabase.Initialize("N0CALL")
         objFormData = New FormData
         frmMain = New Main
         objMain = frmMain
@@ -32,13 +22,7 @@ Public Class TemplatesMapsTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        objExpressDatabase.Close()
-        objGlobalDatabase.Close()
-        frmMain.Dispose()
-        Try
-            Directory.Delete(strFolder, True)
-        Catch
-        End Try
+        CloseProgramFolder(strFolder, Nothing, frmMain)
     End Sub
 
     <Fact>
