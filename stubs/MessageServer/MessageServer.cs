@@ -120,6 +120,9 @@ static class MessageServer
             if (File.Exists(passwordFile) && response != LoginResponse(challenge, File.ReadAllText(passwordFile).Trim()))
             {
                 Send("*** Secure login failed - account password does not match. - Disconnecting\r");
+                // Closing with the client's proposals unread would reset the link and could lose the refusal:
+                // read on until the client hangs up (5 s at most).
+                try { raw.ReadTimeout = 5000; while (s.ReadByte() >= 0) { } } catch (IOException) { }
                 return;
             }
 
