@@ -456,6 +456,10 @@ Public Class ExpressDatabase
                 End If
 
                 objMessage.Unread = MessageUnread(strMessageId)
+                objMessage.Replied = MessageReplied(strMessageId).ToString
+                objMessage.Forwarded = MessageForwarded(strMessageId).ToString
+                objMessage.Acknowledged = MessageAcknowledged(strMessageId).ToString
+                objMessage.AttachmentsOpened = MessageAttachmentsOpened(strMessageId).ToString
                 objGlobalDatabase.SaveMessage(objMessage, strNewFolder, True)
                 ' Deletes the personal register entry, its destination entries and its MIME file,
                 ' flushing the register when asked.
@@ -492,6 +496,10 @@ Public Class ExpressDatabase
                 End If
 
                 objMessage.Unread = objGlobalDatabase.MessageUnread(strMessageId)
+                objMessage.Replied = objGlobalDatabase.MessageReplied(strMessageId).ToString
+                objMessage.Forwarded = objGlobalDatabase.MessageForwarded(strMessageId).ToString
+                objMessage.Acknowledged = objGlobalDatabase.MessageAcknowledged(strMessageId).ToString
+                objMessage.AttachmentsOpened = objGlobalDatabase.MessageAttachmentsOpened(strMessageId).ToString
                 SaveMessage(objMessage, strNewFolder)
                 objGlobalDatabase.RemoveMessage(strMessageId, False)
                 If blnFlushRegistery Then WriteRegistryNoLock("RemoveMessage")

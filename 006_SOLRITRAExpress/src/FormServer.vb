@@ -79,7 +79,7 @@ Public Class FormServer
             thrFormListenThread.Start()
             ' Opening a file URL lets the shell launch the default browser on the form; the
             ' listener is already running by now, so an early submit is not refused.
-            procID = If(Environment.OSVersion.Platform = PlatformID.Unix, Process.Start("xdg-open", "file://" & strFormName.Replace("\", "/")), Process.Start("file:///" & strFormName))
+            procID = If(Environment.OSVersion.Platform = PlatformID.Unix, Process.Start("xdg-open", """file://" & strFormName.Replace("\", "/") & """"), Process.Start("file:///" & strFormName))
         Catch
             Exceptions("Error listening for input from web browser for " & strFormName & ": " & Err.Description & vbCrLf & "Possible port conflict on " & strFormServer & ":" & strFormPort, True)
             EventsLog("*** Error listening for input from web browser for " & strFormName & ": " & Err.Description & vbCrLf & "Possible port conflict on " & strFormServer & ":" & strFormPort, True)

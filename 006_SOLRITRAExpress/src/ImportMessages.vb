@@ -152,7 +152,7 @@ Public Class ImportMessages
 
         ' Missing values default to the fixed Inbox.
         Dim strFolderType As String = objXmlMsg.ValueOf("foldertype", "Fixed")
-        Dim strFolder As String = objXmlMsg.ValueOf("folder", "Inbox")
+        Dim strFolder As String = System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("folder", "Inbox"))
 
         ' An ID already registered in either database counts as a duplicate, not as an error.
         If objExpressDatabase.MessageInRegister(strMessageID) OrElse objGlobalDatabase.MessageInRegister(strMessageID) Then
@@ -169,15 +169,15 @@ Public Class ImportMessages
                 Return "Missing mime block for message " & strMessageID
             End If
 
-            objMessage.DownloadServer = objXmlMsg.ValueOf("downloadserver", "")
-            objMessage.MessageServer = objXmlMsg.ValueOf("messageserver", "")
+            objMessage.DownloadServer = System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("downloadserver", ""))
+            objMessage.MessageServer = System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("messageserver", ""))
             ' Convert.ToBoolean accepts only True or False in any letter case, and Convert.ToInt32
             ' below needs an integer string; any other value throws and makes the entry invalid.
             objMessage.PeerToPeer = Convert.ToBoolean(objXmlMsg.ValueOf("peertopeer", "False"))
-            objMessage.SOLRITRADestination = objXmlMsg.ValueOf("rmsdestination", "")
-            objMessage.SOLRITRAOriginator = objXmlMsg.ValueOf("rmsoriginator", "")
-            objMessage.SOLRITRAPath = RemoveControl(objXmlMsg.ValueOf("rmspath", ""))
-            objMessage.Location = RemoveControl(objXmlMsg.ValueOf("location", ""))
+            objMessage.SOLRITRADestination = System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("rmsdestination", ""))
+            objMessage.SOLRITRAOriginator = System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("rmsoriginator", ""))
+            objMessage.SOLRITRAPath = RemoveControl(System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("rmspath", "")))
+            objMessage.Location = RemoveControl(System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("location", "")))
             objMessage.RoutingFlag = objXmlMsg.ValueOf("routingflag", "")
             objMessage.Unread = Convert.ToBoolean(objXmlMsg.ValueOf("unread", "False"))
             objMessage.Forwarded = objXmlMsg.ValueOf("forwarded", "")
@@ -206,7 +206,7 @@ Public Class ImportMessages
             End If
 
             strFolderType = objXmlMsg.ValueOf("foldertype", "Fixed")
-            strFolder = objXmlMsg.ValueOf("folder", "Inbox")
+            strFolder = System.Web.HttpUtility.HtmlDecode(objXmlMsg.ValueOf("folder", "Inbox"))
             ' Option Compare Text makes these comparisons case-insensitive, so "global" also
             ' selects the global database. Global and Personal folders are created before saving;
             ' any other type, including the default Fixed, is saved into the express database

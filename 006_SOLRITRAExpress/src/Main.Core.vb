@@ -286,6 +286,7 @@ Partial Public Class Main
         InitializeFolderLists()
         DisplayContacts()
         DisplayFolder("Inbox")
+        lstFixedFolders.SelectedIndex = 0      ' the Inbox is highlighted as shown, the other lists cleared
 
     End Sub
 
