@@ -425,6 +425,7 @@ Public Class B2Protocol
             objExpressDatabase.ChangeFolder(objMessage.MessageId, "Sent Items")
             objExpressDatabase.SetMessageEvent(objMessage, objMessage.MessageId, "Sent", Date.UtcNow, intFrequency)
             intMessagesSent += 1
+            CountUsage(False)
             RaiseEvent B2Log("*** Message " & objMessage.MessageId & " sent")
         Next
         lstAwaitingAck.Clear()
@@ -492,6 +493,7 @@ Public Class B2Protocol
             objExpressDatabase.SaveMessage(objMessage, "Inbox", True, True)
             objExpressDatabase.SetMessageEvent(objMessage, objMessage.MessageId, "Received", Date.UtcNow, intFrequency)
             intMessagesReceived += 1
+            CountUsage(True)
             RaiseEvent B2Log("*** Received " & objMessage.MessageId & ": " & objMessage.Subject)
         Else
             RaiseEvent B2Log("*** Message " & objMessage.MessageId & " could not be decoded")
@@ -529,6 +531,21 @@ Public Class B2Protocol
                 Return SessionType.CMS
         End Select
     End Function
+
+    Private Sub CountUsage(blnIncoming As Boolean)
+        ' Usage statistics count each message by session type, as the session forms count the
+        ' connections: a post office over telnet is a MESH link, over radio a radio one.
+        If objUsageStats Is Nothing Then Return
+        If B2PeerToPeer Or enmSessionType = B2SessionType.P2P Then
+            If blnIncoming Then objUsageStats.CountIncomingP2P() Else objUsageStats.CountOutgoingP2P()
+        ElseIf enmSessionType = B2SessionType.MESH Or (enmSessionType = B2SessionType.PostOffice And Not blnRadio) Then
+            If blnIncoming Then objUsageStats.CountIncomingMESH() Else objUsageStats.CountOutgoingMESH()
+        ElseIf enmSessionType <> B2SessionType.CMS Then
+            If blnIncoming Then objUsageStats.CountIncomingRadio() Else objUsageStats.CountOutgoingRadio()
+        Else
+            If blnIncoming Then objUsageStats.CountIncomingCMS() Else objUsageStats.CountOutgoingCMS()
+        End If
+    End Sub
 
     Private Function SID() As String
         Return "[SOLRITRA-" & strTortatraExpressVersion & "-B2FHM$]"
