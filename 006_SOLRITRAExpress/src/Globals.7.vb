@@ -839,7 +839,7 @@ Partial Public Module Globals
         '2.7.5.9 fixes a bug that had the current user's SOLRITRA channel dat as the one in the data directory and overwrote the default with the
         'current one; the fix is to copy the current SOLRITRA channels.dat to a different file and use the name of that one as "SOLRITRA Channels.dat"
         Dim strCurrentChannelsPath As String = strDataDirectory + "MPS Available.dat"
-        Dim strTortatraQueriesFilePath As String = strDataDirectory + "Tortatra Queries.txt"
+        Dim strTortatraQueriesFilePath As String = strDataDirectory + "SELSALOR Catalog.txt"   'the catalog UpdateCatalogListViaInternet writes
         Dim strPassword As String
         Dim strError As String = ""
         ' Both list updates run before the archive is built. The text they return is replaced by

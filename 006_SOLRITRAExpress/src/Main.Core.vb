@@ -271,6 +271,12 @@ Partial Public Class Main
         blnCheckReportsProximity = objINIFile.GetBoolean(CallsignAndQualifier, "Check form reports proximity", blnCheckReportsProximity)
         ' The gateway channel lists ask for the callsign's own service codes, the ham code by default
         strServiceCodes = objINIFile.GetString(CallsignAndQualifier, "Service Codes", strHamServiceCode)
+        ' The radio setup's "Log radio commands", and the location PositionReport saves, as its CheckUsePositionReportLocation sets it
+        blnLogRadioCommands = objINIFile.GetBoolean("Properties", "Debug Radio", blnLogRadioCommands)
+        blnUsePositionReportLocation = objINIFile.GetBoolean(CallsignAndQualifier, "Use Position Report Location", False)
+        objPositionReportLocation.dblLatitude = ParseLatLong(objINIFile.GetString("Position Report", "Latitude", "00-00.00N"))
+        objPositionReportLocation.dblLongitude = ParseLatLong(objINIFile.GetString("Position Report", "Longitude", "000-00.00E"))
+        objPositionReportLocation.blnValid = blnUsePositionReportLocation And objPositionReportLocation.dblLatitude <> 0 And objPositionReportLocation.dblLongitude <> 0
 
         ' The global store is opened once the callsign is known, as it creates that callsign's folders
         If objGlobalDatabase Is Nothing Then
@@ -331,6 +337,8 @@ Partial Public Class Main
         If CallsignAndQualifier() <> strOldCallsign Then
             objExpressDatabase.Close()
             objINIFile.ChangeCallSign(strOldCallsign, CallsignAndQualifier())
+            ' The new callsign is registered with its password as at a first start, now or at the next start
+            objINIFile.WriteBoolean(CallsignAndQualifier, "Need Account Update", True)
         ElseIf String.Compare(strOldPassword, strMyPassword) <> 0 Then
             ' The server knows the password it last registered: RegisterCallsign changes it, now or at the next start
             If objINIFile.GetString(strOldCallsign, "Previous Password2", "") = "" Then WriteEncryptedINIString(strOldCallsign, "Previous Password2", strOldPassword)

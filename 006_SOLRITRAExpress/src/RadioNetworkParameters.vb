@@ -107,6 +107,7 @@ Public Class RadioNetworkParameters
     Private Function UpdateMPSList() As String
         Cursor = Cursors.WaitCursor
         Dim strError As String = UpdateMPSListViaInternet()
+        dicAvailableMPS = Nothing  'Show the lists just updated, not the ones loaded before
         If strError = "" Then DisplayMPSList()
         dicMPS = Nothing  'Refresh the list of all MPS
         Cursor = Cursors.Default
