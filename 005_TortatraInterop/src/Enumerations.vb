@@ -12,8 +12,8 @@ Public Class Enumerations
     Public Const intFrequencyMinVHF As Integer = 30000000
     Public Const intFrequencyMaxVHF As Integer = 1300000000
 
-    ' Mode codes asked for: packet 1200 to 38400 baud on VHF; Pactor, WINMOR, ARDOP and VARA on HF
-    Public Const strModesVHF As String = "0,1,2,3,4,5"
+    ' Mode codes asked for: packet 1200 to 38400 baud and Vara FM (51, 52) on VHF; Pactor, WINMOR, ARDOP and VARA on HF
+    Public Const strModesVHF As String = "0,1,2,3,4,5,51,52"
     Public Const strModesHF As String = "11,12,13,14,15,16,17,18,19,20,21,22,40,41,42,43,44,50,53,54"
 
     ''' <summary>

@@ -172,7 +172,7 @@ Public Class ChannelsSelector
             stcChannel.GridSquare = grdChannels.SelectedRows(0).Cells(3).Value.ToString
             stcChannel.Range = CInt(grdChannels.SelectedRows(0).Cells(4).Value)
             stcChannel.Bearing = CInt(grdChannels.SelectedRows(0).Cells(5).Value)
-            stcChannel.PathQuality = CInt(grdChannels.SelectedRows(0).Cells(6).Value)
+            stcChannel.PathQuality = If(IsNumeric(grdChannels.SelectedRows(0).Cells(6).Value), CInt(grdChannels.SelectedRows(0).Cells(6).Value), -1)
             Return True
         Catch
             Return False

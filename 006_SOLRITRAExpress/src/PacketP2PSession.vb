@@ -1052,6 +1052,7 @@ Public Class PacketP2PSession
         Catch
         End Try
 
+        objMain.UpdateMainStatusBar("No active session.", "", False)
         txtPacketSession.Clear()
         Log("*** Closing...".ToString & vbCr)
         ' Runs while the TNC object is still open, since FormClosed closes it afterwards.

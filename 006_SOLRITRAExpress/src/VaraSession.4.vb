@@ -563,7 +563,7 @@ Partial Public Class VaraSession
                 If intCheckedPropagation >= 10 Then
                     intCheckedPropagation = -1
                     Dim objPropagation As New UpdatePropagation
-                    If Not blnPeerToPeer Then
+                    If Not blnPeerToPeer And strTNCname <> "Vara FM" Then
                         If objPropagation.NeedPropagationUpdate = True Then
                             Dim dlgNeedPropUpdate As New DialogNeedPropUpdate
                             If dlgNeedPropUpdate.ShowDialog = Windows.Forms.DialogResult.Yes Then
