@@ -1795,10 +1795,10 @@ Public Class ExpressDatabase
 
     End Function
     ''' <summary>
-    ''' The routing flag must match the session type: R for RadioOnly, L for PostOffice and C for
-    ''' every other type. The server check follows. Example: a C message with no message server on a
-    ''' session with no server passes. The same message with server X fails when the session passes
-    ''' server Y. An R message passes whatever the servers.
+    ''' The routing flag must match the session type: R for RadioOnly, L for PostOffice and C (or no
+    ''' flag) for every other type. The server check follows. Example: a C message with no message
+    ''' server on a session with no server passes. The same message with server X fails when the
+    ''' session passes server Y. An R message passes whatever the servers.
     ''' </summary>
     Private Function CheckSendMessage(objMessage As Message, enmSessionType As SessionType, Optional strMessageServer As String = "") As Boolean
         ' Find out if a message is to be sent during this connection.
@@ -1815,7 +1815,7 @@ Public Class ExpressDatabase
                 Return False
             End If
         Else
-            If objMessage.RoutingFlag <> "C" Then Return False
+            If objMessage.RoutingFlag <> "C" And objMessage.RoutingFlag <> "" Then Return False
         End If
 
         ' A message addressed to the CMS mail server goes in any session that names no server,

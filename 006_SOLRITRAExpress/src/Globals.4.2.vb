@@ -220,6 +220,7 @@ Partial Public Module Globals
         Public strMessageId As String
         Public strMessageServer As String
         Public blnP2P As Boolean
+        Public blnSendOutbox As Boolean
         Public thrSendThread As Threading.Thread = Nothing
     End Class
 

@@ -19,7 +19,7 @@ Partial Public Module Globals
     ''' never waits on the network; the thread is added to lstBackgroundThreads before Start so its
     ''' own removal at the end of MessageServerSendthread always finds it.
     ''' </summary>
-    Public Sub StartSendToMessageServer(ByVal strMessageId As String, ByVal strMessageServer As String)
+    Public Sub StartSendToMessageServer(ByVal strMessageId As String, ByVal strMessageServer As String, Optional ByVal blnSendOutbox As Boolean = False)
 
         If blnProgramClosing Then Return
         Try
@@ -27,6 +27,7 @@ Partial Public Module Globals
             Dim objInfo As New AutoMessageServerInfo
             objInfo.strMessageId = strMessageId
             objInfo.strMessageServer = strMessageServer
+            objInfo.blnSendOutbox = blnSendOutbox
 
             ' A background thread does not keep the process alive, so closing the program is not
             ' held up by a send that is still waiting or connecting.
@@ -62,6 +63,8 @@ Partial Public Module Globals
         Dim objInfo As AutoMessageServerInfo = objArg
         Dim objStation As TelnetStationClass = FindMailServer(objInfo.strMessageServer)
         If objStation Is Nothing Then objStation = FindP2PServer(objInfo.strMessageServer)
+        ' A session the user starts sends the Outbox whatever the background-poll setting.
+        If objStation IsNot Nothing And objInfo.blnSendOutbox Then objStation.blnAutoSendMessages = True
 
         If objStation IsNot Nothing And Not blnProgramClosing Then
 

@@ -870,7 +870,8 @@ Partial Public Class Main
 
     ''' <summary>
     ''' Opens the session form for the type chosen in cmbSessionType. Telnet Tortatra, Radio-only
-    ''' and P2P have no window: they exchange through the background telnet send.
+    ''' and P2P have no window: they exchange through the background telnet send, Tortatra and
+    ''' Radio-only sending the whole Outbox.
     ''' </summary>
     Public Sub StartSession()
 
@@ -890,12 +891,12 @@ Partial Public Class Main
         Dim frmSession As Form = Nothing
         If strType = "Telnet Tortatra" Then
             If blnUseSOLRITRARelay And blnTelnetRelayLocal Then
-                StartSendToMessageServer("", strSOLRITRARelayLocalMailServer)
+                StartSendToMessageServer("", strSOLRITRARelayLocalMailServer, True)
             Else
-                StartSendToMessageServer("", strCMSMailServer)
+                StartSendToMessageServer("", strCMSMailServer, True)
             End If
         ElseIf strType = "Telnet Radio-only" Then
-            StartSendToMessageServer("", strSOLRITRARelayROMailServer)
+            StartSendToMessageServer("", strSOLRITRARelayROMailServer, True)
         ElseIf strType = "Telnet P2P" Then
             LoadP2PTelnetList()
             If dicP2PTelnetStations.Count = 0 Then
