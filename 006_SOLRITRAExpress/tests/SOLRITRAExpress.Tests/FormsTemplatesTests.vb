@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Templates, HTML forms, form data reports, import/export and backups, run in a fresh program
-''' folder with callsign N0CALL. Each dialog the program opens is answered by DialogAnswerer as a
+''' folder with callsign N0CALL. Each dialog the program opens is answered by ModalAnswerer as a
 ''' person would: it enters the file name and goes on, or answers a message box OK and keeps its text.
 ''' </summary>
 <Collection("Globals")>
@@ -64,7 +64,7 @@ Public Class FormsTemplatesTests
         thrBrowser.Start()
 
         Dim objTemplate As New Template(Nothing)
-        Using objAnswerer As New DialogAnswerer
+        Using objAnswerer As New ModalAnswerer
             Assert.True(objTemplate.ReadTemplate(New Template.TemplateReadArgs With {.strTemplateFile = "Incident", .strMsgTo = "W1AW", .strMsgSender = "N0CALL"}), String.Join("; ", objAnswerer.lstShown))
         End Using
         Assert.Equal("W1AW", objTemplate.strTo)
@@ -130,7 +130,7 @@ Public Class FormsTemplatesTests
         Assert.StartsWith("Checking in from FN31PR", objTemplate.strMessage)
 
         frmManager.tvTemplates.SelectedNode = frmManager.tvTemplates.Nodes(2).Nodes(0)
-        Using objAnswerer As New DialogAnswerer
+        Using objAnswerer As New ModalAnswerer
             frmManager.mnuRemove.PerformClick()
             Assert.Equal({"Remove template Net Check.txt"}, objAnswerer.lstShown.ToArray)
         End Using
@@ -142,7 +142,7 @@ Public Class FormsTemplatesTests
     <Fact>
     Public Sub MissingTemplateIsReportedAndNothingIsFilled()
         Dim objTemplate As New Template(Nothing)
-        Using objAnswerer As New DialogAnswerer
+        Using objAnswerer As New ModalAnswerer
             Assert.False(objTemplate.ReadTemplate(New Template.TemplateReadArgs With {.strTemplateFile = "No Such Template"}))
             Assert.Contains("Unable to open template file: No Such Template", String.Join("; ", objAnswerer.lstShown))
         End Using
@@ -159,7 +159,7 @@ Public Class FormsTemplatesTests
         frmReport.Show()
         Assert.Contains("Damage", frmReport.cmbFormName.Items.Cast(Of String))
         frmReport.cmbFormName.Text = "Damage"
-        Using objAnswerer As New DialogAnswerer With {.strFileName = strFolder & "/damage.csv"}
+        Using objAnswerer As New ModalAnswerer With {.strFileName = strFolder & "/damage.csv"}
             frmReport.btnGenerateCSV.PerformClick()
             objAnswerer.strFileName = strFolder & "/damage.kml"
             frmReport.btnGenerateKML.PerformClick()
@@ -184,7 +184,7 @@ Public Class FormsTemplatesTests
         frm309.Show()
         frm309.txtOutputPdfFile.Text = strFolder & "/ics309.pdf"
         frm309.chkIncludeInbox.Checked = True
-        Using objAnswerer As New DialogAnswerer With {.strFileName = strFolder & "/ics309.csv"}
+        Using objAnswerer As New ModalAnswerer With {.strFileName = strFolder & "/ics309.csv"}
             frm309.btnGenerate309.PerformClick()
             frm309.btnGenerateCSV.PerformClick()
             Assert.Equal({"The 309 pdf file was written to " & strFolder & "/ics309.pdf", "The CSV file with 1 entries was written to " & strFolder & "/ics309.csv"}, objAnswerer.lstShown.ToArray)
@@ -199,7 +199,7 @@ Public Class FormsTemplatesTests
         Dim objMessage As Message = SaveInboxMessage("Export me")
         Dim strFile As String = strFolder & "/export.xml"
         Dim lstExport As New List(Of ExportMessage) From {New ExportMessage With {.strMessageId = objMessage.MessageId, .strFolderType = "Personal", .strFolder = "Kept", .dttDate = Date.UtcNow}}
-        Using objAnswerer As New DialogAnswerer With {.strFileName = strFile}
+        Using objAnswerer As New ModalAnswerer With {.strFileName = strFile}
             Call New ExportMessages().Export(lstExport, True, True)
             Assert.False(objExpressDatabase.MessageInRegister(objMessage.MessageId))
 
@@ -217,7 +217,7 @@ Public Class FormsTemplatesTests
     Public Sub ImportOfBadXmlIsRefused()
         Dim strFile As String = strFolder & "/bad.xml"
         File.WriteAllText(strFile, "<SOLRITRA_Express_Message_Export><message_list></message_list></SOLRITRA_Express_Message_Export>")
-        Using objAnswerer As New DialogAnswerer With {.strFileName = strFile}
+        Using objAnswerer As New ModalAnswerer With {.strFileName = strFile}
             Call New ImportMessages().Import()
             Assert.Equal({"Unable to find export_parameters section of xml file"}, objAnswerer.lstShown.ToArray)
         End Using
@@ -229,7 +229,7 @@ Public Class FormsTemplatesTests
         Dim strFile As String = strFolder & "/contacts.txt"
         Dim frmContacts As New Contacts
         frmContacts.Show()
-        Using objAnswerer As New DialogAnswerer With {.strFileName = strFile}
+        Using objAnswerer As New ModalAnswerer With {.strFileName = strFile}
             frmContacts.mnuExportContacts.PerformClick()
             objExpressDatabase.RemoveContact("Ann")
             frmContacts.mnuImportContacts.PerformClick()
@@ -325,7 +325,7 @@ Public Class FormsTemplatesTests
         Dim intHandle As IntPtr = frmMain.Handle
 
         Dim objUpdate As New StandardFormsUpdate
-        Using objServer As Process = StartWebServices(strUpdates), objAnswerer As New DialogAnswerer
+        Using objServer As Process = StartWebServices(strUpdates), objAnswerer As New ModalAnswerer
             Try
                 Dim thrUpdate As New Threading.Thread(AddressOf objUpdate.MainLoop) With {.IsBackground = True}
                 thrUpdate.Start()
@@ -356,7 +356,7 @@ Public Class FormsTemplatesTests
         Dim intHandle As IntPtr = frmMain.Handle
         blnAutoupdateRestart = False
 
-        Using objServer As Process = StartWebServices(strUpdates), objAnswerer As New DialogAnswerer
+        Using objServer As Process = StartWebServices(strUpdates), objAnswerer As New ModalAnswerer
             Dim objUpdate As New Autoupdate(False)
             Try
                 objUpdate.SetAutoudateCheckInterval(0)
@@ -429,62 +429,8 @@ Public Class FormsTemplatesTests
         Next
     End Sub
 
-    ''' <summary>
-    ''' Answers every modal dialog shown on this thread: enters strFileName and presses its Import,
-    ''' Export, Next, OK, Update or Generate button, or answers a message box OK and keeps its text
-    ''' in lstShown. A dialog still open after its button was pressed is closed.
-    ''' </summary>
+    ' Kept by this name for the test classes that use it
     Friend Class DialogAnswerer
-        Implements IDisposable
-
-        Public ReadOnly lstShown As New List(Of String)
-        Public strFileName As String = ""
-        Private ReadOnly lstAnswered As New HashSet(Of System.Windows.Forms.Form)
-        Private WithEvents tmrAnswer As New System.Windows.Forms.Timer With {.Interval = 100}
-
-        Public Sub New()
-            tmrAnswer.Start()
-        End Sub
-
-        Private Sub tmrAnswer_Tick(sender As Object, e As EventArgs) Handles tmrAnswer.Tick
-            For Each objForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
-                If Not objForm.Modal Then Continue For
-                ' A dialog that stays open after its button was pressed is closed
-                If lstAnswered.Contains(objForm) Then
-                    objForm.Close()
-                    Continue For
-                End If
-                Dim objButtons() As System.Windows.Forms.Control = AllControls(objForm).Where(Function(c) TypeOf c Is System.Windows.Forms.Button AndAlso
-                    ({"btnImport", "btnExport", "btnNext", "lblOK", "BtnUpdate", "btnGenerateFile"}.Contains(c.Name) OrElse c.Text = "Import" OrElse c.Text = "Update")).ToArray
-                If objButtons.Length > 0 Then
-                    For Each objText As System.Windows.Forms.Control In {"txtFileName", "txtCSVFile", "txtKMLFile"}.SelectMany(Function(n) objForm.Controls.Find(n, True))
-                        objText.Text = strFileName
-                    Next
-                    lstAnswered.Add(objForm)
-                    ' Pressed after this tick, so a message box the button shows is answered too
-                    Dim objButton As System.Windows.Forms.Button = DirectCast(objButtons(0), System.Windows.Forms.Button)
-                    objForm.BeginInvoke(New Action(AddressOf objButton.PerformClick))
-                Else
-                    Dim objText As Reflection.FieldInfo = objForm.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                    lstShown.Add(If(objText Is Nothing, objForm.Text, CStr(objText.GetValue(objForm))))
-                    ' A question is answered OK
-                    Dim objOK As System.Windows.Forms.Button = AllControls(objForm).OfType(Of System.Windows.Forms.Button).FirstOrDefault(Function(b) b.Text = "OK")
-                    If objOK Is Nothing Then
-                        objForm.Close()
-                    Else
-                        lstAnswered.Add(objForm)
-                        objForm.BeginInvoke(New Action(AddressOf objOK.PerformClick))
-                    End If
-                End If
-            Next
-        End Sub
-
-        Private Function AllControls(objParent As System.Windows.Forms.Control) As IEnumerable(Of System.Windows.Forms.Control)
-            Return objParent.Controls.Cast(Of System.Windows.Forms.Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            tmrAnswer.Dispose()
-        End Sub
+        Inherits ModalAnswerer
     End Class
 End Class

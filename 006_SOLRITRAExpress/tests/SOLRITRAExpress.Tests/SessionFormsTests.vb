@@ -13,34 +13,17 @@ Public Class SessionFormsTests
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
-    Private ReadOnly lstDialogs As New List(Of String)
-    Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
+    Private objDialogs As ModalAnswerer
 
     Public Sub New()
         strFolder = OpenProgramFolder("SessionForms")
-        objUsageStats = New UsageStats
-        frmMain = New Main
-        objMain = frmMain
-        ' Propagation data is current, so the poll timers ask no question.
-        File.WriteAllText(strDataDirectory & "SOLRITRA Path Indices.dat", "")
-        File.WriteAllText(strDataDirectory & "Path Quality.csv", "")
-        dttLastPropUpdateDeclined = Date.UtcNow
-        tmrDialogs.Start()
+        frmMain = NewSessionMain()
+        objDialogs = New ModalAnswerer(Nothing)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        tmrDialogs.Stop()
+        objDialogs.Dispose()
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
-    End Sub
-
-    ' A message box a form raises is closed as the operator would, and noted.
-    Private Sub tmrDialogs_Tick(sender As Object, e As EventArgs) Handles tmrDialogs.Tick
-        For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
-            If frmOpen.Modal Then
-                lstDialogs.Add(frmOpen.Text)
-                frmOpen.Close()
-            End If
-        Next
     End Sub
 
     ' Starts a stand-in of stubs/ once no other run holds its port, and waits until it listens there.
@@ -105,7 +88,7 @@ Public Class SessionFormsTests
         Finally
             CloseSession(frmSession)
         End Try
-        Assert.Equal({"Important notice"}, lstDialogs)
+        Assert.Equal({"Important notice"}, objDialogs.lstTitles)
     End Sub
 
     <Fact>
@@ -157,7 +140,7 @@ Public Class SessionFormsTests
             CloseSession(frmSession)
         End Try
         Assert.False(objSession.Active)
-        Assert.Empty(lstDialogs)
+        Assert.Empty(objDialogs.lstTitles)
     End Sub
 
 End Class

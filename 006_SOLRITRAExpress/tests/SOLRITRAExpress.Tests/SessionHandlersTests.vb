@@ -14,34 +14,17 @@ Public Class SessionHandlersTests
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
-    Private ReadOnly lstDialogs As New List(Of String)
-    Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
+    Private objDialogs As ModalAnswerer
 
     Public Sub New()
         strFolder = OpenProgramFolder("SessionHandlers")
-        objUsageStats = New UsageStats
-        frmMain = New Main
-        objMain = frmMain
-        ' Propagation data is current, so the poll timer asks no question.
-        File.WriteAllText(strDataDirectory & "SOLRITRA Path Indices.dat", "")
-        File.WriteAllText(strDataDirectory & "Path Quality.csv", "")
-        dttLastPropUpdateDeclined = Date.UtcNow
-        tmrDialogs.Start()
+        frmMain = NewSessionMain()
+        objDialogs = New ModalAnswerer()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        tmrDialogs.Stop()
+        objDialogs.Dispose()
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
-    End Sub
-
-    ' A question a form asks is answered OK, and noted by its title.
-    Private Sub tmrDialogs_Tick(sender As Object, e As EventArgs) Handles tmrDialogs.Tick
-        For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
-            If frmOpen.Modal Then
-                lstDialogs.Add(frmOpen.Text)
-                frmOpen.DialogResult = System.Windows.Forms.DialogResult.OK
-            End If
-        Next
     End Sub
 
     Private Sub StartProcess(strFile As String, strArguments As String)
@@ -120,7 +103,7 @@ Public Class SessionHandlersTests
         Finally
             CloseSession(frmSession)
         End Try
-        Assert.Equal({"Confirm adding favorite", "Confirm removing favorite"}, lstDialogs)
+        Assert.Equal({"Confirm adding favorite", "Confirm removing favorite"}, objDialogs.lstTitles)
     End Sub
 
     <Fact>
@@ -197,7 +180,7 @@ Public Class SessionHandlersTests
         Finally
             CloseSession(frmSession)
         End Try
-        Assert.Empty(lstDialogs)
+        Assert.Empty(objDialogs.lstTitles)
     End Sub
 
 End Class

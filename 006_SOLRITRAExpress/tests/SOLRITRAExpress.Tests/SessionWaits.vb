@@ -108,4 +108,78 @@ Public Module SessionWaits
         If intPort <> 0 Then Assert.True(WaitFor(Function() PortAnswers(intPort), 30), strName & " did not start")
         Return objProcess
     End Function
+
+    ' The main window of a session test, never shown; propagation data is current, so the poll
+    ' timers ask no question.
+    Public Function NewSessionMain() As Main
+        objUsageStats = New UsageStats
+        objMain = New Main
+        File.WriteAllText(strDataDirectory & "SOLRITRA Path Indices.dat", "")
+        File.WriteAllText(strDataDirectory & "Path Quality.csv", "")
+        dttLastPropUpdateDeclined = Date.UtcNow
+        Return objMain
+    End Function
 End Module
+
+''' <summary>
+''' Answers every modal dialog shown on this thread: enters strFileName and presses its Import,
+''' Export, Next, OK, Update or Generate button, or presses a message box's button strButton (closes
+''' it if strButton is Nothing or it has no such button), keeping its text in lstShown and its title
+''' in lstTitles. A dialog still open after its button was pressed is closed.
+''' </summary>
+Public Class ModalAnswerer
+    Implements IDisposable
+
+    Public ReadOnly lstShown As New List(Of String)
+    Public ReadOnly lstTitles As New List(Of String)
+    Public strFileName As String = ""
+    Private ReadOnly strButton As String
+    Private ReadOnly lstAnswered As New HashSet(Of System.Windows.Forms.Form)
+    Private WithEvents tmrAnswer As New System.Windows.Forms.Timer With {.Interval = 100}
+
+    Public Sub New(Optional strButton As String = "OK")
+        Me.strButton = strButton
+        tmrAnswer.Start()
+    End Sub
+
+    Private Sub tmrAnswer_Tick(sender As Object, e As EventArgs) Handles tmrAnswer.Tick
+        For Each objForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
+            If Not objForm.Modal Then Continue For
+            ' A dialog that stays open after its button was pressed is closed
+            If lstAnswered.Contains(objForm) Then
+                objForm.Close()
+                Continue For
+            End If
+            Dim objButtons() As System.Windows.Forms.Control = AllControls(objForm).Where(Function(c) TypeOf c Is System.Windows.Forms.Button AndAlso
+                ({"btnImport", "btnExport", "btnNext", "lblOK", "BtnUpdate", "btnGenerateFile"}.Contains(c.Name) OrElse c.Text = "Import" OrElse c.Text = "Update")).ToArray
+            If objButtons.Length > 0 Then
+                For Each objText As System.Windows.Forms.Control In {"txtFileName", "txtCSVFile", "txtKMLFile"}.SelectMany(Function(n) objForm.Controls.Find(n, True))
+                    objText.Text = strFileName
+                Next
+                lstAnswered.Add(objForm)
+                ' Pressed after this tick, so a message box the button shows is answered too
+                Dim objButton As System.Windows.Forms.Button = DirectCast(objButtons(0), System.Windows.Forms.Button)
+                objForm.BeginInvoke(New Action(AddressOf objButton.PerformClick))
+            Else
+                Dim objText As Reflection.FieldInfo = objForm.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                lstShown.Add(If(objText Is Nothing, objForm.Text, CStr(objText.GetValue(objForm))))
+                lstTitles.Add(objForm.Text)
+                Dim objOK As System.Windows.Forms.Button = AllControls(objForm).OfType(Of System.Windows.Forms.Button).FirstOrDefault(Function(b) b.Text = strButton)
+                If objOK Is Nothing Then
+                    objForm.Close()
+                Else
+                    lstAnswered.Add(objForm)
+                    objForm.BeginInvoke(New Action(AddressOf objOK.PerformClick))
+                End If
+            End If
+        Next
+    End Sub
+
+    Private Function AllControls(objParent As System.Windows.Forms.Control) As IEnumerable(Of System.Windows.Forms.Control)
+        Return objParent.Controls.Cast(Of System.Windows.Forms.Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        tmrAnswer.Dispose()
+    End Sub
+End Class
