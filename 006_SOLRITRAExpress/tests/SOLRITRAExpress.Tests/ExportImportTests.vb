@@ -49,7 +49,7 @@ Public Class ExportImportTests
         Assert.True(objMessage.EncodeMime())
         objExpressDatabase.SaveMessage(objMessage, "Inbox", False, True, False)
         Dim strFile As String = strFolder & "/export.xml"
-        Using objAnswerer As New FormsTemplatesTests.DialogAnswerer With {.strFileName = strFile}
+        Using objAnswerer As New ModalAnswerer With {.strFileName = strFile}
             Call New ExportMessages().Export({New ExportMessage With {.strMessageId = objMessage.MessageId, .strFolderType = "Fixed", .strFolder = "Inbox"}}.ToList, True, True)
             Call New ImportMessages().Import()
             Assert.Contains("Number of messages imported = 1", String.Join("; ", objAnswerer.lstShown))

@@ -428,9 +428,4 @@ Public Class FormsTemplatesTests
             End Try
         Next
     End Sub
-
-    ' Kept by this name for the test classes that use it
-    Friend Class DialogAnswerer
-        Inherits ModalAnswerer
-    End Class
 End Class

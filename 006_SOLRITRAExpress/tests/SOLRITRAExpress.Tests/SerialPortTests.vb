@@ -14,33 +14,17 @@ Public Class SerialPortTests
     Private ReadOnly strFolder As String
     Private ReadOnly frmMain As Main
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
-    Private ReadOnly lstDialogs As New List(Of String)
-    Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
+    Private objDialogs As ModalAnswerer
 
     Public Sub New()
         strFolder = OpenProgramFolder("SerialPort")
-        objUsageStats = New UsageStats
-        frmMain = New Main
-        objMain = frmMain
-        File.WriteAllText(strDataDirectory & "SOLRITRA Path Indices.dat", "")
-        File.WriteAllText(strDataDirectory & "Path Quality.csv", "")
-        dttLastPropUpdateDeclined = Date.UtcNow
-        tmrDialogs.Start()
+        frmMain = NewSessionMain()
+        objDialogs = New ModalAnswerer(Nothing)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        tmrDialogs.Stop()
+        objDialogs.Dispose()
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
-    End Sub
-
-    ' A message box a form raises is closed as the operator would, and noted.
-    Private Sub tmrDialogs_Tick(sender As Object, e As EventArgs) Handles tmrDialogs.Tick
-        For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
-            If frmOpen.Modal Then
-                lstDialogs.Add(frmOpen.Text)
-                frmOpen.Close()
-            End If
-        Next
     End Sub
 
     Private Sub Start(strProgram As String, strArguments As String)
@@ -93,7 +77,7 @@ Public Class SerialPortTests
             frmMain.Dispose()
             frmSession.Close()
         End Try
-        Assert.Empty(lstDialogs)
+        Assert.Empty(objDialogs.lstTitles)
     End Sub
 
 End Class

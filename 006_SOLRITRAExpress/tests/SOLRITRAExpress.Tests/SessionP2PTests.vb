@@ -16,7 +16,8 @@ Public Class SessionP2PTests
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
     Private ReadOnly sbdTncLog As New System.Text.StringBuilder
     Private ReadOnly strCallerId, strAnswererId As String
-    Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
+    ' Closes a dialog the form raises (the offer to update propagation estimates)
+    Private objDialogs As ModalAnswerer
 
     Public Sub New()
         objSELSALORInterop = New TortatraInterop.TortatraInterop("http://127.0.0.1:9/", "127.0.0.1")
@@ -32,18 +33,7 @@ Public Class SessionP2PTests
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
-        tmrDialogs.Start()
-    End Sub
-
-    ' A dialog the form raises (the offer to update propagation estimates) is closed like the
-    ' operator would.
-    Private Sub tmrDialogs_Tick(sender As Object, e As EventArgs) Handles tmrDialogs.Tick
-        For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
-            If frmOpen.Modal Then
-                frmOpen.Close()
-                Exit For
-            End If
-        Next
+        objDialogs = New ModalAnswerer(Nothing)
     End Sub
 
     ' Makes the program folder and callsign current, as the program's start does, and posts a
@@ -79,7 +69,7 @@ Public Class SessionP2PTests
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        tmrDialogs.Stop()
+        objDialogs.Dispose()
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 

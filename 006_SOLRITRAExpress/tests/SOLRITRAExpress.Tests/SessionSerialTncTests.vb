@@ -17,19 +17,12 @@ Public Class SessionSerialTncTests
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
     Private ReadOnly intServerPort As Integer = FreePort()
     Private ReadOnly strOutboxId As String
-    Private ReadOnly lstDialogs As New List(Of String)
-    Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
+    Private objDialogs As ModalAnswerer
 
     Public Sub New()
         strFolder = OpenProgramFolder("SessionSerialTnc")
-        objUsageStats = New UsageStats
-        frmMain = New Main
-        objMain = frmMain
-        ' Propagation data is current, so the poll timer asks no question.
-        File.WriteAllText(strDataDirectory & "SOLRITRA Path Indices.dat", "")
-        File.WriteAllText(strDataDirectory & "Path Quality.csv", "")
-        dttLastPropUpdateDeclined = Date.UtcNow
-        tmrDialogs.Start()
+        frmMain = NewSessionMain()
+        objDialogs = New ModalAnswerer(Nothing)
 
         ' The TNC stand-in finds the message server through this setting.
         Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
@@ -57,18 +50,8 @@ Public Class SessionSerialTncTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        tmrDialogs.Stop()
+        objDialogs.Dispose()
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
-    End Sub
-
-    ' A message box a form raises is closed as the operator would, and noted.
-    Private Sub tmrDialogs_Tick(sender As Object, e As EventArgs) Handles tmrDialogs.Tick
-        For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
-            If frmOpen.Modal Then
-                lstDialogs.Add(frmOpen.Text)
-                frmOpen.Close()
-            End If
-        Next
     End Sub
 
     ' Starts the serial-TNC stand-in with one TNC on a free port and waits until it listens.
@@ -168,7 +151,7 @@ Public Class SessionSerialTncTests
         Finally
             CloseSession(frmSession)
         End Try
-        Assert.Empty(lstDialogs)
+        Assert.Empty(objDialogs.lstTitles)
     End Sub
 
     <Fact>

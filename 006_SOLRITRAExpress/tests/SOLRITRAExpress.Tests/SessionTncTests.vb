@@ -14,15 +14,15 @@ Public Class SessionTncTests
     Private ReadOnly lstProcesses As New List(Of System.Diagnostics.Process)
     Private ReadOnly intServerPort As Integer = FreePort()
     Private ReadOnly strOutboxId As String
-    Private ReadOnly lstDialogs As New List(Of String)
-    Private WithEvents tmrDialogs As New System.Windows.Forms.Timer With {.Interval = 200}
+    ' Closes the offer to update propagation estimates and a message box, noting their titles
+    Private objDialogs As ModalAnswerer
 
     Public Sub New()
         strFolder = OpenProgramFolder("SessionTnc")
         objUsageStats = New UsageStats
         frmMain = New Main
         objMain = frmMain
-        tmrDialogs.Start()
+        objDialogs = New ModalAnswerer(Nothing)
 
         ' The TNC stand-ins, also the one a form starts, find the message server through this setting.
         Environment.SetEnvironmentVariable("TNCHOSTS_SERVER", "127.0.0.1:" & intServerPort.ToString)
@@ -50,20 +50,8 @@ Public Class SessionTncTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        tmrDialogs.Stop()
+        objDialogs.Dispose()
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
-    End Sub
-
-    ' A dialog the form raises (the offer to update propagation estimates after ten seconds, a
-    ' message box) is closed like the operator would, and noted.
-    Private Sub tmrDialogs_Tick(sender As Object, e As EventArgs) Handles tmrDialogs.Tick
-        For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
-            If frmOpen.Modal Then
-                lstDialogs.Add(frmOpen.Text)
-                frmOpen.Close()
-                Exit For
-            End If
-        Next
     End Sub
 
     Private Shared Function FindItem(frmForm As System.Windows.Forms.Form, strName As String) As System.Windows.Forms.ToolStripItem
@@ -169,7 +157,7 @@ Public Class SessionTncTests
         Dim frmSession As System.Windows.Forms.Form = CType(objSession, System.Windows.Forms.Form)
         Try
             Assert.True(WaitFor(Function() FindItem(frmSession, "lblStatus").Text = "Vara TNC initialization failed", 30), "no failure shown")
-            Assert.Contains("Unable to open Vara command port", lstDialogs)
+            Assert.Contains("Unable to open Vara command port", objDialogs.lstTitles)
             Assert.Contains("*** Failure to open Command Port", frmSession.Controls.Find("txtVaraSession", True)(0).Text)
             Assert.False(FindItem(frmSession, "mnuStart").Enabled)
         Finally

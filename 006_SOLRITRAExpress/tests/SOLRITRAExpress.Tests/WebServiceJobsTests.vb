@@ -37,7 +37,7 @@ Public Class WebServiceJobsTests
     <Fact>
     Public Sub HybridStationsAreListedAsMpsInHybridNetworkParameters()
         ' At the first open the person agrees to create the list of SOLRITRA available as MPS
-        Using frmParameters As New RadioNetworkParameters, objAnswerer As New FormsTemplatesTests.DialogAnswerer
+        Using frmParameters As New RadioNetworkParameters, objAnswerer As New ModalAnswerer
             frmParameters.Show()
             Assert.True(WaitFor(Function() frmParameters.cmbMPS1.Items.Count > 1, 30), String.Join("; ", objAnswerer.lstShown))
             Assert.Equal({"", "K1MPS", "W2HYB"}, frmParameters.cmbMPS1.Items.Cast(Of String))
@@ -47,7 +47,7 @@ Public Class WebServiceJobsTests
     <Fact>
     Public Sub RegisterMpsReplacesTheStationsRegisteredBefore()
         File.WriteAllText(strDataDirectory & "MPS Available.dat", "K1MPS" & vbCrLf & "W2HYB" & vbCrLf)
-        Using frmParameters As New RadioNetworkParameters, objAnswerer As New FormsTemplatesTests.DialogAnswerer
+        Using frmParameters As New RadioNetworkParameters, objAnswerer As New ModalAnswerer
             frmParameters.Show()
             Assert.True(WaitFor(Function() frmParameters.cmbMPS1.Items.Count > 1, 30))
             For Each strMPS As String In {"K1MPS", "W2HYB"}
