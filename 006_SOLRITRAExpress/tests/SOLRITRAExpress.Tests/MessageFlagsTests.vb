@@ -55,7 +55,7 @@ Public Class MessageFlagsTests
         Dim objMessage As Message = NewMessage("Ops")
         objExpressDatabase.SaveMessage(objMessage, "Ops & Logs", True, False, False)
         Dim strFile As String = strFolder & "/export.xml"
-        Using objAnswerer As New FormsTemplatesTests.DialogAnswerer With {.strFileName = strFile}
+        Using objAnswerer As New ModalAnswerer With {.strFileName = strFile}
             ' Archived and deleted, so the import does not find it already there
             Call New ExportMessages().Export({New ExportMessage With {.strMessageId = objMessage.MessageId, .strFolderType = "Personal", .strFolder = "Ops & Logs"}}.ToList, True, True)
             Call New ImportMessages().Import()

@@ -37,7 +37,7 @@ Public Class OutboxSendTests
     <Fact>
     Public Sub MessageWithNoFlagGoesOverTelnetTortatraStartedByTheUser()
         blnTelnetBackgroundSendOutbox = False
-        Using dlgCatalog As New SELSALORCatalog, objAnswerer As New FormsTemplatesTests.DialogAnswerer
+        Using dlgCatalog As New SELSALORCatalog, objAnswerer As New ModalAnswerer
             dlgCatalog.Show()
             dlgCatalog.btnUpdateCatalog.PerformClick()
         End Using

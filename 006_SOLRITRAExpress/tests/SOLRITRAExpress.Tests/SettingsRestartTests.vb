@@ -86,7 +86,7 @@ Public Class SettingsRestartTests
         ' The MPS lists of Hybrid Network Parameters, loaded before Update via Internet
         File.WriteAllText(strDataDirectory & "MPS Available.dat", "")
         File.WriteAllText(strDataDirectory & "SOLRITRA Channels.dat", "W1GW|FN42|7101000|11|00-23|PUBLIC" & vbCrLf)
-        Using frmParameters As New RadioNetworkParameters, objAnswerer As New FormsTemplatesTests.DialogAnswerer
+        Using frmParameters As New RadioNetworkParameters, objAnswerer As New ModalAnswerer
             frmParameters.Show()
             Assert.True(WaitFor(Function() frmParameters.lblLastUpdateDate.Text.StartsWith("Last MPS list update"), 30))
             frmParameters.btnUpdateMPSavailable.PerformClick()
