@@ -658,9 +658,10 @@ Friend Class PositionReport
         Me.lblLastReport.Text = "Your last position report was posted at " & strLastReport & " UTC"
 
 
-        ' Hide, not Close, so FormClosing is not raised and SaveParameters does not run after a
-        ' post.
-        Me.Hide()
+        ' SaveParameters does not run after a post: with blnEnableOpen False the FormClosing call
+        ' skips it. Close, not Hide: Mono ends ShowDialog on Hide but leaves the main window disabled.
+        blnEnableOpen = False
+        Me.Close()
 
     End Sub
 
