@@ -61,7 +61,7 @@ Public Class TemplatesMapsTests
     <Fact>
     Public Sub DefaultChannelFilesAreMadeWithNoMarsOrSharesCode()
         ' The menu item's call, with the channel data in place and no web services reached
-        For Each strFile As String In {"SOLRITRA Channels.dat", "MPS Available.dat", "Tortatra Queries.txt"}
+        For Each strFile As String In {"SOLRITRA Channels.dat", "MPS Available.dat", "SELSALOR Catalog.txt"}
             File.WriteAllText(strDataDirectory & strFile, "")
         Next
         Assert.Equal("Created " & strExecutionDirectory & "Def_SOLRITRA_Channels_Ham.zip", MakeDefaultSOLRITRAChannelsFile("PUBLIC"))
