@@ -29,7 +29,6 @@ Public Class UsageStatsTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         WaitFor(Function() lstBackgroundThreads.Count = 0, 30)
-        blnTelnetBackgroundSendOutbox = False
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
@@ -43,7 +42,6 @@ Public Class UsageStatsTests
         Assert.True(objMessage.EncodeMime())
         objExpressDatabase.SaveMessage(objMessage, "Outbox", False, False, False)
         objExpressDatabase.SetMessageSendPending(objMessage.MessageId, True, True)
-        blnTelnetBackgroundSendOutbox = True
 
         frmMain.cmbSessionType.Text = "Telnet Tortatra"
         frmMain.StartSession()
