@@ -1,7 +1,8 @@
 Imports System.Diagnostics
 
 ''' <summary>
-''' The background telnet sends, started as the main window's Start Session does, against the
+''' The background telnet sends, started as the main window's Start Session does (which sends the
+''' Outbox whatever the background-poll setting "Telnet Background Send Outbox"), against the
 ''' message-server stand-in (stubs/MessageServer): Telnet Tortatra over SSL on port 8773, the port
 ''' the code names (certificate made and trusted in Mono's store by .ci/run, CMS Host localhost),
 ''' and Telnet P2P to a station of the P2P favorites. The web-service stand-in answers the
@@ -37,7 +38,6 @@ Public Class SessionTelnetTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ' The background send ends after the last message; the stores close only then.
         WaitFor(Function() lstBackgroundThreads.Count = 0, 30)
-        blnTelnetBackgroundSendOutbox = False
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
@@ -66,13 +66,33 @@ Public Class SessionTelnetTests
 
     <Fact>
     Public Sub TelnetTortatraExchangesMessagesOverSsl()
-        ' TelnetSetup's "send outgoing messages" setting.
-        blnTelnetBackgroundSendOutbox = True
         Dim strMid As String = QueueOutboxMessage(False)
         StartSession("Telnet Tortatra")
         Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder("SESSIONTEL01", "Inbox"), 60), "no message received")
         Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder(strMid, "Sent Items"), 30), "no message sent")
         Assert.True(File.Exists(Path.Combine(strMailboxes, "W1AW", strMid & ".b2f")))
+
+        ' The counts View Usage Statistics shows for this month, once the session has ended
+        Assert.True(WaitFor(Function() lstBackgroundThreads.Count = 0, 30), "session did not end")
+        Dim intMonth As Integer = Date.UtcNow.Month - 1
+        Assert.Equal(1, objUsageStats.GetValue(intMonth, objUsageStats.intUsixIncomingCMS))
+        Assert.Equal(1, objUsageStats.GetValue(intMonth, objUsageStats.intUsixOutgoingCMS))
+        Assert.Equal(0, objUsageStats.GetValue(intMonth, objUsageStats.intUsixOutgoingMESH))
+    End Sub
+
+    <Fact>
+    Public Sub MessageWithNoFlagGoesOverTelnetTortatraStartedByTheUser()
+        ' The catalog dialog's request is saved with no routing flag
+        Using dlgCatalog As New SELSALORCatalog, objAnswerer As New ModalAnswerer
+            dlgCatalog.Show()
+            dlgCatalog.btnUpdateCatalog.PerformClick()
+        End Using
+        Dim strMid As String = objExpressDatabase.GetOutboxMessageIDList().Values.Single
+        Assert.Equal("", objExpressDatabase.GetRoutingFlag(strMid))
+
+        StartSession("Telnet Tortatra")
+        Assert.True(WaitFor(Function() objExpressDatabase.IsMIDInFolder(strMid, "Sent Items"), 60), "the request stayed in the Outbox")
+        Assert.Contains("LIST", File.ReadAllText(Path.Combine(strMailboxes, "INQUIRY", strMid & ".b2f")))
     End Sub
 
     <Fact>

@@ -30,7 +30,6 @@ Public Class WebServiceJobsTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         WaitFor(Function() lstBackgroundThreads.Count = 0, 30)
-        blnTelnetBackgroundSendOutbox = False
         CloseProgramFolder(strFolder, lstProcesses, frmMain)
     End Sub
 
@@ -82,7 +81,6 @@ Public Class WebServiceJobsTests
 
         objSELSALORInterop.CMSHost = "localhost"   ' the certificate's name (Mono matches no IP address)
         ' The Outbox message is proposed with the login, so it waits at the server when the password is refused
-        blnTelnetBackgroundSendOutbox = True
         Dim objMessage As New Message With {.MessageDate = Date.UtcNow, .Sender = "N0CALL", .Source = "N0CALL", .Subject = "After login", .Body = "Body", .RoutingFlag = "C"}
         objMessage.AddAddress("W1AW")
         Assert.True(objMessage.EncodeMime())
