@@ -315,7 +315,7 @@ Partial Public Class VaraSession
                 strProgress = "Create Radio"
                 ' The radio object is created before the TNC starts, so the frequency step below
                 ' always has one.
-                objRadio = New Radio("", If(strTNCname = "Vara FM", 0, 1500))
+                objRadio = New Radio("", intDialOffset)
                 ' Create the new B2 protocol object
                 If objB2Protocol IsNot Nothing Then objB2Protocol.Close()
                 ' P2P wins over the radio-only and post-office flags; anything else gets a CMS
@@ -358,7 +358,7 @@ Partial Public Class VaraSession
                     ElseIf KHzToHz(strFrequency) >= 1800000 And KHzToHz(strFrequency) < 450000000 Then
                         ' The dial is shown 1.5 kHz below the center. For example, 7103500 Hz
                         ' gives 7103.5 - 1.5 = 7102.000.
-                        txtDialFrequency.Text = Format(KHzToHz(strFrequency) / 1000 - If(strTNCname = "Vara FM", 0, 1.5), "0.000")
+                        txtDialFrequency.Text = Format(KHzToHz(strFrequency) / 1000 - intDialOffset / 1000, "0.000")
                         ' Only in-band frequencies are passed to the B2 protocol; the raw text
                         ' from the box is passed.
                         If objB2Protocol IsNot Nothing Then objB2Protocol.SetFrequency(txtCenterFrequency.Text)

@@ -758,7 +758,7 @@ Partial Public Class VaraSession
 
                     strProcess = "Set remembered frequency"
                     txtCenterFrequency.Text = Format(Globals.ConvertIntToDouble(stcChannel.Frequency) / 1000, "0.000")
-                    txtDialFrequency.Text = Format(Globals.ConvertStringToDouble(txtCenterFrequency.Text, "VaraHF 2") - If(strTNCname = "Vara FM", 0, 1.5), "0.000")
+                    txtDialFrequency.Text = Format(Globals.ConvertStringToDouble(txtCenterFrequency.Text, "VaraHF 2") - intDialOffset / 1000, "0.000")
                 Catch
                 End Try
 

@@ -86,7 +86,7 @@ Partial Public Class VaraSession
 
         If objRadio Is Nothing Then
             ' A radio object is created on demand so Edit can run before one exists.
-            objRadio = New Radio("", If(strTNCname = "Vara FM", 0, 1500))
+            objRadio = New Radio("", intDialOffset)
         End If
 
         ' When Edit returns True, the session is restarted and the frequency below is not resent.
@@ -105,7 +105,7 @@ Partial Public Class VaraSession
             txtDialFrequency.Clear()
             objRadio.USBMod = True ' 1/17/16 Was False which somehow broke VaraHF.DoStart because of text. 
         ElseIf intHz >= 1800000 And intHz < 450000000 Then ' 70cm ham band
-            txtDialFrequency.Text = Format(KHzToHz(strFrequency) / 1000 - If(strTNCname = "Vara FM", 0, 1.5), "0.000")
+            txtDialFrequency.Text = Format(KHzToHz(strFrequency) / 1000 - intDialOffset / 1000, "0.000")
             If objB2Protocol IsNot Nothing Then objB2Protocol.SetFrequency(txtCenterFrequency.Text)
             If objRadio IsNot Nothing Then
                 objRadio.SetFrequency(KHzToHz(strFrequency), "", True)

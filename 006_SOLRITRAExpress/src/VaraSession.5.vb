@@ -199,7 +199,7 @@ Partial Public Class VaraSession
 
         ' Adjust dial freq to 1.5 kHz lower.
 
-        txtDialFrequency.Text = Format((intFreq / 1000) - If(strTNCname = "Vara FM", 0, 1.5), "0.000")
+        txtDialFrequency.Text = Format((intFreq / 1000) - intDialOffset / 1000, "0.000")
 
         ' Now make sure the frequency will work with our radio
         If intFreq >= 1800000 And intFreq < 450000000 Then

@@ -486,7 +486,7 @@ Partial Public Class VaraSession
             Dim strDial As String = txtDialFrequency.Text.Trim
             ' Center frequency is dial plus 1500 Hz. If KHzToHz gives 14105000, the center is
             ' 14106500 Hz, shown as 14106.500.
-            Dim intCenter As Integer = KHzToHz(strDial) + If(strTNCname = "Vara FM", 0, 1500)
+            Dim intCenter As Integer = KHzToHz(strDial) + intDialOffset
             Dim strCenter As String = Format(intCenter / 1000, "0.000")
 
             txtCenterFrequency.Text = strCenter

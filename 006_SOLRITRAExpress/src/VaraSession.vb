@@ -220,6 +220,14 @@ Partial Public Class VaraSession
 
     Private strTNCname As String = "Vara"      ' name to report for this TNC
     ''' <summary>
+    ''' Hz the dial is set below the centre frequency: 1500 on HF, none for Vara FM.
+    ''' </summary>
+    Private ReadOnly Property intDialOffset As Integer
+        Get
+            Return If(strTNCname = "Vara FM", 0, 1500)
+        End Get
+    End Property
+    ''' <summary>
     ''' Each connection state pairs a foreground color with a background color. All the foregrounds
     ''' are white, so only the background tells the states apart: green for free, red for busy, dark
     ''' red for calling, navy for connected and teal for closing.
