@@ -3,9 +3,9 @@ Imports System.Text
 Imports System.Threading
 
 ''' <summary>
-''' Messages exported and imported again, a received form, moves into and out of a global folder,
-''' and a B2 message with an attachment sent to the message server stand-in, in a fresh program
-''' folder with callsign N0CALL.
+''' Messages exported and imported again (one from a personal folder "Ops & Logs"), a received form,
+''' a message's flags moved into and out of a global folder, and a B2 message with an attachment sent
+''' to the message server stand-in, in a fresh program folder with callsign N0CALL.
 ''' </summary>
 <Collection("Globals")>
 Public Class ExportImportTests
@@ -70,18 +70,47 @@ Public Class ExportImportTests
     End Sub
 
     <Fact>
-    Public Sub ReadMessageStaysReadInAndOutOfAGlobalFolder()
+    Public Sub MessageFlagsStayInAndOutOfAGlobalFolder()
         objGlobalDatabase.MakeGlobalFolder("Shared")
         Dim objMessage As Message = NewMessage("Net report", "Read once")
         objExpressDatabase.SaveMessage(objMessage, "Inbox", True, True, False)
-        objExpressDatabase.SetMessageUnread(objMessage.MessageId, False)
+        Dim strId As String = objMessage.MessageId
+        objExpressDatabase.SetMessageUnread(strId, False)
+        objExpressDatabase.SetMessageReplied(strId, True)
+        objExpressDatabase.SetMessageForwarded(strId, True)
+        objExpressDatabase.SetMessageAcknowledged(strId, True)
+        objExpressDatabase.SetMessageAttachmentsOpened(strId, True)
 
-        objExpressDatabase.ChangeFolder(objMessage.MessageId, "Shared")
-        Assert.True(objGlobalDatabase.IsMIDInFolder(objMessage.MessageId, "Shared"))
-        Assert.False(objExpressDatabase.MessageUnread(objMessage.MessageId))
-        objExpressDatabase.ChangeFolder(objMessage.MessageId, "Saved Items")
-        Assert.True(objExpressDatabase.IsMIDInFolder(objMessage.MessageId, "Saved Items"))
-        Assert.False(objExpressDatabase.MessageUnread(objMessage.MessageId))
+        objExpressDatabase.ChangeFolder(strId, "Shared")
+        Assert.True(objGlobalDatabase.IsMIDInFolder(strId, "Shared"))
+        AssertFlagsKept(strId, "Shared")
+        objExpressDatabase.ChangeFolder(strId, "Saved Items")
+        Assert.True(objExpressDatabase.IsMIDInFolder(strId, "Saved Items"))
+        AssertFlagsKept(strId, "Saved Items")
+    End Sub
+
+    Private Shared Sub AssertFlagsKept(strId As String, strFolder As String)
+        Assert.False(objExpressDatabase.MessageUnread(strId), strFolder)
+        Assert.True(objExpressDatabase.MessageReplied(strId), strFolder)
+        Assert.True(objExpressDatabase.MessageForwarded(strId), strFolder)
+        Assert.True(objExpressDatabase.MessageAcknowledged(strId), strFolder)
+        Assert.True(objExpressDatabase.MessageAttachmentsOpened(strId), strFolder)
+    End Sub
+
+    <Fact>
+    Public Sub PersonalFolderWithAnAmpersandIsImportedUnderItsName()
+        objExpressDatabase.MakePersonalFolder("Ops & Logs")
+        Dim objMessage As Message = NewMessage("Ops", "Net report")
+        objExpressDatabase.SaveMessage(objMessage, "Ops & Logs", True, False, False)
+        Dim strFile As String = strFolder & "/export.xml"
+        Using objAnswerer As New ModalAnswerer With {.strFileName = strFile}
+            ' Archived and deleted, so the import does not find it already there
+            Call New ExportMessages().Export({New ExportMessage With {.strMessageId = objMessage.MessageId, .strFolderType = "Personal", .strFolder = "Ops & Logs"}}.ToList, True, True)
+            Call New ImportMessages().Import()
+            Assert.Contains("Number of messages imported = 1", String.Join("; ", objAnswerer.lstShown))
+        End Using
+        Assert.True(objExpressDatabase.IsMIDInFolder(objMessage.MessageId, "Ops & Logs"))
+        Assert.Equal("Ops & Logs;", objINIFile.GetPersonalFolders())
     End Sub
 
     <Fact>
