@@ -460,6 +460,8 @@ Public Class ExpressDatabase
                 objMessage.Forwarded = MessageForwarded(strMessageId).ToString
                 objMessage.Acknowledged = MessageAcknowledged(strMessageId).ToString
                 objMessage.AttachmentsOpened = MessageAttachmentsOpened(strMessageId).ToString
+                objMessage.Flags = dicRegister(strMessageId).Flags
+                objMessage.DownloadServer = GetDownloadServer(strMessageId)
                 objGlobalDatabase.SaveMessage(objMessage, strNewFolder, True)
                 ' Deletes the personal register entry, its destination entries and its MIME file,
                 ' flushing the register when asked.
@@ -500,6 +502,8 @@ Public Class ExpressDatabase
                 objMessage.Forwarded = objGlobalDatabase.MessageForwarded(strMessageId).ToString
                 objMessage.Acknowledged = objGlobalDatabase.MessageAcknowledged(strMessageId).ToString
                 objMessage.AttachmentsOpened = objGlobalDatabase.MessageAttachmentsOpened(strMessageId).ToString
+                objMessage.Flags = objGlobalDatabase.GetDicRegister()(strMessageId).Flags
+                objMessage.DownloadServer = objGlobalDatabase.GetDownloadServer(strMessageId)
                 SaveMessage(objMessage, strNewFolder)
                 objGlobalDatabase.RemoveMessage(strMessageId, False)
                 If blnFlushRegistery Then WriteRegistryNoLock("RemoveMessage")

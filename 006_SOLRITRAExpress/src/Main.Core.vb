@@ -158,7 +158,6 @@ Partial Public Class Main
                 thrMailServerMonitoring.Start()
             End If
             If blnFirstStartup OrElse objINIFile.GetBoolean(CallsignAndQualifier, "Need Account Update", False) Then RegisterCallsign()
-            If blnNeedRegistrationCheck Then UpdateMainStatusBar(Nothing, "No valid registration key for " & strMyCallsign, False)
 
             If strAutoOpenSession <> "" AndAlso strAutoOpenSession <> "(none)" Then
                 cmbSessionType.Text = strAutoOpenSession
@@ -243,6 +242,7 @@ Partial Public Class Main
         strMyPassword = GetPassword(CallsignAndQualifier)
         strWinmorRegistration = objINIFile.GetString(CallsignAndQualifier, "Registration Key", "")
         blnNeedRegistrationCheck = Not New RegistrationHelper().IsValidRegistrationKey(strMyCallsign, strWinmorRegistration)
+        lblAdvice.Text = If(blnNeedRegistrationCheck, "No valid registration key for " & strMyCallsign, "")
         strAutoOpenSession = objINIFile.GetString(CallsignAndQualifier, "Auto Open Session", "(none)")
         ' The telnet settings TelnetSetup saves
         blnTelnetRelayLocal = objINIFile.GetBoolean(CallsignAndQualifier, "Telnet Relay Local Connection", blnTelnetRelayLocal)

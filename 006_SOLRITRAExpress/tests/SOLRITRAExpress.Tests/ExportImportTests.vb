@@ -73,6 +73,7 @@ Public Class ExportImportTests
     Public Sub MessageFlagsStayInAndOutOfAGlobalFolder()
         objGlobalDatabase.MakeGlobalFolder("Shared")
         Dim objMessage As Message = NewMessage("Net report", "Read once")
+        objMessage.DownloadServer = "Telnet:Portland"
         objExpressDatabase.SaveMessage(objMessage, "Inbox", True, True, False)
         Dim strId As String = objMessage.MessageId
         objExpressDatabase.SetMessageUnread(strId, False)
@@ -80,6 +81,8 @@ Public Class ExportImportTests
         objExpressDatabase.SetMessageForwarded(strId, True)
         objExpressDatabase.SetMessageAcknowledged(strId, True)
         objExpressDatabase.SetMessageAttachmentsOpened(strId, True)
+        objExpressDatabase.SetMessageSentAck(strId, True)
+        objExpressDatabase.SetMessageUploadedToLog(strId, True)
 
         objExpressDatabase.ChangeFolder(strId, "Shared")
         Assert.True(objGlobalDatabase.IsMIDInFolder(strId, "Shared"))
@@ -95,6 +98,9 @@ Public Class ExportImportTests
         Assert.True(objExpressDatabase.MessageForwarded(strId), strFolder)
         Assert.True(objExpressDatabase.MessageAcknowledged(strId), strFolder)
         Assert.True(objExpressDatabase.MessageAttachmentsOpened(strId), strFolder)
+        Assert.True(objExpressDatabase.MessageSentAck(strId), strFolder)
+        Assert.True(objExpressDatabase.MessageUploadedToLog(strId), strFolder)
+        Assert.Equal("Telnet:Portland", objExpressDatabase.GetDownloadServer(strId))
     End Sub
 
     <Fact>

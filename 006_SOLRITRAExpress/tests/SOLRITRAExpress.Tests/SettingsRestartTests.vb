@@ -52,6 +52,7 @@ Public Class SettingsRestartTests
         Assert.True(objPositionReportLocation.blnValid)
         Assert.Equal(45.5, objPositionReportLocation.dblLatitude, 6)
         Assert.Equal(-122.67, objPositionReportLocation.dblLongitude, 6)
+        Assert.Equal("No valid registration key for W1XYZ", frmMain.lblAdvice.Text)
     End Sub
 
     <Fact>
