@@ -455,13 +455,7 @@ Public Class ExpressDatabase
                     Return
                 End If
 
-                objMessage.Unread = MessageUnread(strMessageId)
-                objMessage.Replied = MessageReplied(strMessageId).ToString
-                objMessage.Forwarded = MessageForwarded(strMessageId).ToString
-                objMessage.Acknowledged = MessageAcknowledged(strMessageId).ToString
-                objMessage.AttachmentsOpened = MessageAttachmentsOpened(strMessageId).ToString
-                objMessage.Flags = dicRegister(strMessageId).Flags
-                objMessage.DownloadServer = GetDownloadServer(strMessageId)
+                CopyRegisterState(Me, strMessageId, objMessage)
                 objGlobalDatabase.SaveMessage(objMessage, strNewFolder, True)
                 ' Deletes the personal register entry, its destination entries and its MIME file,
                 ' flushing the register when asked.
@@ -497,13 +491,7 @@ Public Class ExpressDatabase
                     Return
                 End If
 
-                objMessage.Unread = objGlobalDatabase.MessageUnread(strMessageId)
-                objMessage.Replied = objGlobalDatabase.MessageReplied(strMessageId).ToString
-                objMessage.Forwarded = objGlobalDatabase.MessageForwarded(strMessageId).ToString
-                objMessage.Acknowledged = objGlobalDatabase.MessageAcknowledged(strMessageId).ToString
-                objMessage.AttachmentsOpened = objGlobalDatabase.MessageAttachmentsOpened(strMessageId).ToString
-                objMessage.Flags = objGlobalDatabase.GetDicRegister()(strMessageId).Flags
-                objMessage.DownloadServer = objGlobalDatabase.GetDownloadServer(strMessageId)
+                CopyRegisterState(objGlobalDatabase, strMessageId, objMessage)
                 SaveMessage(objMessage, strNewFolder)
                 objGlobalDatabase.RemoveMessage(strMessageId, False)
                 If blnFlushRegistery Then WriteRegistryNoLock("RemoveMessage")
@@ -513,6 +501,22 @@ Public Class ExpressDatabase
             End Try
 
         End SyncLock
+
+    End Sub
+    ''' <summary>
+    ''' Puts the register state of a message in objSource (read, replied, forwarded, acknowledged and
+    ''' attachments-opened, the sent-ack and log flags, the download server) on the decoded message,
+    ''' which a move between the personal and the global store saves again.
+    ''' </summary>
+    Private Shared Sub CopyRegisterState(objSource As ExpressDatabase, strMessageId As String, objMessage As Message)
+
+        objMessage.Unread = objSource.MessageUnread(strMessageId)
+        objMessage.Replied = objSource.MessageReplied(strMessageId).ToString
+        objMessage.Forwarded = objSource.MessageForwarded(strMessageId).ToString
+        objMessage.Acknowledged = objSource.MessageAcknowledged(strMessageId).ToString
+        objMessage.AttachmentsOpened = objSource.MessageAttachmentsOpened(strMessageId).ToString
+        objMessage.Flags = objSource.dicRegister(strMessageId).Flags
+        objMessage.DownloadServer = objSource.GetDownloadServer(strMessageId)
 
     End Sub
     ''' <summary>
