@@ -142,7 +142,7 @@ Module CMedia
                     ' Size must be filled in before HidD_GetAttributes will return the attributes.
                     DevAttrib.Size = Len(DevAttrib)
                     Call HidD_GetAttributes(hDevice, DevAttrib)
-                    If DevAttrib.VendorID = &HD8C Then
+                    If hDevice <> CMedia.INVALID_HANDLE AndAlso DevAttrib.VendorID = &HD8C Then
                         ' The count is a Byte, so it can hold at most 255 adapters.
                         nCount += CByte(1)
                     End If
@@ -241,7 +241,7 @@ Module CMedia
                     DevAttrib.Size = Len(DevAttrib)
                     Call HidD_GetAttributes(HIDHandle, DevAttrib)
                     Call HidD_GetAttributes(HIDHandle, DevAttrib)
-                    If DevAttrib.VendorID = &HD8C Then
+                    If HIDHandle <> CMedia.INVALID_HANDLE AndAlso DevAttrib.VendorID = &HD8C Then
                         nCount += CByte(1)
                         ' The match is an exact comparison against the path with trailing
                         ' whitespace removed, and it is case-sensitive.
@@ -343,7 +343,7 @@ Module CMedia
                     HIDHandle = CreateFile(DevPathName, GENERIC_READ Or GENERIC_WRITE, FILE_SHARE_READ Or FILE_SHARE_WRITE, Security1, OPEN_EXISTING, 0, 0)
                     DevAttrib.Size = Len(DevAttrib)
                     Call HidD_GetAttributes(HIDHandle, DevAttrib)
-                    If DevAttrib.VendorID = &HD8C Then
+                    If HIDHandle <> CMedia.INVALID_HANDLE AndAlso DevAttrib.VendorID = &HD8C Then
                         nCount += CByte(1)
                         ' Adapters are numbered in enumeration order, counting only those that
                         ' pass the vendor check.
