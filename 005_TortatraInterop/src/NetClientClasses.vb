@@ -108,9 +108,9 @@ Public NotInheritable Class JsonSerializer(Of T As Class)
         Using ms = New MemoryStream()
             serializer.WriteObject(ms, instance)
 
-            ' Serialize and DeSerialize both use Encoding.Default, so a change to one must be
+            ' Serialize and DeSerialize both use Encoding.UTF8, so a change to one must be
             ' matched in the other.
-            strReturn = Encoding.Default.GetString(ms.ToArray())
+            strReturn = Encoding.UTF8.GetString(ms.ToArray())
         End Using
 
         Return strReturn
@@ -125,7 +125,7 @@ Public NotInheritable Class JsonSerializer(Of T As Class)
     Public Shared Function DeSerialize(json As String) As T
         Dim objReturn As T
 
-        Using ms = New MemoryStream(Encoding.Default.GetBytes(json))
+        Using ms = New MemoryStream(Encoding.UTF8.GetBytes(json))
             Dim serializer = New DataContractJsonSerializer(GetType(T))
             ' TryCast returns Nothing when the result is not of type T.
             objReturn = TryCast(serializer.ReadObject(ms), T)
@@ -178,9 +178,11 @@ Public Class WebClientExtended
 
     Protected Overrides Function GetWebRequest(address As System.Uri) As System.Net.WebRequest
         Dim objRequest As WebRequest = MyBase.GetWebRequest(address)
-        ' The value is in milliseconds and is copied onto every request this client creates,
+        ' When set, the value is in milliseconds and is copied onto every request this client creates,
         ' replacing the request's own default.
-        objRequest.Timeout = Timeout
+        If Timeout <> 0 Then
+            objRequest.Timeout = Timeout
+        End If
         Return objRequest
     End Function
 
