@@ -300,18 +300,20 @@ Public Class ArdopSession
             Dim blnTNCReady As Boolean = True
             ' Now start the virtual TNC if it's not opened already
             If blnStartArdop Then
-                ' A TNC process id saved by an earlier run is killed before relaunching on the
-                ' same port. Errors are ignored because the process may already be gone. The pause
-                ' gives it time to exit.
+                ' A TNC process id saved by an earlier run is killed, if that process is still the
+                ' TNC, before relaunching on the same port. Errors are ignored because the process
+                ' may already be gone. The pause gives it time to exit.
                 intTNCProcessId = objINIFile.GetInteger("Ardop TNC", "Process Id", -1)
 
                 If intTNCProcessId <> -1 Then
                     Try
                         Dim p As Process
                         p = Process.GetProcessById(intTNCProcessId)
-                        p.Kill()
+                        If p.ProcessName = Path.GetFileNameWithoutExtension(strArdopProgramName) Then
+                            p.Kill()
 
-                        Threading.Thread.Sleep(500)
+                            Threading.Thread.Sleep(500)
+                        End If
                     Catch
                         ' probably already gone
                     End Try
@@ -335,7 +337,7 @@ Public Class ArdopSession
                     If blnLaunchARDOPShowTNC Then
                         intTNCProcessId = Shell(strArguments, AppWinStyle.NormalNoFocus)
                     Else
-                        intTNCProcessId = Shell(strArguments, AppWinStyle.MinimizedFocus)
+                        intTNCProcessId = Shell(strArguments, AppWinStyle.MinimizedNoFocus)
                     End If
                 Catch ex As Exception
                     Exceptions("ArdopSession.Activated] " & ex.ToString(), True)
@@ -793,6 +795,13 @@ Public Class ArdopSession
     ''' Value is clamped to Maximum because a ProgressBar throws when Value exceeds Maximum.
     ''' </summary>
     Private Sub OnProgressUpdate() Handles Me.UpdateProgress
+        If InvokeRequired Then
+            If Not blnFormClosing Then
+                BeginInvoke(New MethodInvoker(AddressOf OnProgressUpdate))
+            End If
+            Return
+        End If
+
         Dim intBytes As Integer
 
         ' Use the convention that we update maximum on start of message, then value related to that as the 
@@ -843,6 +852,7 @@ Public Class ArdopSession
             intFullReceiveSize = 0
             intFullSendSize = intSize
             intMsgTransmitBytes = 0
+            intBytesQueued = 0
             pbTransfer.RightToLeft = Windows.Forms.RightToLeft.Inherit
             pbTransfer.RightToLeftLayout = False
         End If
@@ -952,7 +962,7 @@ Public Class ArdopSession
                 End If
 
                 Dim strEntry As String = strCallsign & "|" & ConvertDoubleToString(intFrequency, "0.000") & vbCrLf
-                If (strFile.IndexOf(strEntry) <> -1) Then Exit Sub              ' Already there 
+                If ((vbCrLf & strFile).IndexOf(vbCrLf & strEntry) <> -1) Then Exit Sub              ' Already there 
                 strFile &= strEntry
                 My.Computer.FileSystem.WriteAllText(strDataDirectory & "Ardop Peer Stations.dat", strFile, False)
             End If
@@ -1297,7 +1307,7 @@ Public Class ArdopSession
     ''' Reassembles data-port frames. Each frame is a 2-byte big-endian count followed by that many
     ''' bytes: a 3-character tag and then the payload. The two count bytes are not stored in
     ''' bytInputData. Example: header 0x00 0x0B gives 11 bytes, which is "ARQ" plus 8 payload bytes.
-    ''' intInputDataLen = 0 means the next chunk starts a new frame.
+    ''' intInputPacketSize = 0 means the next bytes start a new frame.
     ''' </summary>
     Private Sub OnDataIn(s As Object, e As nsoftware.IPWorks.IpportDataInEventArgs) Handles objIPPortData.OnDataIn
         If blnFormClosing Then Exit Sub
@@ -1310,46 +1320,57 @@ Public Class ArdopSession
         ' Process incoming data from the ARDOP data connection.  All commands start with three ascii characters followed by other data to the end of the current data bytes
         intLength = e.TextB.Length
 
-        ' Keep assembling a block of data for the current command
+        ' Keep assembling a block of data for the current command.  One read can hold the end of one
+        ' packet and the start of the next, and the 2 count bytes can arrive split across reads.
+        Dim bytIn() As Byte = e.TextB
+        Dim intPos As Integer = 0
+        While intPos < intLength
+            If intInputPacketSize = 0 Then             ' new pakcet starting.  Collect the 2 count bytes first
+                If intInputDataLen = 0 Then ReDim bytInputData(1)
+                bytInputData(intInputDataLen) = bytIn(intPos)
+                intInputDataLen += 1
+                intPos += 1
+                If intInputDataLen < 2 Then Continue While
 
-        If intInputDataLen = 0 Then             ' new pakcet starting
-            Dim strInput As String = e.Text
-            ' A first chunk needs at least 2 count bytes plus the 3-byte tag, so anything shorter
-            ' than 5 bytes is dropped and reassembly stays idle.
-            If intLength < 5 Then               ' Even minimum is longer than that.  Must be something wrong.  Just ignore this one
-                ArdopLog("Received packet length is too short: " & intLength.ToString, True)
-                Exit Sub
+                ' Start assembling a packet
+                intInputPacketSize = (CInt(bytInputData(0)) << 8) + bytInputData(1)     ' total length of packet including header
+                intInputDataLen = 0
+                If intInputPacketSize > 0 Then
+                    ReDim bytInputData(intInputPacketSize - 1)
+                End If
+                Continue While
             End If
 
-            ' Start assembling a packet
-            intInputPacketSize = (CInt(e.TextB(0)) << 8) + e.TextB(1)     ' total length of packet including header
-            ReDim bytInputData(intInputPacketSize - 1)
-            intInputDataLen = intLength - 2
-            System.Buffer.BlockCopy(e.TextB, 2, bytInputData, 0, intInputDataLen)
-        Else        ' add to existing packet
-            System.Buffer.BlockCopy(e.TextB, 0, bytInputData, intInputDataLen, intLength)
-            intInputDataLen += intLength
-        End If
+            ' add to existing packet
+            Dim intCopy As Integer = Math.Min(intLength - intPos, intInputPacketSize - intInputDataLen)
+            System.Buffer.BlockCopy(bytIn, intPos, bytInputData, intInputDataLen, intCopy)
+            intInputDataLen += intCopy
+            intPos += intCopy
 
-        ' Only ARQ frames carry session data. Their payload (size minus the 3 tag bytes) is queued
-        ' for tmrPoll, so the protocol always runs on the form's thread. IDF frames are discarded
-        ' without logging.
-        If intInputDataLen >= intInputPacketSize Then           ' done.  Deliver it
-            Dim bytID(2) As Byte
-            System.Buffer.BlockCopy(bytInputData, 0, bytID, 0, 3)
-            Dim strID As String = ByteArrayToString(bytID)
-            If strID = "ARQ" Then   ' ARQ data frame
-                Dim bytPayload(intInputPacketSize - 4) As Byte
-                System.Buffer.BlockCopy(bytInputData, 3, bytPayload, 0, intInputPacketSize - 3)  ' note intLentgth already -2 from Ardop header length
-                OnTNCBytesReceived(intInputPacketSize - 3)                                                  ' update the progress bars
+            ' Only ARQ frames carry session data. Their payload (size minus the 3 tag bytes) is queued
+            ' for tmrPoll, so the protocol always runs on the form's thread. IDF frames are discarded
+            ' without logging.
+            If intInputDataLen >= intInputPacketSize Then           ' done.  Deliver it
+                If intInputPacketSize < 3 Then
+                    ArdopLog("Received packet length is too short: " & intInputPacketSize.ToString, True)
+                Else
+                    Dim bytID(2) As Byte
+                    System.Buffer.BlockCopy(bytInputData, 0, bytID, 0, 3)
+                    Dim strID As String = ByteArrayToString(bytID)
+                    If strID = "ARQ" Then   ' ARQ data frame
+                        Dim bytPayload(intInputPacketSize - 4) As Byte
+                        System.Buffer.BlockCopy(bytInputData, 3, bytPayload, 0, intInputPacketSize - 3)  ' note intLentgth already -2 from Ardop header length
+                        OnTNCBytesReceived(intInputPacketSize - 3)                                                  ' update the progress bars
 
-                queTNCData.Enqueue(bytPayload)
-            ElseIf strID <> "IDF" Then
-                ArdopLog("Unexpected data tag: " & strID, True)
+                        queTNCData.Enqueue(bytPayload)
+                    ElseIf strID <> "IDF" Then
+                        ArdopLog("Unexpected data tag: " & strID, True)
+                    End If
+                End If
+                intInputDataLen = 0
+                intInputPacketSize = 0
             End If
-            intInputDataLen = 0
-            intInputPacketSize = 0
-        End If
+        End While
 
     End Sub
 
@@ -1754,7 +1775,7 @@ Public Class ArdopSession
                 objIPPortCommands.Disconnect()
                 Application.DoEvents()
                 objIPPortCommands.Dispose()
-                objIPPortData = Nothing
+                objIPPortCommands = Nothing
             End If
 
             Try         ' kill the virtual TNC program
@@ -2060,9 +2081,9 @@ SkipSim:
         End If
         If MessageBox.Show("Add " & StripPathQuality(strFavoriteChannel) & " to favorites?", "Confirm adding favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
             cmbFavoriteChannels.Items.Insert(0, strFavoriteChannel)           ' put at the top of the list
+            cmbFavoriteChannels.Text = strFavoriteChannel             ' make sure this one is selected
+            StoreFavoriteChannelList()
         End If
-        cmbFavoriteChannels.Text = strFavoriteChannel             ' make sure this one is selected
-        StoreFavoriteChannelList()
     End Sub
 
     ''' <summary>
@@ -2157,9 +2178,8 @@ SkipSim:
     End Sub
 
     ''' <summary>
-    ''' Rewrites only entries whose quality changed. ParseFavoriteChannel overwrites
-    ''' intChannelBandwidth, so after the loop it holds the last entry's bandwidth, with 0 replaced
-    ''' by 2500. A failing entry shows an error and the loop continues.
+    ''' Rewrites only entries whose quality changed, keeping each entry's own bandwidth, with 0
+    ''' replaced by 2500. A failing entry shows an error and the loop continues.
     ''' </summary>
     Private Sub RecomputeFavoritesPaths()
         ' Recompute the best channel table based on the losses between points
@@ -2175,17 +2195,18 @@ SkipSim:
                 Dim strFavorite1 As String
                 Dim strFavorite2 As String
                 Dim intNewQuality As Integer
+                Dim intBandwidth As Integer
 
-                ParseFavoriteChannel(strFavorite, strRemoteCallsign, strFrequency, intChannelBandwidth, intFavoriteQuality, strFavorite1, strFavorite2)
+                ParseFavoriteChannel(strFavorite, strRemoteCallsign, strFrequency, intBandwidth, intFavoriteQuality, strFavorite1, strFavorite2)
 
-                If intChannelBandwidth = 0 Then
-                    intChannelBandwidth = 2500
+                If intBandwidth = 0 Then
+                    intBandwidth = 2500
                 End If
 
                 intNewQuality = Globals.LookupChannelPathQuality(strRemoteCallsign, strFrequency)
 
                 If intNewQuality <> intFavoriteQuality Then
-                    cmbFavoriteChannels.Items(i) = FormatFavoriteChannel(strRemoteCallsign, strFrequency, intChannelBandwidth, intNewQuality, "", "")
+                    cmbFavoriteChannels.Items(i) = FormatFavoriteChannel(strRemoteCallsign, strFrequency, intBandwidth, intNewQuality, strFavorite1, strFavorite2)
                 End If
 
             Catch
@@ -2290,6 +2311,7 @@ SkipSim:
                 SetChannel(hfch)
             End If
         End If
+        dfForecast.Dispose()
     End Sub
 
     Private Sub ArdopSession_KeyPress(sender As Object, e As KeyPressEventArgs) Handles MyBase.KeyPress
