@@ -202,8 +202,9 @@ Public Class ArdopSession
     Private strRemoteCallsign As String
 
     ''' <summary>
-    ''' Running total of payload bytes written to the data port; a BUFFER response subtracts the
-    ''' TNC's pending count from it to get the bytes actually sent.
+    ''' Total of payload bytes written to the data port since the current link or outgoing message
+    ''' began; a BUFFER response subtracts the TNC's pending count from it to get the bytes actually
+    ''' sent.
     ''' </summary>
     Private intBytesQueued As Integer = 0               'bytes queued to be send to the TNC
     ''' <summary>
@@ -425,6 +426,7 @@ Public Class ArdopSession
                     Log("*** The Ardop TNC.exe is not found in the program directory. " & strPath & vbCr)
                     MsgBox("The Ardop TNC.exe is not found in the program directory. " & strPath, MsgBoxStyle.Information)
                     Close()
+                    Exit Sub
                 End If
 
                 strStep = "Best channels"
@@ -487,15 +489,18 @@ Public Class ArdopSession
                     'See if the Ardop TNC is running and kill it
                     intTNCProcessId = objINIFile.GetInteger("Ardop TNC", "Process Id", -1)
                     ' A stored id means a TNC from an earlier window may still hold the TCP ports;
-                    ' it is killed, errors such as an id that no longer exists are ignored, and
-                    ' the INI entry is reset to -1.
+                    ' it is killed if that process still runs the TNC program, errors such as an
+                    ' id that no longer exists are ignored, and the INI entry is reset to -1.
                     If intTNCProcessId <> -1 Then
                         'ARDOP had been running, so kill it
                         Try
-                            Process.GetProcessById(intTNCProcessId).Kill()
-                            ' Half a second lets the killed process release its ports before the
-                            ' new one starts.
-                            Thread.Sleep(500)
+                            Dim objOldTNC As Process = Process.GetProcessById(intTNCProcessId)
+                            If objOldTNC.ProcessName = System.IO.Path.GetFileNameWithoutExtension(strArdopProgramName) Then
+                                objOldTNC.Kill()
+                                ' Half a second lets the killed process release its ports before the
+                                ' new one starts.
+                                Thread.Sleep(500)
+                            End If
                         Catch
                         End Try
 
@@ -522,7 +527,7 @@ Public Class ArdopSession
                         If blnLaunchARDOPShowTNC Then
                             intTNCProcessId = Shell(strCommand, AppWinStyle.NormalNoFocus)
                         Else
-                            intTNCProcessId = Shell(strCommand, AppWinStyle.MinimizedFocus)
+                            intTNCProcessId = Shell(strCommand, AppWinStyle.MinimizedNoFocus)
                         End If
 
                     Catch ex As Exception
@@ -1144,6 +1149,7 @@ Public Class ArdopSession
             intFullReceiveSize = 0
             intFullSendSize = intSize
             intMsgTransmitBytes = 0
+            intBytesQueued = 0
             pbTransfer.RightToLeft = RightToLeft.Inherit
             pbTransfer.RightToLeftLayout = False
         End If
@@ -1246,9 +1252,9 @@ Public Class ArdopSession
 
                     Dim strAdd As String = strCall & "|" & ConvertDoubleToString(dblRmtFreq, "0.000") & vbCrLf
 
-                    ' The search includes the trailing CRLF, so only an exact whole entry counts
+                    ' The search includes the CRLF before and after, so only an exact whole entry counts
                     ' as a duplicate; the same callsign on another frequency gets its own line.
-                    If strPeerFile.IndexOf(strAdd) <> -1 Then Exit Sub              'Nothing to add
+                    If (vbCrLf & strPeerFile).IndexOf(vbCrLf & strAdd) <> -1 Then Exit Sub              'Nothing to add
 
                     strPeerFile &= strAdd
 
@@ -1329,6 +1335,7 @@ Public Class ArdopSession
         Else        'This is a peer-to-peer channel
             Dim objSelector As New P2PChannelSelector()
             objSelector.ShowDialog()                'Select the channel for ARDOP p2p
+            objSelector.Dispose()
         End If
 
         If Globals.blnRecomputeFavoritePaths Then RecomputeFavoritesPaths()
@@ -1796,6 +1803,7 @@ Public Class ArdopSession
         EnableStart(False)
         intMsgTransmitBytes = 0
         intMsgReceiveBytes = 0
+        intBytesQueued = 0
         dttDisconnect = Date.MaxValue
 
         EventsLog(vbCr, True)
@@ -1921,6 +1929,17 @@ Public Class ArdopSession
     ''' </summary>
     Private Function OpenCommandPort() As Boolean
         Dim dttStartTimeout As Date = Now
+
+        If objIPPortCommands IsNot Nothing Then
+            Try
+                objIPPortCommands.Disconnect()
+            Catch
+            End Try
+            Try
+                objIPPortCommands.Dispose()
+            Catch
+            End Try
+        End If
 
         objIPPortCommands = New nsoftware.IPWorks.Ipport
 
@@ -2480,10 +2499,10 @@ Public Class ArdopSession
                 If MessageBox.Show("Add " & StripPathQuality(strChannel) & " to favorites?", "Confirm adding favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
                     'Add this to the list
                     cmbFavoriteChannels.Items.Insert(0, strChannel)
+                    cmbFavoriteChannels.Text = strChannel
+                    'Move the list to the FavoriteChannels file
+                    StoreFavoriteChannelList()
                 End If
-                cmbFavoriteChannels.Text = strChannel
-                'Move the list to the FavoriteChannels file
-                StoreFavoriteChannelList()
             Else
                 MessageBox.Show("You already have an entry for this channel in your favorites list")
             End If
@@ -2613,7 +2632,7 @@ Public Class ArdopSession
                 If intFavoriteBandwidth = 0 Then intFavoriteBandwidth = 2500
                 intPathQuality = LookupChannelPathQuality(strRmtCallsign, strCenterFrequency)
                 If intPathQuality <> intCurrPathQuality Then                    'Path quality has changed
-                    cmbFavoriteChannels.Items(intChan) = FormatFavoriteChannel(strRmtCallsign, strCenterFrequency, intFavoriteBandwidth, intPathQuality, "", "")  'Re-do path entry
+                    cmbFavoriteChannels.Items(intChan) = FormatFavoriteChannel(strRmtCallsign, strCenterFrequency, intFavoriteBandwidth, intPathQuality, strRadioOne, strRadioTwo)  'Re-do path entry
                 End If
             Catch
                 If blnFormClosing Then Exit Sub
@@ -2991,18 +3010,19 @@ Public Class ArdopSession
     ''' </summary>
     Private Sub mnuForecast_Click(sender As Object, e As EventArgs) Handles mnuForecast.Click
         If txtRemoteCallsign.Text.Trim = "" Then Exit Sub
-        Dim objForecast = New PropagationForecast(txtRemoteCallsign.Text.Trim, 40, 43)
+        Using objForecast As New PropagationForecast(txtRemoteCallsign.Text.Trim, 40, 43)
 
-        If objForecast.ShowDialog = DialogResult.OK And mnuStart.Enabled Then
-            'QSY was selected.  Set to the new channel.
-            Dim objChan = objForecast.GetHFchannel
-            If Not objChan Is Nothing Then
-                If IsNumeric(txtBearing.Text.Trim) Then objChan.Bearing = CInt(txtBearing.Text.Trim)
-                objChan.BandWidth = intChannelBandwidth
-                objChan.Mode = intChannelBandwidth.ToString
-                SetChannel(objChan)
+            If objForecast.ShowDialog = DialogResult.OK And mnuStart.Enabled Then
+                'QSY was selected.  Set to the new channel.
+                Dim objChan = objForecast.GetHFchannel
+                If Not objChan Is Nothing Then
+                    If IsNumeric(txtBearing.Text.Trim) Then objChan.Bearing = CInt(txtBearing.Text.Trim)
+                    objChan.BandWidth = intChannelBandwidth
+                    objChan.Mode = intChannelBandwidth.ToString
+                    SetChannel(objChan)
+                End If
             End If
-        End If
+        End Using
     End Sub
 
     Private Sub ArdopSession_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
