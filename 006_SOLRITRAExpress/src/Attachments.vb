@@ -186,14 +186,14 @@ Public Overloads Sub View(ByVal strSelectedMessageID As String, ByRef aryAttachm
                 objSaveFile = New SaveFileDialog
                 objSaveFile.FileName = strSelectedAttachmentFileName
                 objSaveFile.InitialDirectory = objINIFile.GetString(strMyCallsign, "Last Attachment Directory", "")
-                objSaveFile.ShowDialog()
+                If objSaveFile.ShowDialog() <> DialogResult.OK Then Exit Sub
                 bWriter = New BinaryWriter(System.IO.File.Open(objSaveFile.FileName, FileMode.Create))
                 bWriter.Write(objAttachment.Image)
                 bWriter.Close()
 
-                ' The folder is found by cutting the suggested name out of the chosen path, so
+                ' The folder is the chosen path up to and including its last separator, so
                 ' "C:\Out\a.txt" gives "C:\Out\".
-                objINIFile.WriteString(strMyCallsign, "Last Attachment Directory", objSaveFile.FileName.Replace(strSelectedAttachmentFileName, ""))
+                objINIFile.WriteString(strMyCallsign, "Last Attachment Directory", objSaveFile.FileName.Substring(0, objSaveFile.FileName.LastIndexOfAny({"\"c, "/"c}) + 1))
                 objINIFile.Flush()
                 objExpressDatabase.SetMessageAttachmentsOpened(strMessageID, True)
             Catch
