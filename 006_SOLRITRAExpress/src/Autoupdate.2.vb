@@ -120,8 +120,15 @@ Public Class Autoupdate
 
         If DateTime.Compare(DateTime.UtcNow, dttNextAutoupdateCheck) < 0 Or blnSatPhoneMode Then Exit Sub
 
-        If Not Globals.objSELSALORInterop.HaveInternetConnection("Autoupdate", False) Then Exit Sub
-        If strCurrentSession <> "" Then Exit Sub ' Do not do autoupdates during a session
+        tmrAutoupdate.Stop() ' Stop the timer so it doesn't fire while the checks below are running.
+        If Not Globals.objSELSALORInterop.HaveInternetConnection("Autoupdate", False) Then
+            If Not blnAutoupdateClosing Then tmrAutoupdate.Start()
+            Exit Sub
+        End If
+        If strCurrentSession <> "" Then ' Do not do autoupdates during a session
+            If Not blnAutoupdateClosing Then tmrAutoupdate.Start()
+            Exit Sub
+        End If
 
         tmrAutoupdate.Stop() ' Stop the timer so it doesn't fire while the update is running.
         SetAutoudateCheckInterval(intAutoupdateInterval) ' set standard interval
@@ -300,17 +307,19 @@ Public Class Autoupdate
 
                 ' Put up info about updating.
 
-                If Globals.objMain.WindowState = FormWindowState.Minimized Then
-                    Globals.objMain.WindowState = FormWindowState.Normal
-                End If
+                Globals.objMain.Invoke(New MethodInvoker(Sub()
+                    If Globals.objMain.WindowState = FormWindowState.Minimized Then
+                        Globals.objMain.WindowState = FormWindowState.Normal
+                    End If
 
-                Globals.blnAbortAU = True
-                Globals.objMain.Enabled = False
+                    Globals.blnAbortAU = True
+                    Globals.objMain.Enabled = False
 
-                Dim frmUpdatePrompt As New DialogAutoupdate
-                frmUpdatePrompt.ShowDialog()
+                    Dim frmUpdatePrompt As New DialogAutoupdate
+                    frmUpdatePrompt.ShowDialog()
 
-                Globals.objMain.Enabled = True
+                    Globals.objMain.Enabled = True
+                End Sub))
 
                 If Globals.blnAbortAU Then
                     WriteAutoupdateLog("[Autoupdate] Cancelled by User")
@@ -321,7 +330,7 @@ Public Class Autoupdate
             End If
 
             WriteAutoupdateLog("[Autoupdate] Updating to version: " & strUpdateFile)
-            blnDoAppReset = True
+            blnDoAppReset = False
 
         Else
 
@@ -367,7 +376,8 @@ Public Class Autoupdate
                 ' This is the correct type of file, see if it's a higher version.
                 strVersion = GetAutoupdateVersionInfo(strLine) ' strVersion(0) = application version, (1) = update version
 
-                If CompareVersions(strAppVersion, strVersion(0)) >= 0 And (CompareVersions(strVersion(1), strAppVersion) > 0 Or Globals.blnAutoupdateForce) _
+                If CompareVersions(strVersion(0), strVersion(0)) = 0 And CompareVersions(strVersion(1), strVersion(1)) = 0 _
+                    And CompareVersions(strAppVersion, strVersion(0)) >= 0 And (CompareVersions(strVersion(1), strAppVersion) > 0 Or Globals.blnAutoupdateForce) _
                     And CompareVersions(strVersion(1), strBestCandidateVersion) >= 0 And CompareVersions(strVersion(0), strBestCandidateAppVersion) >= 0 Then
 
                     strBestCandidate = strLine
@@ -614,14 +624,16 @@ Public Class Autoupdate
         Dim strFileParts() As String
         Dim strTemp As String
 
+        If strFileName.IndexOf("|") > 0 Then strFileName = strFileName.Substring(0, strFileName.IndexOf("|"))
+
         ' Remove the trailing .zip
 
         strTemp = strFileName.Substring(0, strFileName.Length - 4)
         strFileParts = strTemp.Split("_")
-        If strFileParts.Count <> 3 Then Return ""
+        If strFileParts.Count < 3 Or strFileParts.Count > 4 Then Return ""
 
         ' Replace dashes with periods in the version and return it.
-        Return strFileParts(2).Replace("-"c, "."c)
+        Return strFileParts(strFileParts.Count - 1).Replace("-"c, "."c)
 
     End Function
 
@@ -702,10 +714,12 @@ Public Class Autoupdate
 
         Dim zip As New Ionic.Zip.ZipFile(strFile)
 
-        zip.FlattenFoldersOnExtract = True
-        zip.ExtractAll(Path.GetDirectoryName(strFile), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
-
-        zip.Dispose()
+        Try
+            zip.FlattenFoldersOnExtract = True
+            zip.ExtractAll(Path.GetDirectoryName(strFile), Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+        Finally
+            zip.Dispose()
+        End Try
 
     End Sub
 
