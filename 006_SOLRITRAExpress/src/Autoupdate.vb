@@ -38,6 +38,7 @@ Public Class Autoupdate
     Private intAutoupdateConnectionAttempts As Integer = 5  ' Number of times to attempt to connect
     Private dttNextAutoupdateCheck As Date = DateTime.UtcNow.AddSeconds(intInitialAutoupdateCheck) ' Next time we should check for an autoupdate
     Private WithEvents tmrAutoupdate As System.Timers.Timer ' Timer for doing periodic autoupdate check
+    Private intTimerEventActive As Integer = 0          ' 1 while a timer event is being processed
 
     Public strLocalPath As String                   ' Local holding directory for the update
     Public strUpdateFile As String = ""             ' Name of the update file
@@ -132,6 +133,10 @@ Public Class Autoupdate
     ''' <param name="e">Not used - For standard event format</param>
     ''' <remarks></remarks>
     Private Sub AutoupdateTimerEvent(ByVal s As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles tmrAutoupdate.Elapsed
+
+        ' Only one timer event is processed at a time
+        If Interlocked.CompareExchange(intTimerEventActive, 1, 0) <> 0 Then Exit Sub
+        Try
 
         ' Don't do anything if closing
         If blnAutoupdateClosing Then Exit Sub
@@ -270,6 +275,10 @@ Public Class Autoupdate
 
         End If
 
+        Finally
+            Interlocked.Exchange(intTimerEventActive, 0)
+        End Try
+
     End Sub
 
     ''' <summary>
@@ -315,6 +324,7 @@ Public Class Autoupdate
             WriteAutoupdateLog("PerformUpdate exception: (" & strUpdatePhase & ") " & ex.Message)
             AutoupdateStatus("Error: See log file")
         End Try
+        If Not blnAutoUpdateSuccessful Then blnDoAppReset = False
         thrUpdate = Nothing
         blnUpdateInProgress = False
     End Sub
@@ -690,10 +700,11 @@ Public Class Autoupdate
     End Function
 
     Private Function ExtractUpdateVersion(ByVal strFileName As String) As String
+        If strFileName.IndexOf("|") > 0 Then strFileName = strFileName.Substring(0, strFileName.IndexOf("|"))
         strFileName = strFileName.Substring(0, strFileName.Length - 4)
         Dim strElements As String() = strFileName.Split("_")
-        If strElements.Count <> 3 Then Return ""
-        Return strElements(2).Replace("-", ".")
+        If strElements.Count < 3 Or strElements.Count > 4 Then Return ""
+        Return strElements(strElements.Count - 1).Replace("-", ".")
     End Function
 
     ''' <summary>
@@ -708,7 +719,7 @@ Public Class Autoupdate
         Dim astrSplitB() As String = strVersionB.Split(".")  ' Get elements of version B
 
         If Not astrSplitA.Length = 4 Or Not astrSplitB.Length = 4 Then
-            Return 2    ' Should never happen
+            Return -1    ' Should never happen
         End If
 
         Try
@@ -718,7 +729,7 @@ Public Class Autoupdate
                 If CInt(astrSplitA(intI)) > CInt(astrSplitB(intI)) Then Return 1
             Next
         Catch ex As Exception
-            Return 2
+            Return -1
         End Try
 
         ' No differences found.  Return "=" condition
