@@ -100,8 +100,8 @@ Public Class BestChannel
         strLoadError = ""
         Dim objThread As New Thread(AddressOf LoadChannelsThread)
         objThread.Priority = ThreadPriority.BelowNormal
-        objThread.Start()
         blnChannelLoadRunning = True
+        objThread.Start()
         ' This polls every 50 ms and pumps messages so the UI stays responsive while the worker
         ' runs.
         While blnChannelLoadRunning
@@ -183,6 +183,7 @@ Public Class BestChannel
                 ReDim aryAllowFreq(0)
                 aryAllowFreq(0) = "3000-30000"
             End Try
+            lstAllowedFreq.Clear()
             For Each strFreq As String In aryAllowFreq
                 'Parse the range into two tokens
                 If strFreq.Trim <> "" Then
@@ -265,6 +266,7 @@ Public Class BestChannel
                 Exit Sub
             End If
             Dim strPaths As String = My.Computer.FileSystem.ReadAllText(strDataDirectory & "SOLRITRA Path Indices.dat")
+            dicPathQuality.Clear()
             Dim objStringReader As New System.IO.StringReader(strPaths)
             Dim strBuf As String
             Do
@@ -318,7 +320,7 @@ Public Class BestChannel
             objStringReader = New System.IO.StringReader(strChannels)
             Do
                 strBuf = objStringReader.ReadLine
-                If strBuf = Nothing Then Exit Do
+                If strBuf Is Nothing Then Exit Do
 
                 'Split the line into tokens
                 Dim aryTokens() As String = strBuf.Split("|"c)
@@ -1052,7 +1054,7 @@ Public Class BestChannel
             Try
                 File.WriteAllText(strStationStatsFile, stcStats.ToString)
             Catch ex As Exception
-
+                blnNeedFlush = True
             End Try
         End SyncLock
         blnSaveRunning = False
