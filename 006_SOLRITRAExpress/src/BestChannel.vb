@@ -211,6 +211,7 @@ Public Class BestChannel
                 'This is to handle the case where no AutoConnectFreq.txt file exists
                 strFreqSpec = New String() {"3000-30000"}
             End Try
+            lstAllowedFreq.Clear()
             Try
                 If strFreqSpec IsNot Nothing AndAlso strFreqSpec.Count > 0 Then
                     For Each strLine As String In strFreqSpec
@@ -299,6 +300,7 @@ Public Class BestChannel
             Dim strPathValues As String
             Try
                 strPathValues = My.Computer.FileSystem.ReadAllText(strDataDirectory & "SOLRITRA Path Indices.dat")
+                dicPathQuality.Clear()
                 Dim objStringReader As New IO.StringReader(strPathValues)
                 While True
                     Dim strRecord As String = objStringReader.ReadLine
@@ -344,7 +346,7 @@ Public Class BestChannel
                 blnChannelLoadRunning = False
                 Return
             End If
-            Dim strChannels As String
+            Dim strChannels As String = ""
             Try
                 strChannels = My.Computer.FileSystem.ReadAllText(strDataDirectory & "SOLRITRA Channels.dat")
             Catch ex As Exception
@@ -353,13 +355,14 @@ Public Class BestChannel
 
             Dim lstHFChannels As New List(Of Globals.HFChannel)
             intNumChannels = 0
-            ' If reading the file threw, strChannels is still Nothing. The reader then has no
+            ' If reading the file threw, strChannels is still empty. The reader then has no
             ' lines, and the load ends with zero channels.
             Dim objStringReader2 As New IO.StringReader(strChannels)
             While True
                 Try
                     Dim strLine As String = objStringReader2.ReadLine
-                    If strLine = Nothing Then Exit While
+                    If strLine Is Nothing Then Exit While
+                    If strLine = "" Then Continue While
                     Dim aryFields() As String = strLine.Split("|")
                     Dim intFrequency As Integer
                     Dim intMode As Integer
@@ -938,7 +941,7 @@ Public Class BestChannel
         SyncLock objChannelLock 'This is a kluge; it should lock the dictionary not objChannelLock which is used for something else
             Dim objStringBuilder As New System.Text.StringBuilder
             ' Each record is written as ten fields, each followed by "|". The whole file is
-            ' replaced in one write, and a write failure is only logged.
+            ' replaced in one write, and a write failure is logged and left for the next save.
             For Each kvpKeyValue As KeyValuePair(Of String, ChannelStats) In dicChannelStats
                 Dim objItem As ChannelStats = kvpKeyValue.Value
                 objStringBuilder.Append(objItem.strCallsign & "|")
@@ -953,13 +956,14 @@ Public Class BestChannel
                 objStringBuilder.Append(objItem.dblSNRtotal.ToString("0.0") & "|")
                 objStringBuilder.AppendLine()
             Next
-            ' The flag is cleared before the write, so a failed write leaves the changes unsaved
-            ' until another note sets it again.
+            ' The flag is cleared before the write and set again if the write fails, so the next
+            ' save tries again.
             blnNeedFlush = False
             Try
                 System.IO.File.WriteAllText(strStationStatsFile, objStringBuilder.ToString)
             Catch ex As Exception
                 Exceptions("BestChannel.SaveChannelStatsThread Exception writing to file " & strStationStatsFile & Err.Description, True)
+                blnNeedFlush = True
             End Try
         End SyncLock
         blnSaveRunning = False
