@@ -6,6 +6,7 @@ Public Class BestChannelSetup
     Private strFreqFile As String
     Private strExcludedSOLRITRAFile As String
     Private strMode As String
+    Private blnExcludedReadFailed As Boolean = False
 
     ''' <summary>
     ''' strModeArg prefixes the INI key for the auto-connect interval.
@@ -79,7 +80,9 @@ Public Class BestChannelSetup
             Try
                 ' An unreadable excluded list leaves the box empty.
                 txtExcludedSOLRITRA.Text = File.ReadAllText(strExcludedSOLRITRAFile)
-            Catch
+            Catch ex As Exception
+                blnExcludedReadFailed = True
+                MsgBox("Unable to read the excluded station list: " & ex.Message, MsgBoxStyle.Exclamation, "Excluded stations")
             End Try
         End If
     End Sub
@@ -185,6 +188,7 @@ Public Class BestChannelSetup
         Try
             File.WriteAllText(strFreqFile, strFreq)
         Catch ex As Exception
+            MsgBox("Unable to save the allowed frequencies: " & ex.Message, MsgBoxStyle.Exclamation, "Allowed frequencies")
         End Try
     End Sub
 
@@ -220,10 +224,12 @@ Public Class BestChannelSetup
     End Function
     Private Sub SaveExcludedSOLRITRA()
         Dim strRMSlist As String = TrimBlankLines(txtExcludedSOLRITRA.Text.Replace(" ", "").Trim)
+        If blnExcludedReadFailed AndAlso strRMSlist = "" Then Return
 
         Try
             File.WriteAllText(strExcludedSOLRITRAFile, strRMSlist)
         Catch ex As Exception
+            MsgBox("Unable to save the excluded station list: " & ex.Message, MsgBoxStyle.Exclamation, "Excluded stations")
         End Try
     End Sub
     Function TrimBlankLines(strInput As String) As String
