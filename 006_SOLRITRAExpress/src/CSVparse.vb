@@ -64,6 +64,9 @@ Public Class CSVparse
                 ' Exceptions.
                 strFileLineArray = System.IO.File.ReadAllLines(strFileName)
                 If strFileLineArray.Length = 0 Then
+                    m_intNumLines = 0
+                    m_intNumColumns = 0
+                    m_strLines = Nothing
                     Return True
                 End If
 
@@ -85,6 +88,12 @@ Public Class CSVparse
                     End If
                 End If
             Next
+
+            If intFirstNonEmptyLine < 0 Then
+                m_intNumColumns = 0
+                m_strLines = Nothing
+                Return True
+            End If
 
             ' Figure out column delimiter if not specified
             If m_strColDelim = "*" Then
@@ -214,8 +223,16 @@ Public Class CSVparse
             If strInLine(intIndex2) = """" Then
                 ' Ignore characters inside of quotes
                 intIndex2 += 1
-                While (intIndex2 < intNumChars) AndAlso (strInLine(intIndex2) <> """")
-                    intIndex2 += 1
+                While intIndex2 < intNumChars
+                    If strInLine(intIndex2) = """" Then
+                        If (intIndex2 < intNumChars - 1) AndAlso (strInLine(intIndex2 + 1) = """") Then
+                            intIndex2 += 2
+                        Else
+                            Exit While
+                        End If
+                    Else
+                        intIndex2 += 1
+                    End If
                 End While
                 intIndex2 += 1 ' *** Skip over close-quote
                 ' Spaces after a closing quote are skipped so the following delimiter is found.
