@@ -46,7 +46,8 @@ Public Class Channels
 
         'Check if channel records need updating
 
-        If Globals.dttChannelsUpdated.Month <> DateTime.UtcNow.Month Then
+        If Globals.dttChannelsUpdated.Month <> DateTime.UtcNow.Month OrElse
+           Globals.dttChannelsUpdated.Year <> DateTime.UtcNow.Year Then
             'Time to update the MARS channel file...
             'Make sure that a connection can be made to the database...
 
@@ -69,7 +70,8 @@ Public Class Channels
             strSQLStatement = ""
             ' A fixed-width, zero-padded format makes the text comparison in SQL order the same
             ' way as time. Only channels seen in the last 72 hours are selected.
-            strConnectTime = Format(DateTime.UtcNow.AddHours(-72), "yyyy/MM/dd HH:mm")
+            strConnectTime = DateTime.UtcNow.AddHours(-72).ToString("yyyy/MM/dd HH:mm",
+                                                                     System.Globalization.CultureInfo.InvariantCulture)
 
             Select Case Globals.enmServiceType
                 Case Is = Globals.ServiceType.Amateur, Globals.ServiceType.MaritimeMobile
