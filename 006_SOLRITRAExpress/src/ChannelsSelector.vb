@@ -83,7 +83,8 @@ Public Class ChannelsSelector
         Dim objHFReader As New System.IO.StringReader(strHFChannels)
         Do
             strInLine = objHFReader.ReadLine
-            If strInLine = Nothing Then Exit Do
+            If strInLine Is Nothing Then Exit Do
+            If strInLine = "" Then Continue Do
             strFields = strInLine.Split("|")
             ' The mode code is in field 3. Both mode bounds are inclusive.
             If CInt(strFields(3)) >= intLowerMode And CInt(strFields(3)) <= intUpperMode Then
@@ -124,11 +125,14 @@ Public Class ChannelsSelector
                                 If objRangeBearing.intRange <= 20 Then
                                     objRow.Cells(6).Value = 50
                                 Else
-                                    ' Item raises KeyNotFoundException when a listed channel has
-                                    ' no entry in the indices file.
-                                    strIndex = dicPathIndices.Item(strFields(1) & "." & strFields(2))
-                                    strIndicesFields = strIndex.Split("|")
-                                    objRow.Cells(6).Value = CInt(strIndicesFields(Date.UtcNow.Hour))
+                                    ' A listed channel with no entry in the indices file gets a
+                                    ' quality of 0, as in HFChannelSelector.
+                                    If dicPathIndices.TryGetValue(strFields(1) & "." & strFields(2), strIndex) Then
+                                        strIndicesFields = strIndex.Split("|")
+                                        objRow.Cells(6).Value = CInt(strIndicesFields(Date.UtcNow.Hour))
+                                    Else
+                                        objRow.Cells(6).Value = 0
+                                    End If
                                 End If
                                 ' The minimum quality applies only when indices were loaded.
                                 ' Otherwise every row shows "Missing".
