@@ -36,9 +36,11 @@ Class CompareChannel
             ' Lower frequency comes first as the final tie-break.
             If objChan2.Frequency < objChan1.Frequency Then
                 Return 1
+            ElseIf objChan1.Frequency < objChan2.Frequency Then
+                Return -1
             End If
 
-            Return -1 ' they match, so pick any.
+            Return 0 ' they match, so pick any.
         Catch
             ' Any exception makes the pair compare equal instead of throwing.
             Return 0
