@@ -93,18 +93,18 @@ Public Class Contacts
                     ' Or evaluates all three checks. A bare name must pass one of them; an address
                     ' that fails all three is still accepted if it contains "@".
                     If Globals.objSELSALORInterop.IsValidCallsign(strCall) Or IsValidTacticalAddress(strCall, False, 24) Or Globals.objExpressDatabase.IsGroupAddress(strCall) Then
-                        Dim objNewListEntry As ListViewItem = MakeContactListEntry(objNewContact)
-                        lstContacts.Items.Add(objNewListEntry)
-
-                        Call objExpressDatabase.AddContact(objNewContact)
+                        If objExpressDatabase.AddContact(objNewContact) Then
+                            Dim objNewListEntry As ListViewItem = MakeContactListEntry(objNewContact)
+                            lstContacts.Items.Add(objNewListEntry)
+                        End If
                     Else
                         If strCall.IndexOf("@") = -1 Then
                             MsgBox(strCall & " is not a valid radio callsign, tactical address or group address", MsgBoxStyle.Information)
                         Else
-                            Dim objNewListEntry As ListViewItem = MakeContactListEntry(objNewContact)
-                            lstContacts.Items.Add(objNewListEntry)
-
-                            Call objExpressDatabase.AddContact(objNewContact)
+                            If objExpressDatabase.AddContact(objNewContact) Then
+                                Dim objNewListEntry As ListViewItem = MakeContactListEntry(objNewContact)
+                                lstContacts.Items.Add(objNewListEntry)
+                            End If
                             ' The whitelist hint is shown only while the global flag is False, so
                             ' it appears once for all Contacts windows that share it.
                             If Globals.blnGaveContactAddConfirmation = False Then
@@ -227,7 +227,7 @@ Public Class Contacts
                         strColumnDelimiter = objGetFileName.ColumnDelimiter
                         Select Case objFileType
                             Case GetFileName.ImportFileType.CSVfile
-                                If objCsvFile.ReadFile(strFileName, strColumnDelimiter) Then
+                                If objCsvFile.ReadFile(strFileName, strColumnDelimiter) AndAlso objCsvFile.NumberOfColumns > 0 Then
                                     strColumnDelimiter = objCsvFile.ColumnDelimiter
                                     objImportState = FileImportState.GetEmailColumn
                                 Else
@@ -237,7 +237,10 @@ Public Class Contacts
                                 ' Single-column files skip the column chooser and take the address
                                 ' from column 0.
                                 If objCsvFile.ReadSingleColumnFile(strFileName) Then
+                                    intNameColumn = 0
                                     intEmailColumn = 0
+                                    intNotesColumn = -1
+                                    intServerColumn = -1
                                     objImportState = FileImportState.ReviewImportList
                                 Else
                                     MsgBox("Unable to open the file: " & strFileName, MsgBoxStyle.Exclamation)
