@@ -181,7 +181,7 @@ Public Class DestinationSelector
         End If
 
         ' The message names only the last selected item.
-        If intCount = 0 Then
+        If intCount = 0 AndAlso strContact <> "" AndAlso CheckDupDest(If(blnCc, objMessageEditor.txtCcAddresses.Text, objMessageEditor.txtToAddresses.Text), strContact) Then
             MessageBox.Show(strContact & " is already in the destination list.")
         End If
     End Sub
@@ -215,7 +215,7 @@ Public Class DestinationSelector
         strData(1) = objContact.strName
         strData(2) = objContact.strContact
         strData(3) = objContact.strNotes
-        If strData(1) = "" Then strData(0) = strData(1)
+        If strData(1) = "" Then strData(1) = strData(2)
         liEntry = New ListViewItem(strData)
         Return liEntry
 
