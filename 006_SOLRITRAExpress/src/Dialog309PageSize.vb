@@ -27,15 +27,25 @@ Public Class Dialog309PageSize
     End Sub
 
     ''' <summary>
-    ''' Each box must hold text that CInt can convert.
+    ''' Each box must hold text that CInt can convert, or nothing is saved.
     ''' </summary>
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
 
         ' *** Save parameters and close ***
 
-        objINIFile.WriteInteger("309 Form", "Lines Per Page", CInt(txtLinesPerPage.Text.Trim))
-        objINIFile.WriteInteger("309 Form", "Page Width", CInt(txtPageWidth.Text.Trim))
-        objINIFile.WriteInteger("309 Form", "Column Width", CInt(txtColWidth.Text.Trim))
+        Dim intLines, intWidth, intCol As Integer
+        Try
+            intLines = CInt(txtLinesPerPage.Text.Trim)
+            intWidth = CInt(txtPageWidth.Text.Trim)
+            intCol = CInt(txtColWidth.Text.Trim)
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            Windows.Forms.MessageBox.Show("Please enter a whole number in each box.")
+            Return
+        End Try
+
+        objINIFile.WriteInteger("309 Form", "Lines Per Page", intLines)
+        objINIFile.WriteInteger("309 Form", "Page Width", intWidth)
+        objINIFile.WriteInteger("309 Form", "Column Width", intCol)
 
         objINIFile.Flush()
 
