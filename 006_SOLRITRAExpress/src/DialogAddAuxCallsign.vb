@@ -207,7 +207,7 @@ Public Class DialogAddAuxCallsign
 
         ' The object passed to SetAuxCallsign is updated here, before any server call. Every path
         ' from here on ends with OK, even if the add or password change below reports an error.
-        ' That error is only shown to the user.
+        ' That error is shown to the user, and a refused password change keeps the old password.
         objAuxCallsign.strCallsign = strCallsign
         objAuxCallsign.strPassword = strPassword
         objAuxCallsign.blnEnabled = chkEnabled.Checked
@@ -259,6 +259,7 @@ Public Class DialogAddAuxCallsign
                         End If
                     Else
                         MsgBox(strErrorMsg)
+                        objAuxCallsign.strPassword = strOldPassword
                     End If
                 Else
                     Me.Cursor = Cursors.Default
