@@ -47,7 +47,15 @@ Public Class DialogAddPollingSession
 		If dicAvailableMPS Is Nothing Then dicAvailableMPS = LoadAvailableMPS(False)
 
 		' If we don't yet have a list of channels, open it
-		If dicHFChannels Is Nothing Then LoadHFChannels(intModes)
+		If dicHFChannels Is Nothing Then
+			Dim strError As String = LoadHFChannels(intModes)
+			If strError <> "" Then
+				MessageBox.Show(strError, "Channels file", MessageBoxButtons.OK, MessageBoxIcon.Error)
+				DialogResult = System.Windows.Forms.DialogResult.Cancel
+				Close()
+				Return
+			End If
+		End If
 
 		' This must run after the channels load. Setting the session type fires LoadSOLRITRAList, which
 		' reads dicHFChannels.
@@ -58,7 +66,7 @@ Public Class DialogAddPollingSession
 		If objPoll Is Nothing OrElse objPoll.strCallsign Is Nothing Then
 			cmbSessionType.Text = "Tortatra CMS"
 			cmbCallsign.Text = "(Auto)"
-			objPoll.strFrequency = "(Auto)"
+			cmbFrequency.Text = "(Auto)"
 		Else
 			' The callsign is set before the frequency. Changing the callsign refills the
 			' frequency list and resets it to "(Auto)".
@@ -101,9 +109,8 @@ Public Class DialogAddPollingSession
 		Dim objReader As New IO.StringReader(strChannels)
 		Do
 			Dim strLine As String = objReader.ReadLine()
-			' Comparing with Nothing is also true for an empty line, so reading stops at the first
-			' blank line.
-			If strLine = Nothing Then Exit Do
+			' Only the end of the text stops reading; a blank line is rejected below.
+			If strLine Is Nothing Then Exit Do
 
 			Dim strTokens() As String = strLine.Split("|"c)
 			If strTokens.Length < 6 Then
