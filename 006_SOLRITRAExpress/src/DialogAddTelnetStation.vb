@@ -265,8 +265,9 @@ Public Class DialogAddTelnetStation
     End Sub
 
     Private Sub btnUpdateMeshNodes_Click(sender As Object, e As EventArgs) Handles btnUpdateMeshNodes.Click
-        Dim objDialogUpdateMeshNodes = New DialogUpdateMeshNodes()
-        objDialogUpdateMeshNodes.ShowDialog()
+        Using objDialogUpdateMeshNodes = New DialogUpdateMeshNodes()
+            objDialogUpdateMeshNodes.ShowDialog()
+        End Using
         ' The update dialog is modal, so the reload runs only after it closes; LoadMeshNodes keeps
         ' the callsign text the user had.
         LoadMeshNodes()
