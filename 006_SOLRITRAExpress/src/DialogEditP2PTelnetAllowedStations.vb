@@ -46,8 +46,8 @@ Public Class DialogEditP2PTelnetAllowedStations
                     strLine = ""
                 End If
             Else
-                ' Accept only digits, letters, periods and asterisks (and a space because an operator can err) here
-                If (Char.IsLetterOrDigit(ch) Or ch = "." Or ch = "*" Or ch = " ") Then strLine = strLine & ch
+                ' Accept only digits, letters, periods, asterisks and dashes (and a space because an operator can err) here
+                If (Char.IsLetterOrDigit(ch) Or ch = "." Or ch = "*" Or ch = "-" Or ch = " ") Then strLine = strLine & ch
             End If
         Next
 
