@@ -292,6 +292,27 @@ Public Class DialogFormDataMapFilters
             objFormSet.objIniFile.WriteDateTime("Main", "Start Date Map", objFormSet.dttStartDateMap)
             objFormSet.dttEndDateMap = CombineDateTime(dtpEndDate.Value, dtpEndTime.Value).ToUniversalTime
             objFormSet.objIniFile.WriteDateTime("Main", "End Date Map", objFormSet.dttEndDateMap)
+            ' Number rows are checked before any selection is cleared, so a bad value leaves the
+            ' stored selections as they were.
+            grdFilters.CommitEdit(DataGridViewDataErrorContexts.Commit)
+            grdFilters.EndEdit()
+            For intCheckRow As Integer = 0 To grdFilters.Rows.Count - 1
+                Dim strCheckName As String = grdFilters.Rows(intCheckRow).Cells(intColName).Value
+                If objFormSet.dicColumns.ContainsKey(strCheckName) AndAlso objFormSet.dicColumns(strCheckName).enmType = FormValueType.Number Then
+                    Try
+                        strValue = CStr(DirectCast(grdFilters.Rows(intCheckRow).Cells(intColValue), DataGridViewTextBoxCell).Value).Trim
+                    Catch
+                        strValue = ""
+                    End Try
+                    If strValue <> "" AndAlso Not CheckNumeric(strValue) Then
+                        MessageBox.Show("Error: The value entered for """ & strCheckName & """ (row " & (intCheckRow + 1).ToString & ") isn't a number", "Invalid value entered", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        grdFilters.CurrentCell = grdFilters.Rows(intCheckRow).Cells(intColValue)
+                        grdFilters.BeginEdit(True)
+                        Return False
+                    End If
+                End If
+            Next
+
             ' Reset all field colors to "None"
             For Each kvpair As KeyValuePair(Of String, FormColumn) In objFormSet.dicColumns
                 kvpair.Value.strColor = objFormData.strNoSelectColor
@@ -329,8 +350,8 @@ Public Class DialogFormDataMapFilters
                                 ' written to objIniFile and objFormSet. Later rows are not
                                 ' written.
                                 MessageBox.Show("Error: The value entered for """ & strName & """ (row " & (intFilterRow + 1).ToString & ") isn't a number", "Invalid value entered", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                grdFilters.BeginEdit(True)
                                 grdFilters.CurrentCell = grdFilters.Rows(intFilterRow).Cells(intColValue)
+                                grdFilters.BeginEdit(True)
                                 Return False
                             End If
                         Else
@@ -428,9 +449,10 @@ Public Class DialogFormDataMapFilters
             ' Set before LoadFilterList, which keeps the current name only if it is in
             ' lstFilterSet.
             objFormSet.strCurrentFilter = strName
-            SaveAllValues(strName, True)
-            LoadFilterList()
-            SelectFilterSet(strName)
+            If SaveAllValues(strName, True) Then
+                LoadFilterList()
+                SelectFilterSet(strName)
+            End If
         End If
     End Sub
 
