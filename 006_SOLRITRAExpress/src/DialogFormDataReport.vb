@@ -79,6 +79,7 @@ Public Class DialogFormDataReport
         If strMapProvider = strNoInternetMap Then
             Dim dlg As New FormDataMap(frm)
             dlg.ShowDialog()
+            dlg.Dispose()
         Else
             If Not GetMapProvider(strMapProvider) Is Nothing Then
                 ' GMap is used only when a local map cache exists or the internet test passes.
@@ -93,6 +94,7 @@ Public Class DialogFormDataReport
             End If
             Dim dlg2 As New FormDataMap(frm)
             dlg2.ShowDialog()
+            dlg2.Dispose()
         End If
     End Sub
     Private Sub btnGenerateCSV_Click(sender As Object, e As EventArgs) Handles btnGenerateCSV.Click
@@ -100,6 +102,7 @@ Public Class DialogFormDataReport
         If frm Is Nothing Then Return
         Dim dlg As New GenerateFormCSV(frm)
         dlg.ShowDialog()
+        dlg.Dispose()
         SaveParameters()
     End Sub
     Private Sub btnGenerateKML_Click(sender As Object, e As EventArgs) Handles btnGenerateKML.Click
@@ -107,6 +110,7 @@ Public Class DialogFormDataReport
         If frm Is Nothing Then Return
         Dim dlg As New GenerateFormKML(frm)
         dlg.ShowDialog()
+        dlg.Dispose()
         SaveParameters()
     End Sub
     ''' <summary>
@@ -132,6 +136,7 @@ Public Class DialogFormDataReport
         Try
             objINIFile.WriteString(CallsignAndQualifier, "FormData Form", cmbFormName.Text)
             objINIFile.WriteString(CallsignAndQualifier, "FormData Map Provider", cmbMapProvider.Text)
+            objINIFile.WriteString(CallsignAndQualifier, "Map Provider", cmbMapProvider.Text)
             ' Form and provider are written before this conversion, so they are saved even when
             ' non-integer text throws here.
             Dim Intx As Integer = Convert.ToInt32(txtExpireDays.Text.Trim)
@@ -208,6 +213,7 @@ Public Class DialogFormDataReport
         If frm Is Nothing Then Return
         Dim dlg As New ExportFormData(frm)
         dlg.ShowDialog()
+        dlg.Dispose()
     End Sub
     Private Sub btnImportData_Click(sender As Object, e As EventArgs) Handles btnImportData.Click
         ' LoadListOfForms below reads this key back, so writing it first keeps the current
