@@ -84,11 +84,11 @@ Public Class DialogFormDataSummary
 		sbSum.AppendLine("----  Summary of " & objFormSet.strFormName & "  ----")
 		sbSum.AppendLine()
 		sbSum.AppendLine("Number of unique reports: " & intTotal.ToString("N0"))
-		dblPercent = (100.0 * intAmateur) / intTotal
+		dblPercent = If(intTotal > 0, (100.0 * intAmateur) / intTotal, 0.0)
 		sbSum.AppendLine("Reports from amateur radio callsigns: " & intAmateur.ToString("N0") & " (" & dblPercent.ToString("0.00") & "%)")
-		dblPercent = (100.0 * intSHARES_MARS) / intTotal
+		dblPercent = If(intTotal > 0, (100.0 * intSHARES_MARS) / intTotal, 0.0)
 		sbSum.AppendLine("Reports from SHARES & MARS callsigns: " & intSHARES_MARS.ToString("N0") & " (" & dblPercent.ToString("0.00") & "%)")
-		dblPercent = (100.0 * intEmail) / intTotal
+		dblPercent = If(intTotal > 0, (100.0 * intEmail) / intTotal, 0.0)
 		sbSum.AppendLine("Reports from external e-mail addresses: " & intEmail.ToString("N0") & " (" & dblPercent.ToString("0.00") & "%)")
 
 		' Tally all values of multi-line text field
@@ -337,7 +337,7 @@ Public Class DialogFormDataSummary
 
 	Private Function CountDecimalPlaces(dblValue As Double) As Integer
 		' Count the decimal places in a value.  Zeros to the right of a decimal point don't count.
-		Dim strTemp As String = dblValue.ToString
+		Dim strTemp As String = dblValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
 		' Only "." counts as the separator. For example, 12.5 gives "12.5", the point is at 2, k
 		' stays 4, and the result is 1.
 		Dim intDecimalLoc As Integer = strTemp.IndexOf("."c)
@@ -382,9 +382,11 @@ Public Class DialogFormDataSummary
 		' without reloading them.
 		If frm.ShowDialog = DialogResult.OK Then
 			Me.Cursor = Cursors.WaitCursor
-			txtSummary.Text = CreateSummary()
+			strSummary = CreateSummary()
+			txtSummary.Text = strSummary
 			Me.Cursor = Cursors.Default
 		End If
+		frm.Dispose()
 	End Sub
 
 End Class
