@@ -13,11 +13,12 @@ Public Class DialogFormsAutoupdate
         lblCV.Text = strStandardFormsVersion
         lblNV.Text = strNewFormVersion
 
-        ' Elapsed fires on a pool thread, where UpdateTimeout sets lblTR and clicks BtnUpdate;
-        ' this keeps WinForms from throwing on that access.
+        ' Elapsed is raised on the UI thread through SynchronizingObject, so UpdateTimeout can
+        ' set lblTR and click BtnUpdate safely.
         CheckForIllegalCrossThreadCalls = False
 
         tmrTimeout = New System.Timers.Timer(1000)
+        tmrTimeout.SynchronizingObject = Me
         ' Centers over objMain's current bounds.
         Dim CenterTop = objMain.Top + (objMain.Height \ 2)
         Dim CenterLeft = objMain.Left + (objMain.Width \ 2)
@@ -38,6 +39,7 @@ Public Class DialogFormsAutoupdate
     ''' Now were clicked.
     ''' </summary>
     Private Sub UpdateTimeout(ByVal s As Object, ByVal e As System.Timers.ElapsedEventArgs)
+        If Not tmrTimeout.Enabled Then Return
         intTimeout -= 1
         lblTR.Text = intTimeout.ToString
         If intTimeout <= 0 Then
