@@ -506,11 +506,13 @@ Public Class DialogGenerate309
 
         Dim blnLoopback As Boolean = False
         ' Set when any destination is one of our own callsigns or tactical addresses.
-        For Each objDest As DestinationEntry In objReg.lstDestinations
-            If Globals.IsOurCallsignOrTactical(objDest.Destination) Then
-                blnLoopback = True
-            End If
-        Next
+        If objReg.lstDestinations IsNot Nothing Then
+            For Each objDest As DestinationEntry In objReg.lstDestinations
+                If Globals.IsOurCallsignOrTactical(objDest.Destination) Then
+                    blnLoopback = True
+                End If
+            Next
+        End If
 
         ' An empty destination list still gets one "(unknown)" recipient. Both the page counting
         ' and the page generation loop over recipients, so a message with none would produce no
