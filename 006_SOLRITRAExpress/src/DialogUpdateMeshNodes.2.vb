@@ -184,8 +184,9 @@ Public Class DialogUpdateMeshNodes
 
         Me.Cursor = Cursors.Default
 
-        Dim frmNew As New ViewMeshServicesJson(strJson)
-        frmNew.ShowDialog()
+        Using frmNew As New ViewMeshServicesJson(strJson)
+            frmNew.ShowDialog()
+        End Using
 
 
     End Sub
