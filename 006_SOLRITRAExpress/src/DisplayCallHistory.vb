@@ -186,7 +186,8 @@ Public Class DisplayCallHistory
                 dblSpeedAverage /= intNumSJ
                 ' Population deviation from sums of squares: speeds 100 and 300 give mean 200,
                 ' 50000 - 40000 = 10000, deviation 100.
-                dblSpeedStdDev = Math.Sqrt(dblSJtotal / intNumSJ - dblSpeedAverage * dblSpeedAverage)
+                Dim dblSpeedVariance As Double = dblSJtotal / intNumSJ - dblSpeedAverage * dblSpeedAverage
+                If dblSpeedVariance > 0.0 Then dblSpeedStdDev = Math.Sqrt(dblSpeedVariance)
             End If
             If intNumSNR >= 2 Then
                 dblSNRaverage /= intNumSNR
