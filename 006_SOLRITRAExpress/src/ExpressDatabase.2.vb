@@ -24,6 +24,9 @@ Public Class ExpressDatabase
 
     Private blnRegistryWritePending As Boolean
 
+    'Set when the last write of Registry.txt failed, so that the register stays marked as changed
+    Private blnRegistryFileWriteFailed As Boolean = False
+
     'Use this flag to know if Contacts.txt requires flushing
     Private blnContactsDirty As Boolean = False
 
@@ -86,8 +89,10 @@ Public Class ExpressDatabase
             ' value makes a missing setting always run it.
             If ((Now - dttLastScrub).TotalDays > 1) Then
                 ScrubDatabase()
+                RefreshMessageTableEntries()
                 PurgeDeletedItemsTable()
                 PurgeOldPartialInboundFiles()
+                RefreshMidsSeenEntries()
                 PurgeMidsSeenTable()
                 ' The scrub time is stored only after all four steps.
                 objINIFile.WriteString(strCallSign, "Last database scrub", Globals.FormatNetworkDate(Now))
@@ -1209,8 +1214,10 @@ Public Class ExpressDatabase
                             objReg.Location & vbCrLf)
                 Next
                 WriteRegistryFile(sbRegistry.ToString(), strCaller)
-                blnNeedRegistryWrite = False
-                dttNextFlush = DateTime.MaxValue
+                If Not blnRegistryFileWriteFailed Then
+                    blnNeedRegistryWrite = False
+                    dttNextFlush = DateTime.MaxValue
+                End If
             Catch ex As Exception
                 Exceptions("[ExpressDatabase.WriteRegistry] " & Err.Description)
             End Try
@@ -1224,11 +1231,13 @@ Public Class ExpressDatabase
     ''' Replaces Registry.txt in one call. Errors are logged with the caller name and not rethrown.
     ''' </summary>
     Public Sub WriteRegistryFile(ByVal strRegistry As String, ByVal strCaller As String)
+        blnRegistryFileWriteFailed = False
         Try
             If Not Directory.Exists(strDataDirectory) Then Directory.CreateDirectory(strDataDirectory)
             File.WriteAllText(strRegisterFilePath, strRegistry)
         Catch exx As Exception
             Exceptions("[ExpressDatabase.WriteRegistry] " & exx.Message & " called from: " & strCaller)
+            blnRegistryFileWriteFailed = True
         End Try
 
     End Sub
@@ -2217,7 +2226,10 @@ Public Class ExpressDatabase
     ''' </summary>
     Public Sub RemoveContact(ByVal strName As String)
 
-        If dicContacts.ContainsKey(strName.ToUpper) Then dicContacts.Remove(strName.ToUpper)
+        If dicContacts.ContainsKey(strName.ToUpper) Then
+            dicContacts.Remove(strName.ToUpper)
+            blnContactsDirty = True
+        End If
 
     End Sub
 
@@ -2276,7 +2288,7 @@ Public Class ExpressDatabase
 
         If strMessageId Is Nothing Then Return
         If strMessageId = "" Then Return
-        If blnFlushRegistry Then WaitForRegistryWrite()
+        If blnFlushRegistry AndAlso Not Monitor.IsEntered(objDatabaseLock) Then WaitForRegistryWrite()
 
         SyncLock objDatabaseLock
             dicRegister.Remove(strMessageId)
@@ -2562,7 +2574,7 @@ Public Class ExpressDatabase
             Exceptions("[SaveMessage] " & Err.Description)
         End Try
 
-        WaitForRegistryWrite()
+        If Not Monitor.IsEntered(objDatabaseLock) Then WaitForRegistryWrite()
 
         Dim objReg As RegisterEntry
         objReg.EventAction = ""
@@ -2656,19 +2668,20 @@ Public Class ExpressDatabase
                 objReg.ToDisplay = strToDisplay
                 objReg.Flags = objMessage.Flags
 
-                ' An ID already in the register keeps its existing entry. Destination lines are
-                ' still appended and the MIME files rewritten below.
-                If dicRegister.ContainsKey(objMessage.MessageId) = False Then
-                    dicRegister.Add(objMessage.MessageId, objReg)
-                    blnNeedRegistryWrite = True
-                    ScheduleWriteRegistry()
-                End If
+                ' An ID already in the register keeps its existing entry and its destination lines;
+                ' the MIME files are still rewritten below.
                 Try
                     Dim dttTime As DateTime = CDate(objReg.Time)
                 Catch
                     Exceptions("[SaveMessage] Bad time value " & objReg.Time & " for message " & objReg.MessageId)
                     objReg.Time = FormatTime(Date.UtcNow)
                 End Try
+                Dim blnNewMessage As Boolean = (dicRegister.ContainsKey(objMessage.MessageId) = False)
+                If blnNewMessage Then
+                    dicRegister.Add(objMessage.MessageId, objReg)
+                    blnNeedRegistryWrite = True
+                    ScheduleWriteRegistry()
+                End If
 
                 'The Sort Time is used to set the send priority of messages
                 Dim strPriority As Integer = (5 - objMessage.Precedence) * 150000         'Weight precedence to outweigh size, smaller number = higher priority
@@ -2679,6 +2692,7 @@ Public Class ExpressDatabase
                 'Store the destination entries
                 Dim lstAddresses As List(Of String) = objMessage.ToAddresses
                 lstAddresses.AddRange(objMessage.CcAddresses)
+                If blnNewMessage Then
                 For Each strDestination As String In lstAddresses
                     Dim objDest As DestinationEntry
                     objDest.MessageId = objMessage.MessageId
@@ -2695,6 +2709,7 @@ Public Class ExpressDatabase
                         MsgBox("[SaveMessage] Unable to create " & strDestinationsFilePath & "  " & Err.Description)
                     End Try
                 Next
+                End If
 
                 ' Re-encodes the Subject header inside the MIME text before it is written.
                 objMessage.Mime = CheckSubjectEncoding(objMessage.Mime)
@@ -2896,16 +2911,17 @@ Public Class ExpressDatabase
         If intIndex < 0 Then Return False
         ' Skips the 11 characters of "Message-ID:" plus the space after it.
         intIndex += 12
+        If intIndex > strBody.Length Then intIndex = strBody.Length
         Dim intEnd As Integer = intIndex + 1
         ' The ID runs from intIndex up to the first character that is not a letter or digit, at
         ' most 25 characters; the first character is taken without a check. Example: "Message-ID:
         ' ABC123" followed by a line break gives "ABC123".
         While intEnd < intIndex + 25
-            If Char.IsLetterOrDigit(strBody.Chars(intEnd)) = False Then Exit While
+            If intEnd >= strBody.Length OrElse Char.IsLetterOrDigit(strBody.Chars(intEnd)) = False Then Exit While
             intEnd += 1
         End While
 
-        Dim strAckID As String = strBody.Substring(intIndex, intEnd - intIndex)
+        Dim strAckID As String = strBody.Substring(intIndex, Math.Min(intEnd, strBody.Length) - intIndex)
 
         ' With blnMarkAcknowledged False, this only reports whether the body looks like an
         ' acknowledgement; IsAcknowledgementMessage uses it that way.
@@ -3083,8 +3099,8 @@ Public Class ExpressDatabase
     ''' </summary>
     Public Function BackupDatabases(ByVal dttTimeNow As DateTime) As Boolean
 
-        ' Runs without taking objDatabaseLock.
-        WriteRegistryNoLock("Backup")
+        ' Flushes the register under objDatabaseLock.
+        WriteRegistry("Backup")
 
         Dim strCurrentDate As String = Format(dttTimeNow, "yyyyMMddHHmmss")
         Dim strTimestamp As String = Format(dttTimeNow, "u")
