@@ -37,6 +37,12 @@ Public Class ExpressDatabase
     Private intRegistryWritePending As Integer = 0
 
     ''' <summary>
+    ''' Set by WriteRegistryFile when its last write of Registry.txt failed, so that
+    ''' WriteRegistryNoLock keeps the register marked as changed.
+    ''' </summary>
+    Private blnRegistryFileWriteFailed As Boolean = False
+
+    ''' <summary>
     ''' Set whenever dicContacts changes in a way that Contacts.txt does not yet reflect. Close
     ''' calls SaveContacts only while this is True.
     ''' </summary>
@@ -1467,11 +1473,13 @@ Public Class ExpressDatabase
             Next objItem
 
             WriteRegistryFile(strBuilder.ToString(), strCaller)
-            ' Cleared only after the file text has been handed to WriteRegistryFile. The caller
+            ' Cleared only after WriteRegistryFile has written the file. The caller
             ' holds objDatabaseLock, so no change can land in between, and any later change
             ' schedules a new deadline.
-            Me.blnNeedRegistryWrite = False
-            Me.dttNextFlush = Date.MaxValue
+            If Not Me.blnRegistryFileWriteFailed Then
+                Me.blnNeedRegistryWrite = False
+                Me.dttNextFlush = Date.MaxValue
+            End If
 
         Catch ex As Exception
             Exceptions("[ExpressDatabase.WriteRegistry] " + Err.Description, True)
@@ -1493,6 +1501,7 @@ Public Class ExpressDatabase
     Public Sub WriteRegistryFile(strRegistry As String, strCaller As String)
 
 
+        Me.blnRegistryFileWriteFailed = False
         Try
 
             If Directory.Exists(strDataDirectory) = False Then
@@ -1503,6 +1512,7 @@ Public Class ExpressDatabase
         Catch ex As Exception
 
             Exceptions("[ExpressDatabase.WriteRegistry] " & ex.Message & " called from: " & strCaller, True)
+            Me.blnRegistryFileWriteFailed = True
 
         End Try
 
@@ -2804,6 +2814,7 @@ Public Class ExpressDatabase
 
             If dicContacts.ContainsKey(strName.ToUpper) Then
                 dicContacts.Remove(strName.ToUpper)
+                blnContactsDirty = True
             End If
 
         End SyncLock
@@ -2864,7 +2875,7 @@ Public Class ExpressDatabase
         If strMessageId = "" Then Return
 
         ' Waits for a running flush only when this call will flush itself.
-        If blnFlushRegistry Then Me.WaitForRegistryWrite()
+        If blnFlushRegistry AndAlso Not Threading.Monitor.IsEntered(objDatabaseLock) Then Me.WaitForRegistryWrite()
 
         SyncLock objDatabaseLock
 
@@ -3230,7 +3241,9 @@ Public Class ExpressDatabase
         End Try
 
         ' Create a register entry
-        Me.WaitForRegistryWrite()
+        ' A caller already holding objDatabaseLock would keep the flush thread from finishing, so
+        ' it does not wait here.
+        If Not Threading.Monitor.IsEntered(objDatabaseLock) Then Me.WaitForRegistryWrite()
 
         ' New entries start with no event and an EventTime of now.
         Dim objReg As New RegisterEntry
@@ -3348,18 +3361,6 @@ Public Class ExpressDatabase
                 objReg.ToDisplay = strToDisplay
                 objReg.Flags = objMessage.Flags
 
-                ' For a MID already in the register, the existing entry is left as it is,
-                ' including its folder and flags, although the MIME files above have been
-                ' rewritten.
-                If dicRegister.ContainsKey(objMessage.MessageId) = False Then
-
-                    ' This is a new message. Write the register record
-                    dicRegister.Add(objMessage.MessageId, objReg)
-                    blnNeedRegistryWrite = True
-                    ScheduleWriteRegistry()
-
-                End If
-
                 Try
                     ' A time CDate cannot parse is logged and replaced in objReg.
                     Dim dttCheck As Date = CDate(objReg.Time)
@@ -3367,6 +3368,19 @@ Public Class ExpressDatabase
                     Exceptions("[SaveMessage] Bad time value " + objReg.Time + " for message " + objReg.MessageId, True)
                     objReg.Time = FormatTime(Date.UtcNow)
                 End Try
+
+                ' For a MID already in the register, the existing entry is left as it is,
+                ' including its folder and flags, although the MIME files above have been
+                ' rewritten.
+                Dim blnNewMessage As Boolean = (dicRegister.ContainsKey(objMessage.MessageId) = False)
+                If blnNewMessage Then
+
+                    ' This is a new message. Write the register record
+                    dicRegister.Add(objMessage.MessageId, objReg)
+                    blnNeedRegistryWrite = True
+                    ScheduleWriteRegistry()
+
+                End If
 
                 ' Parse the To, Cc, Bcc address fields and add them to the destination selection
                 Dim intPrecedence As Integer = (5 - CInt(objMessage.Precedence)) * 150000 + objMessage.FormattedSize
@@ -3377,6 +3391,7 @@ Public Class ExpressDatabase
 
                 ' Each address is added to the list and appended as one line to Destinations.txt.
                 ' If the append fails, a message box is shown but the in-memory entry stays.
+                If blnNewMessage Then
                 For Each strAddress As String In lstAddresses
 
                     Dim objDestination As DestinationEntry
@@ -3393,6 +3408,7 @@ Public Class ExpressDatabase
                         MsgBox("[SaveMessage] Unable to create " + strDestinationsFilePath + "  " + Err.Description)
                     End Try
                 Next strAddress
+                End If
 
             Catch
                 Exceptions("[SaveMessage2] " + Err.Description, True)
@@ -3751,6 +3767,7 @@ Public Class ExpressDatabase
         ' Adds 12 to skip "Message-ID:" (11 characters) plus the one space
         ' PostMessageReadAcknowledgement writes after it.
         intIndex += 12
+        If intIndex > strBody.Length Then intIndex = strBody.Length
 
         Dim intEnd As Integer = intIndex + 1
 
@@ -3759,12 +3776,12 @@ Public Class ExpressDatabase
         ' "ABC123DEF456". If all 24 checked characters are letters or digits, the loop leaves
         ' intEnd at intIndex + 25.
         For intEnd = intIndex + 1 To intIndex + 24
-            If Not Char.IsLetterOrDigit(strBody(intEnd)) Then
+            If intEnd >= strBody.Length OrElse Not Char.IsLetterOrDigit(strBody(intEnd)) Then
                 Exit For
             End If
         Next intEnd
 
-        Dim strID As String = strBody.Substring(intIndex, intEnd - intIndex)
+        Dim strID As String = strBody.Substring(intIndex, Math.Min(intEnd, strBody.Length) - intIndex)
 
         ' MessageSent is raised only when the flag actually changed, so a repeated ACK does not
         ' raise it again.
