@@ -147,7 +147,7 @@ Public Class FormSet
     End Sub
 
     ''' <summary>
-    ''' A record is kept only if none of its three keys has been seen before. Every check still runs
+    ''' A record is kept only if none of its keys has been seen before. Every check still runs
     ''' and stores its key even after an earlier one fails, so a rejected record's keys also block
     ''' later records.
     ''' </summary>
@@ -172,14 +172,15 @@ Public Class FormSet
             End If
 
             ' Coordinates are fixed to six decimals, e.g. 47.6062 becomes "47.606200". Records
-            ' with no position keep 0.0, so two of them with the same date collide here and the
-            ' second is dropped.
-            strKey = objForm.dblLatitude.ToString("0.000000") & "|" & objForm.dblLongitude.ToString("0.000000") & "|" & FormatNetworkDate(objForm.dttDate)
+            ' with no position keep 0.0 and are not checked against this key.
+            If objForm.dblLatitude <> 0.0 OrElse objForm.dblLongitude <> 0.0 Then
+                strKey = objForm.dblLatitude.ToString("0.000000") & "|" & objForm.dblLongitude.ToString("0.000000") & "|" & FormatNetworkDate(objForm.dttDate)
 
-            If dicRecordID.ContainsKey(strKey) Then
-                blnAdd = False
-            Else
-                dicRecordID.Add(strKey, objForm)
+                If dicRecordID.ContainsKey(strKey) Then
+                    blnAdd = False
+                Else
+                    dicRecordID.Add(strKey, objForm)
+                End If
             End If
 
             If blnAdd Then
