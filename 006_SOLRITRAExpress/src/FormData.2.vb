@@ -429,7 +429,8 @@ Public Class FormData
             objFormSet.ResetFormRecords()
             ' Nothing makes SetupColumns rebuild the columns on its next call.
             objFormSet.dicColumns = Nothing
-            If WriteFormData(objFormSet) = "" Then
+            DeleteFormData = WriteFormData(objFormSet)
+            If DeleteFormData = "" Then
                 CheckAutoCSVGenerate(objFormSet)
                 CheckAutoKMLGenerate(objFormSet)
             End If
@@ -783,28 +784,31 @@ Public Class FormData
         Next objForm
         ' Each nearest-neighbor reply replaces the whole form set, so only the latest reply's
         ' stations are kept.
-        objFormSet.ResetFormRecords()
-        Dim strMessageId As String = objMessage.MessageId
-        intLine += 1
-        Dim intRecord As Integer = 1
-        ' The last element after the split is not read.
-        While intLine < strLines.Count - 1
-            Dim strLine As String = strLines(intLine)
-            ' Only lines with "-" at positions 29 and 40 are taken as data rows. Both positions
-            ' fall inside the fixed latitude and longitude columns read in
-            ' ParseNearestNeighborLine.
-            If strLine(29) = "-"c And strLine(40) = "-"c Then
-                Dim objForm As FormRecord = ParseNearestNeighborLine(strFormName, strFormSubject,
-                                                                     strMessageId + "-" + intRecord.ToString("000"),
-                                                                     strLine)
-                If objForm IsNot Nothing Then
-                    objFormSet.lstRecords.Add(objForm)
-                    intRecord += 1
-                End If
-            End If
+        SyncLock Globals.objFormDataLock
+            objFormSet.ResetFormRecords()
+            Dim strMessageId As String = objMessage.MessageId
             intLine += 1
-        End While
+            Dim intRecord As Integer = 1
+            ' The last element after the split is not read.
+            While intLine < strLines.Count - 1
+                Dim strLine As String = strLines(intLine)
+                ' Only lines with "-" at positions 29 and 40 are taken as data rows. Both positions
+                ' fall inside the fixed latitude and longitude columns read in
+                ' ParseNearestNeighborLine.
+                If strLine.Length > 40 AndAlso strLine(29) = "-"c AndAlso strLine(40) = "-"c Then
+                    Dim objForm As FormRecord = ParseNearestNeighborLine(strFormName, strFormSubject,
+                                                                         strMessageId + "-" + intRecord.ToString("000"),
+                                                                         strLine)
+                    If objForm IsNot Nothing Then
+                        objFormSet.lstRecords.Add(objForm)
+                        intRecord += 1
+                    End If
+                End If
+                intLine += 1
+            End While
+        End SyncLock
         objFormSet.blnNewRecords = True
+        objFormSet.blnNeedColUpdate = True
         If WriteFormData(objFormSet) = "" Then
             CheckAutoCSVGenerate(objFormSet)
             CheckAutoKMLGenerate(objFormSet)
