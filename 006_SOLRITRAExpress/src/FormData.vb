@@ -664,6 +664,7 @@ Public Class FormData
             objFormSet.dicColumns = Nothing
 
             Dim strReply As String = WriteFormData(objFormSet)
+            strResult = strReply
             If strReply = "" Then
                 CheckAutoCSVGenerate(objFormSet)
                 CheckAutoKMLGenerate(objFormSet)
@@ -1224,19 +1225,24 @@ Public Class FormData
         Next
 
 
-        ' ----- Remove all the prior records
-        objFormSet.ResetFormRecords()
+        SyncLock objFormDataLock
 
-        ' ----- Assign the new records
-        objFormSet.lstRecords.AddRange(lstFormRecords)
-        ' The new list replaces the old one completely, and the raised blnNewRecords tells the map
-        ' to redraw.
-        objFormSet.blnNewRecords = True
-        Dim strResult As String = WriteFormData(objFormSet)
-        If strResult = "" Then
-            CheckAutoCSVGenerate(objFormSet)
-            CheckAutoKMLGenerate(objFormSet)
-        End If
+            ' ----- Remove all the prior records
+            objFormSet.ResetFormRecords()
+
+            ' ----- Assign the new records
+            objFormSet.lstRecords.AddRange(lstFormRecords)
+            ' The new list replaces the old one completely, and the raised blnNewRecords tells the map
+            ' to redraw.
+            objFormSet.blnNewRecords = True
+            objFormSet.blnNeedColUpdate = True
+            Dim strResult As String = WriteFormData(objFormSet)
+            If strResult = "" Then
+                CheckAutoCSVGenerate(objFormSet)
+                CheckAutoKMLGenerate(objFormSet)
+            End If
+
+        End SyncLock
 
         ' Reaching this point means rejections stayed at or below 10% of records, so any rejected
         ' lines are only logged.
