@@ -262,8 +262,11 @@ Public Class FormServer
 
             Dim strInput As String = ""
             Dim strRejectionReason As String = ""
+            ' The listener reports the system code page when no charset is given, so pass Nothing
+            ' then and let the reader use UTF-8.
+            Dim objContentEncoding As Encoding = If(context.Request.ContentType.IndexOf("charset=", StringComparison.OrdinalIgnoreCase) >= 0, context.Request.ContentEncoding, Nothing)
             ' A false result here can only mean a size overrun, hence status 413.
-            If Not TryReadBoundedFormRequest(context.Request.InputStream, context.Request.ContentEncoding, context.Request.ContentLength64, strInput, strRejectionReason) Then
+            If Not TryReadBoundedFormRequest(context.Request.InputStream, objContentEncoding, context.Request.ContentLength64, strInput, strRejectionReason) Then
                 RejectFormRequest(context, strRejectionReason, 413)
                 Return
             End If
