@@ -99,7 +99,7 @@ Public Class GetFileName
 #Region "Show Form for selection"
     Sub GetFileInformation(ByRef strFileName As String, ByRef enmFileType As ImportFileType, ByRef strColumnDelimiter As String)
 
-        strFileName = ""
+        strFileName = txtFileName.Text
         enmFileType = m_enmFileType
         strColumnDelimiter = m_strColumnDelimiter
 
