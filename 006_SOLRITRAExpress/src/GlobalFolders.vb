@@ -65,7 +65,7 @@ Public Class GlobalFolders
             objINIFile.Flush()
 
             Main.InitializeFolderLists()
-            Main.cmbFolders.Text = txtAdd.Text
+            Main.cmbFolders.Text = strAddFolder
         End If
 
         Dim strFolderName As String = cmbRemove.Text.Trim
