@@ -47,7 +47,7 @@ Partial Public Module Globals
 
 		'If it already exists, remove it then add it
 		If dicGridSquares.ContainsKey(strCallsign) Then dicGridSquares.Remove(strCallsign)
-		dicGridSquares.Add(strCallsign.ToUpper, strGridSquare.ToUpper)
+		dicGridSquares.Add(strCallsign.ToUpper, strGridSquare.Trim.ToUpper)
 
 	End Sub
 
@@ -578,7 +578,7 @@ Partial Public Module Globals
 	Public Function FormatDateDash(dttDate As DateTime, Optional blnSeconds As Boolean = False) As String
 		If dttDate = Nothing Then Return "(never)"
 		If blnSeconds Then
-			Return Format(dttDate, "yyyy-MM-dd HH\:mm:ss")
+			Return Format(dttDate, "yyyy-MM-dd HH\:mm\:ss")
 		Else
 			Return Format(dttDate, "yyyy-MM-dd HH\:mm")
 		End If
@@ -593,8 +593,8 @@ Partial Public Module Globals
 	''' to format it for output. This is equivalent to calling ParseTortatraDate and
 	''' then FormatDate with the result</remarks>
 	Public Function FormatDate(strDate As String) As String
-		' CDate parses with the current culture and throws if the text is not a date.
-		Return Format(CDate(strDate), "yyyy\/MM\/dd HH\:mm")
+		' Parsed as ParseTortatraDate does, so "." and ":" are both accepted whatever the culture.
+		Return FormatDate(ParseTortatraDate(strDate))
 	End Function
 
 	''' <summary>
