@@ -221,9 +221,8 @@ Partial Module Globals
             Dim srReader As New StringReader(strAllChannels)
             While (True)
                 Dim strLine As String = srReader.ReadLine()
-                ' Under VB string comparison an empty line also equals Nothing, so reading stops
-                ' at the first blank line as well as at the end of the text.
-                If strLine = Nothing Then
+                ' Only the end of the text stops reading; a blank line has one field and is skipped below.
+                If strLine Is Nothing Then
                     Exit While
                 End If
                 Dim items() As String = strLine.Split("|"c)
@@ -713,6 +712,8 @@ Partial Module Globals
                 Next IPX
             End If
         Next netInterface
+        strIPv4 = String.Join(",", strList.ToArray())
+        Return strIPv4
     End Function
     Public Function NearestHour() As Integer
         ' Returns the current UTC hour from 0 to 23, truncated rather than rounded, so 14:59 gives
