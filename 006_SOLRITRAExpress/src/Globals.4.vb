@@ -332,10 +332,10 @@ Partial Public Module Globals
             ' The last token is variable length.
 
             strTokens(5) = strMessageLine.Substring(intStartPos, strMessageLine.Length - intStartPos)
-            ' The prefix test applies to slot 4, the fifth fixed token, not to the remainder held
-            ' in slot 5.
-            If strTokens(4).StartsWith("SMTP:") Then
-                strTokens(4) = strTokens(4).Substring(5, strTokens(4).Length - 5)
+            ' The prefix test applies to the last parameter within the remainder held in slot 5.
+            Dim intSmtpPos As Integer = strTokens(5).IndexOf("SMTP:")
+            If intSmtpPos = 0 OrElse (intSmtpPos > 0 AndAlso strTokens(5).Chars(intSmtpPos - 1) = " "c) Then
+                strTokens(5) = strTokens(5).Remove(intSmtpPos, 5)
             End If
 
         Catch
@@ -893,9 +893,8 @@ Partial Public Module Globals
             If strSplit.Length > 1 Then
                 If objSELSALORInterop.IsValidCallsign(strSplit(0)) Then
                     If ValidateGridSquare(strSplit(1)) = "" Then
-                        ' Dictionary.Add throws on a repeated callsign, and that exception is not
-                        ' caught inside this loop.
-                        dicGridSquares.Add(strSplit(0), strSplit(1))
+                        ' A repeated callsign replaces the earlier entry.
+                        dicGridSquares(strSplit(0)) = strSplit(1)
                     End If
                 End If
             End If
