@@ -240,13 +240,15 @@ Partial Public Module Globals
     ''' or fails.
     ''' </summary>
     Public Function IsCMSSiteOnLine(strURL As String) As Boolean
+        Dim TCP As Net.Sockets.TcpClient = Nothing
         Try
-            Dim TCP As New Net.Sockets.TcpClient()
+            TCP = New Net.Sockets.TcpClient()
             TCP.Connect(strURL, 3306)
             TCP.Close()
             TCP = Nothing
             Return True
         Catch
+            If TCP IsNot Nothing Then TCP.Close()
             Return False
         End Try
     End Function
