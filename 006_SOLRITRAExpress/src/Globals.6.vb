@@ -82,7 +82,6 @@ Partial Public Module Globals
                     objTelnet = New TelnetMESHBackground(objStation.enmB2SessionType)
                     objTelnet.SendMessageToPostOffice(objInfo.strMessageId, objStation, blnIsP2P)
 
-                    If objInfo.strMessageServer = strCMSMailServer Then blnBackgroundTelnetActive = False
                 Catch
                     Exceptions("Globals.MessageServerSendthread exception: " & Err.Description, True)
                 Finally
@@ -90,6 +89,7 @@ Partial Public Module Globals
                     ' throws.
                     If objTelnet IsNot Nothing Then objTelnet.Close()
                     objTelnet = Nothing
+                    If objInfo.strMessageServer = strCMSMailServer Then blnBackgroundTelnetActive = False
                 End Try
 
             End SyncLock
@@ -223,7 +223,7 @@ Partial Public Module Globals
 
             ' Another page is requested while a wrapped remainder is pending or while the loop
             ' stopped because the page was full rather than because the stream ran out.
-            If strExtra <> "" Or Not IsNothing(strLine) Then
+            If strExtra <> "" Or objPrinterStream.Peek() <> -1 Then
                 e.HasMorePages = True
             Else
                 e.HasMorePages = False
@@ -232,6 +232,8 @@ Partial Public Module Globals
         Catch
             Exceptions("[Main.PrintMessage] " & Err.Description, True)
             e.HasMorePages = False
+        Finally
+            objFont.Dispose()
         End Try
 
     End Sub
