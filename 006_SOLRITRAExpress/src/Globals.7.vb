@@ -47,10 +47,9 @@ Partial Public Module Globals
             ' Reads one line per pass from the text that was loaded into memory in a single read.
             Do
                 strBuffer = sr.ReadLine()
-                ' With VB string semantics, "= Nothing" is also true for an empty string. A blank
-                ' line therefore ends the loop just as the end of the text does, and later lines
-                ' are not read.
-                If strBuffer = Nothing Then Exit Do
+                ' Only the end of the text ends the loop. A blank line splits to a single field
+                ' and is skipped below, so later lines are still read.
+                If strBuffer Is Nothing Then Exit Do
                 ' Expected layout is callsign|gridsquare, optionally followed by more fields,
                 ' which are ignored. Lines with fewer than two fields are skipped.
                 strFields = strBuffer.Split("|"c)
@@ -929,13 +928,13 @@ Partial Public Module Globals
         ' result.
         If IO.File.Exists(strZipFileName) = False Then Return False 'the required file does not exist
         Try
-            Dim archive As New Ionic.Zip.ZipFile(strZipFileName)
-            If strPassword <> "" Then archive.Password = strPassword
-            archive.FlattenFoldersOnExtract = True
-            ' Flattening puts every entry directly in the data directory, whatever folders were
-            ' stored. A wrong password or a damaged archive throws and gives False.
-            archive.ExtractAll(strDataDirectory, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
-            archive.Dispose()
+            Using archive As New Ionic.Zip.ZipFile(strZipFileName)
+                If strPassword <> "" Then archive.Password = strPassword
+                archive.FlattenFoldersOnExtract = True
+                ' Flattening puts every entry directly in the data directory, whatever folders were
+                ' stored. A wrong password or a damaged archive throws and gives False.
+                archive.ExtractAll(strDataDirectory, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+            End Using
         Catch
             blnResult = False
         End Try
@@ -992,7 +991,7 @@ Partial Public Module Globals
         intReport = 0
         Do
             strBuffer = sr.ReadLine()
-            ' Unlike the grid-square loader, only the true end of the text stops this loop. A
+            ' As in the grid-square loader, only the true end of the text stops this loop. A
             ' blank line splits to a single field and is skipped.
             If strBuffer Is Nothing Then Exit Do
             arrFields = strBuffer.Split("|"c)
