@@ -975,10 +975,11 @@ Partial Public Module Globals
         ' or an Internet test passes. Everything else falls back to SOLRITRAMap.
         If strMapProvider = strNoInternetMap Then
 
-            Dim objSOLRITRAMap As New SOLRITRAMap(strTitle, blnRadioOnlySession, strMode, strRemoteCallsign)
-            objSOLRITRAMap.ShowDialog()
+            Using objSOLRITRAMap As New SOLRITRAMap(strTitle, blnRadioOnlySession, strMode, strRemoteCallsign)
+                objSOLRITRAMap.ShowDialog()
 
-            Return objSOLRITRAMap.GetSelectedChannel()
+                Return objSOLRITRAMap.GetSelectedChannel()
+            End Using
         End If
 
         Dim objProvider As Object = GetMapProvider(strMapProvider)
@@ -1007,10 +1008,11 @@ Partial Public Module Globals
             End If
         End If
 
-        Dim objMap2 As New SOLRITRAMap(strTitle, blnRadioOnlySession, strMode, strRemoteCallsign)
-        objMap2.ShowDialog()
+        Using objMap2 As New SOLRITRAMap(strTitle, blnRadioOnlySession, strMode, strRemoteCallsign)
+            objMap2.ShowDialog()
 
-        Return objMap2.GetSelectedChannel()
+            Return objMap2.GetSelectedChannel()
+        End Using
 
     End Function
 
@@ -1055,6 +1057,10 @@ Partial Public Module Globals
         Dim phiM As Double = Math.Atan2(Math.Sin(phi1) + Math.Sin(phi2), Math.Sqrt((Math.Cos(phi1) + A) * (Math.Cos(phi1) + A) + B * B))
         Dim lambdaM As Double = Math.Atan2(B, Math.Cos(phi1) + A)
 
+        ' Angular distance between the two endpoints, used to weight the endpoint vectors.
+        Dim dblAngle As Double = Math.Atan2(Math.Sqrt(B * B + (Math.Cos(phi1) * Math.Sin(phi2) - Math.Sin(phi1) * A) * (Math.Cos(phi1) * Math.Sin(phi2) - Math.Sin(phi1) * A)), Math.Sin(phi1) * Math.Sin(phi2) + Math.Cos(phi1) * A)
+        Dim dblSinAngle As Double = Math.Sin(dblAngle)
+
         For i As Integer = 0 To numPoints - 1
 
             ' f steps evenly from 0 to 1. With the default 100 points, it moves in steps of 1/99.
@@ -1062,8 +1068,8 @@ Partial Public Module Globals
 
             ' At f = 0 the weights are 1 and 0, and at f = 1 they are 0 and 1, so the first and
             ' last points are exactly the two given endpoints.
-            Dim alpha As Double = Math.Sin((1 - f) * phiM) / Math.Sin(phiM)
-            Dim beta As Double = Math.Sin(f * phiM) / Math.Sin(phiM)
+            Dim alpha As Double = If(dblSinAngle = 0, 1 - f, Math.Sin((1 - f) * dblAngle) / dblSinAngle)
+            Dim beta As Double = If(dblSinAngle = 0, f, Math.Sin(f * dblAngle) / dblSinAngle)
 
             Dim X As Double = alpha * Math.Cos(phi1) * Math.Cos(lambda1) + beta * Math.Cos(phi2) * Math.Cos(lambda2)
             Dim Y As Double = alpha * Math.Cos(phi1) * Math.Sin(lambda1) + beta * Math.Cos(phi2) * Math.Sin(lambda2)
