@@ -37,7 +37,7 @@ Public Class GridSquare
 
             ' Commas become points so either decimal mark is accepted.
             dblLatMinutes = ConvertStringToDouble(txtLatitudeMinutes.Text.Trim.Replace(",", "."), "CalculateGridsquare 1")
-            If dblLatMinutes < 0.0 Or dblLatMinutes > 59.0 Then
+            If dblLatMinutes < 0.0 Or dblLatMinutes >= 60.0 Then
                 MsgBox("Latitude minutes must be between 0 and 59.", MsgBoxStyle.Information)
                 txtLatitudeMinutes.Focus()
                 Exit Sub
@@ -60,7 +60,7 @@ Public Class GridSquare
             End If
 
             dblLonMinutes = ConvertStringToDouble(txtLongitudeMinutes.Text.Trim.Replace(",", "."), "CalculateGridsquare 2")
-            If dblLonMinutes < 0.0 Or dblLonMinutes > 59.0 Then
+            If dblLonMinutes < 0.0 Or dblLonMinutes >= 60.0 Then
                 MsgBox("Longitude minutes must be between 0 and 59.", MsgBoxStyle.Information)
                 txtLongitudeMinutes.Focus()
                 Exit Sub
