@@ -5,7 +5,7 @@ Public Class GroupAddresses
     Private intSelectedIndex As Integer = -1
     Private strFileContent As String
     Private blnFileUpdated As Boolean
-    Private dicGroupAddresses As New SortedDictionary(Of String, String)
+    Private dicGroupAddresses As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
     Private Sub GroupAddresses_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
@@ -102,8 +102,8 @@ Public Class GroupAddresses
             ' dictionary key.
             Dim strTokens() As String = lstGroupEntries.Items.Item(intSelectedIndex).ToString.Split(" "c)
             If strTokens.Length > 0 Then
-                ' The key is upper-cased before the lookup. A key stored in any other case is not
-                ' found, and nothing is removed.
+                ' The key is upper-cased before the lookup. The dictionary ignores case, so a key
+                ' stored in any other case is still found.
                 Dim strGroupName As String = strTokens(0).Trim.ToUpper
                 If MessageBox.Show("Remove " & strGroupName & "?", "Confirm removing group address",
                     MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
