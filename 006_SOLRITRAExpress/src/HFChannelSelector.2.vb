@@ -637,6 +637,7 @@ Public Class HFChannelSelector
                                                     dgvrChannelRow.Cells(intColReliability).Value = 0
                                                 End If
                                             Else
+                                                dgvrChannelRow.Cells(intColQuality).Value = 0
                                                 dgvrChannelRow.Cells(intColReliability).Value = 0
                                             End If
                                         Else
@@ -825,7 +826,8 @@ Public Class HFChannelSelector
         ' entry keeps the previous SFI but still recomputes.
         If strUserValue <> "" Then
 
-            If IsNumeric(strUserValue) Then intSFI = CInt(strUserValue)
+            Dim dblEntered As Double
+            If Double.TryParse(strUserValue, dblEntered) AndAlso dblEntered >= 1 AndAlso dblEntered <= 300 Then intSFI = CInt(dblEntered)
 
             ' Save the SFI value
             objINIFile.WriteInteger("Propagation", "SFI", intSFI)
@@ -997,7 +999,7 @@ Public Class HFChannelSelector
             End If
 
             If grdChannels.Rows.Count > 1 Then
-                If grdChannels.SelectedRows(0) IsNot Nothing Then
+                If grdChannels.SelectedRows.Count > 0 Then
                     If grdChannels.SelectedRows(0).Cells(intColCallsign).Value IsNot Nothing Then
                         strCallsign = grdChannels.SelectedRows(0).Cells(intColCallsign).Value.ToString.Trim
                         strFrequency = grdChannels.SelectedRows(0).Cells(intColFrequency).Value.ToString.Trim
@@ -1073,6 +1075,7 @@ Public Class HFChannelSelector
             Dim objForecast As New PropagationForecast(strCallsign, intLowerMode, intUpperMode)
 
             objForecast.ShowDialog()
+            objForecast.Dispose()
 
         Catch ex As Exception
             Exceptions("HFChannelSelector.mnuForecast_Click exception: " & Err.Description, True)
