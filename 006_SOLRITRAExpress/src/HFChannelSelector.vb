@@ -674,7 +674,7 @@ Public Class HFChannelSelector
                                         If dicPathIndices.ContainsKey(strChannelData(1) & "." & strChannelData(2)) Then
                                             ' The hourly entry is chosen with NearestHour() from
                                             ' exactly 24 "|"-separated values. Any other count
-                                            ' sets only reliability to 0.
+                                            ' sets both to 0.
                                             Dim strHourIndices() As String = dicPathIndices.Item(strChannelData(1) & "." & strChannelData(2)).Split("|")
                                             If strHourIndices.Count = 24 Then
                                                 strLastChecked = strHourIndices(NearestHour())
@@ -696,6 +696,7 @@ Public Class HFChannelSelector
                                                     objROW.Cells(intColReliability).Value = 0
                                                 End If
                                             Else
+                                                objROW.Cells(intColQuality).Value = 0
                                                 objROW.Cells(intColReliability).Value = 0
                                             End If
                                         Else
@@ -904,7 +905,7 @@ Public Class HFChannelSelector
     ''' Lets the user override the SFI and recomputes the estimates. The sort state is saved first
     ''' because InitializeDataGrid re-sorts from the INI values. A cancelled or empty input exits
     ''' with no change. Non-numeric text keeps the old intSFI but still writes it and recomputes. A
-    ''' number is stored as entered, including 0 or values outside 1 to 300.
+    ''' number from 1 to 300 is stored; 0 or any other number keeps the current estimate.
     ''' </summary>
     Private Sub mnuSSN_Click(sender As Object, e As EventArgs) Handles mnuSFI.Click
         '
@@ -917,7 +918,8 @@ Public Class HFChannelSelector
         Dim strResponse As String
         strResponse = InputBox("The current estimated solar flux index (SFI) is " & Format(intSFI, "00") & ". You may enter a corrected value between 1 and 300 below if you have a more accurate value available." & vbCrLf & vbCrLf & "Enter a 0 to use use the current default value.", "Solar Flux Index (SFI)", Format(intSFI, "00"))
         If strResponse = "" Then Exit Sub
-        If IsNumeric(strResponse) Then intSFI = CInt(strResponse)
+        Dim dblEntered As Double
+        If Double.TryParse(strResponse, dblEntered) AndAlso dblEntered >= 1 AndAlso dblEntered <= 300 Then intSFI = CInt(dblEntered)
         objINIFile.WriteInteger("Propagation", "SFI", intSFI)
         objINIFile.Flush()
         '
@@ -1102,10 +1104,9 @@ Public Class HFChannelSelector
                 objINIFile.WriteInteger(CallsignAndQualifier(), "HF Channel Sort Column", intSortCol)
                 objINIFile.WriteInteger(CallsignAndQualifier(), "HF Channel Sort Order", intSortOrder)
             End If
-            ' With no selected row, SelectedRows(0) throws rather than returning Nothing. The
-            ' catch then skips the SOLRITRA type and width writes that follow.
+            ' With no selected row, no channel is saved; the SOLRITRA type and widths still are.
             If grdChannels.Rows.Count > 1 Then
-                If grdChannels.SelectedRows(0) IsNot Nothing Then
+                If grdChannels.SelectedRows.Count > 0 Then
                     If grdChannels.SelectedRows(0).Cells(intColCallsign).Value IsNot Nothing Then
                         Dim strCallsign As String = grdChannels.SelectedRows(0).Cells(intColCallsign).Value.ToString.Trim
                         Dim strFrequency As String = grdChannels.SelectedRows(0).Cells(intColFrequency).Value.ToString.Trim
@@ -1179,8 +1180,9 @@ Public Class HFChannelSelector
             If grdChannels.SelectedRows.Count >= 1 Then
                 Dim strCallsign As String = grdChannels.SelectedRows(0).Cells(intColCallsign).Value.ToString.Trim
                 If strCallsign <> "" Then
-                    Dim objForm As New PropagationForecast(strCallsign, intLowerMode, intUpperMode)
-                    objForm.ShowDialog()
+                    Using objForm As New PropagationForecast(strCallsign, intLowerMode, intUpperMode)
+                        objForm.ShowDialog()
+                    End Using
                 End If
             End If
         Catch ex As Exception
