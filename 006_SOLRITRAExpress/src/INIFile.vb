@@ -385,6 +385,14 @@ Public Class INIFile
 
         If Not SS1 Is Nothing Then
             SortSection = Me.dicSections(SS1) 'get the section dictionary
+            If SS1 = strNewSection Then 'same section, only the letter case differs
+                SyncLock objINIFileLock
+                    Me.dicSections.Remove(SS1)
+                    Me.dicSections.Add(strNewSection, SortSection)
+                    blnNeedFlush = True
+                End SyncLock
+                Exit Sub
+            End If
             ' Values are copied into the new section, overwriting keys of the same name, and the
             ' old section is deleted afterwards. The lock is not held for the whole rename.
             For Each kvp As KeyValuePair(Of String, String) In SortSection
@@ -431,18 +439,11 @@ Public Class INIFile
             Dim intLengthOfCallSign As Integer
 
             intLengthOfCallSign = strRemCallSign.Length
-            ' The match with a trailing space is tried first. For "AAA BBB", removing AAA takes
-            ' "AAA " (4 characters) and leaves "BBB". The last entry has no trailing space, so the
-            ' second branch removes only the name and Trim drops the leftover space.
-            intStart = strCallSigns.IndexOf(strRemCallSign & " ")
-            If intStart >= 0 Then
-                strCallSigns = strCallSigns.Remove(intStart, intLengthOfCallSign + 1)
-            Else
-                intStart = strCallSigns.IndexOf(strRemCallSign)
-                If intStart < 0 Then Exit Sub  'call sign was not in the list - not sure how this could happen.
-                strCallSigns = strCallSigns.Remove(intStart, intLengthOfCallSign)
-
-            End If
+            ' The list is padded with a space at each end so only a whole entry matches. For
+            ' "AAA BBB", removing AAA takes " AAA" and Trim drops the leftover spaces.
+            intStart = (" " & strCallSigns & " ").IndexOf(" " & strRemCallSign & " ")
+            If intStart < 0 Then Exit Sub  'call sign was not in the list - not sure how this could happen.
+            strCallSigns = (" " & strCallSigns & " ").Remove(intStart, intLengthOfCallSign + 1)
             strCallSigns = strCallSigns.Trim()
 
             WriteString("Properties", "Call signs", strCallSigns)
@@ -463,18 +464,14 @@ Public Class INIFile
         Dim intLengthOfCallSign As Integer
 
         intLengthOfCallSign = strOldCallSign.Length
-        intStart = strCallSigns.IndexOf(strOldCallSign & " ")
-        If intStart >= 0 Then
-            strCallSigns = strCallSigns.Remove(intStart, intLengthOfCallSign + 1)
-        Else
-            intStart = strCallSigns.IndexOf(strOldCallSign)
-            If intStart < 0 Then Exit Sub  'call sign was not in the list - not sure how this could happen.
-            strCallSigns = strCallSigns.Remove(intStart, intLengthOfCallSign)
-
-        End If
+        intStart = (" " & strCallSigns & " ").IndexOf(" " & strOldCallSign & " ")
+        If intStart < 0 Then Exit Sub  'call sign was not in the list - not sure how this could happen.
+        strCallSigns = (" " & strCallSigns & " ").Remove(intStart, intLengthOfCallSign + 1)
         strCallSigns = strCallSigns.Trim()
         If strCallSigns = "" Then
             strCallSigns = strNewCallSign
+        ElseIf intStart = 0 Then
+            strCallSigns = strNewCallSign & " " & strCallSigns
         Else
             strCallSigns &= " " & strNewCallSign
         End If
