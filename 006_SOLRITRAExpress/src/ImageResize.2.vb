@@ -128,7 +128,11 @@ Public Class ImageResize
         ' bytes. Otherwise the last attempt is kept, and it may be above or below the target.
         For i As Integer = 0 To 10
             Dim NewSize As Size = New Size(CInt(objOriginalImage.Width * dblScale), CInt(objOriginalImage.Height * dblScale))
+            Dim objPreviousImage As Bitmap = objCurrentImage
             objCurrentImage = ResizeImage(objOriginalImage, NewSize, True)
+            If objPreviousImage IsNot Nothing AndAlso objPreviousImage IsNot objOriginalImage AndAlso objPreviousImage IsNot objCurrentImage Then
+                objPreviousImage.Dispose()
+            End If
             dblCurrentSize = ComputeFileSize(objCurrentImage)
 
             If Math.Abs(dblCurrentSize - dblSize) < 50 Then
