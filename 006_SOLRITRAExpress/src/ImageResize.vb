@@ -117,11 +117,16 @@ Public Class ImageResize
         For intIndex = 0 To 10
             ' The Double products are narrowed to Integer pixel dimensions when the Size is built.
             objNewSize = New Size(objOriginalImage.Width * dblNextFactor, objOriginalImage.Height * dblNextFactor)
-            objCurrentImage = Globals.ResizeImage(objOriginalImage, objNewSize, True)
-            If objCurrentImage Is Nothing Then
+            Dim objResized As Bitmap = Globals.ResizeImage(objOriginalImage, objNewSize, True)
+            If objResized Is Nothing Then
+                Cursor = Cursors.Default
                 MessageBox.Show("Unable to resize this image", "Resize error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
+            If objCurrentImage IsNot objOriginalImage AndAlso objCurrentImage IsNot Nothing Then
+                objCurrentImage.Dispose()
+            End If
+            objCurrentImage = objResized
             dblNextSize = ComputeFileSize(objCurrentImage)
             dblRound1 = Math.Abs(dblNextSize - dblDesiredSize)
             If dblRound1 < 50 Then
