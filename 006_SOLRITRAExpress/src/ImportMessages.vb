@@ -108,7 +108,7 @@ Public Class ImportMessages
                 ' Splits the string recorded by ImportMessage. "Personal:Net Reports" refreshes
                 ' Net Reports with type Personal and adds "(Personal) Net Reports" to the summary,
                 ' while "Fixed:Inbox" adds only "Inbox"; entries are joined with commas.
-                Dim strParts() As String = strFolder.Split(New Char() {":"c})
+                Dim strParts() As String = strFolder.Split(New Char() {":"c}, 2)
                 objMain.UpdateFolder(strParts(0), strParts(1))
                 If strFolders <> "" Then strFolders &= ","
                 If strParts(0) <> "Fixed" Then
