@@ -53,8 +53,10 @@ Public Class InstallPatches
         ' Saved before unzipping, so the path is remembered even if the install then fails.
         objINIFile.WriteString("Properties", "Patch file", strPLZ)               ' so when renewing the patches of this version, we'll know where it is
         objINIFile.Flush()
-        If Directory.Exists(strPatchesPath) = False Then Directory.CreateDirectory(strPatchesPath)
+        If Directory.Exists(strPatchesPath) Then RemovePatchesFolder(strPatchesPath)
+        Directory.CreateDirectory(strPatchesPath)
         If UnzipFile(strPLZ) = False Then
+            RemovePatchesFolder(strPatchesPath)
             MessageBox.Show("Unable to unzip the patch file", "Error unzipping file", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         Else
@@ -85,14 +87,15 @@ Public Class InstallPatches
     '
     Private Function UnzipFile(strFile As String) As Boolean
         Try
-            Dim objZipFile = New ZipFile(strFile)
+            Using objZipFile = New ZipFile(strFile)
             ' Every entry lands directly in the Patches folder, so the top-level GetFiles below
             ' sees them all. Entries with the same name from different zip folders overwrite one
             ' another, and the last one extracted is kept.
             objZipFile.FlattenFoldersOnExtract = True
             objZipFile.ExtractAll(strPatchesPath, ExtractExistingFileAction.OverwriteSilently)
-            objZipFile.Dispose()
-        Catch
+            End Using
+        Catch ex As Exception
+            EventsLog("[InstallPatches.UnzipFile] EXCEPTION: " & ex.ToString, True)
             Return False
         End Try
         Return True
@@ -125,6 +128,7 @@ Public Class InstallPatches
                     End If
                 Catch ex As Exception
                     EventsLog("[Patches.UpdateTargetFile 2] EXCEPTION: " & ex.Message, True)
+                    RemovePatchesFolder(strPatchesPath)
                     Return False
                 End Try
             Next
@@ -197,6 +201,10 @@ Public Class InstallPatches
     End Function
 
     Private Sub RemovePatchesFolder(strFolder As String)
-        Directory.Delete(strFolder, True)
+        Try
+            Directory.Delete(strFolder, True)
+        Catch ex As Exception
+            EventsLog("[Patches.RemovePatchesFolder] EXCEPTION: " & ex.Message, True)
+        End Try
     End Sub
 End Class
