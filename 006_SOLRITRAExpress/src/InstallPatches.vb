@@ -216,7 +216,8 @@ Public Class InstallPatches
                 zFile.ExtractAll(strPatchesPath, ExtractExistingFileAction.OverwriteSilently)
             End Using
 
-        Catch
+        Catch ex As Exception
+            EventsLog("[InstallPatches.UnzipFile] EXCEPTION: " & ex.ToString, True)
             Return False
         End Try
 
@@ -325,6 +326,10 @@ Public Class InstallPatches
     End Function
 
     Private Sub RemovePatchesFolder(ByVal strFolder As String)
-        IO.Directory.Delete(strFolder, True)
+        Try
+            IO.Directory.Delete(strFolder, True)
+        Catch ex As Exception
+            EventsLog("[Patches.RemovePatchesFolder] EXCEPTION: " & ex.Message, True)
+        End Try
     End Sub
 End Class
