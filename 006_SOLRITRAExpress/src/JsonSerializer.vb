@@ -10,12 +10,12 @@ Public NotInheritable Class JsonSerializer(Of T As Class)
         Dim serializer As New DataContractJsonSerializer(GetType(T))
         Using s As New MemoryStream()
             serializer.WriteObject(s, instance)
-            Return Encoding.Default.GetString(s.ToArray())
+            Return Encoding.UTF8.GetString(s.ToArray())
         End Using
     End Function
 
     Public Shared Function DeSerialize(ByVal json As String) As T
-        Using s As New MemoryStream(Encoding.Default.GetBytes(json))
+        Using s As New MemoryStream(Encoding.UTF8.GetBytes(json))
             Dim serializer As New DataContractJsonSerializer(GetType(T))
             ' TryCast returns Nothing instead of throwing when the parsed object is not a T.
             Return TryCast(serializer.ReadObject(s), T)
