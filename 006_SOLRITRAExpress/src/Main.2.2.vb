@@ -262,14 +262,14 @@ Partial Public Class Main
                     Dim attXml As New Attachment
                     With attXml
                         .FileName = strXml
-                        ' An unreadable file is skipped without notice. The message is still
+                        ' An unreadable file is reported and skipped. The message is still
                         ' saved, just without that attachment.
                         Try
                             .Image = IO.File.ReadAllBytes(strXmlPath)
                             .FileSize = CInt(.Image.Length)
                             objMessage.Attachments.Add(attXml)
-                        Catch
-
+                        Catch ex As Exception
+                            MessageBox.Show("Could not read " & strXmlPath & ": " & ex.Message, "File error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End With
                 End If
@@ -281,8 +281,8 @@ Partial Public Class Main
                             .Image = IO.File.ReadAllBytes(strDataPath)
                             .FileSize = CInt(.Image.Length)
                             objMessage.Attachments.Add(attData)
-                        Catch
-
+                        Catch ex As Exception
+                            MessageBox.Show("Could not read " & strDataPath & ": " & ex.Message, "File error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End With
                 End If
@@ -293,7 +293,7 @@ Partial Public Class Main
             ' If Inbox is on screen it is redrawn now. Otherwise blnNewMessage records that the
             ' Inbox has changed.
             objExpressDatabase.SaveMessage(objMessage, "Inbox", True, True)
-            If strTargetFolder = "Inbox" Then
+            If strDisplayFolder = "Inbox" Then
                 DisplayFolder("Inbox")
             Else
                 blnNewMessage = True
