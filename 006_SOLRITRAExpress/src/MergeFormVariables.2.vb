@@ -70,7 +70,7 @@ Public Class MergeFormVariables
                     strVariableName = XE.strName.ToLower                          'Variable name from the variable xml tag
                     strVariableValue = XE.strValue                                'Variable value from inner text of the XE element
                     strVariableValue = strVariableValue.Replace("+", "%2B")     'Convert + to %2B otherwise UrlDecode interprets it as a space
-                    strVariable = System.Web.HttpUtility.UrlDecode(strVariableValue)  'Convert xml variable text and translate the URL escape sequences such as %2B to characters
+                    strVariable = System.Web.HttpUtility.HtmlEncode(System.Web.HttpUtility.UrlDecode(strVariableValue))  'Convert xml variable text, translate the URL escape sequences such as %2B to characters, then HTML-encode the text
                     strVariableValue = ""   'Convert any /n into <br>
 
                     For J As Integer = 0 To strVariable.Length - 1
