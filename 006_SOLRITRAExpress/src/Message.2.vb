@@ -159,7 +159,7 @@ Public Class Message
 
         If Attachments.Count > 0 Then
             Dim cnt1 As Integer = bytUncompressed.Length
-            Dim cnt2 As Integer = bytUncompressed.Length + 2
+            Dim cnt2 As Integer = bytUncompressed.Length + 1
 
             For Each item In Attachments
                 cnt2 += 2 + item.Image.Length
@@ -681,7 +681,7 @@ Public Class Message
 
     Public ReadOnly Property CompressedSize() As Integer                                ' Compresses the message, if needed and returns the size
         Get
-            If bytCompressed.Length = 0 Then
+            If bytCompressed.Length <= 1 Then
                 B2AssembleMessage()
             End If
             Return bytCompressed.Length
@@ -760,6 +760,8 @@ Public Class Message
                 PeerToPeer = CBool(strLine.Substring(6).Trim)
             ElseIf strLine.StartsWith("X-AcknowledgeID:") Then
                 AcknowledgeID = strLine.Substring(16).Trim
+            ElseIf strLine.StartsWith("X-Acknowledge:") Then
+                AcknowledgeID = strLine.Substring(14).Trim
             ElseIf strLine.StartsWith("X-SOLRITRA-Originator:") Then
                 SOLRITRAOriginator = Trim(strLine.Substring(17))
             ElseIf strLine.StartsWith("X-SOLRITRA-Destination:") Then
@@ -1053,7 +1055,7 @@ Public Class Message
             Return False
         End If
 
-        If lstToAddresses.Count > 1 Then
+        If lstToAddresses.Count <> 1 Then
             Return False
         End If
         Return lstToAddresses.Item(0) = strCallsign
@@ -1185,7 +1187,7 @@ Public Class Message
 
     Public ReadOnly Property UncompressedSize() As Integer                                  ' Compresses the message, if needed and returns the size
         Get
-            If bytUncompressed.Length = 0 Then
+            If bytUncompressed.Length <= 1 Then
                 B2AssembleMessage()
             End If
             Return bytUncompressed.Length
