@@ -778,7 +778,10 @@ Public Class MessageEditor
         If strFolderName = "Outbox" Or strFolderName = "Drafts" Then
             ' The subject is not checked, so a draft holding only a subject is not saved again.
             If txtToAddresses.Text.Length <> 0 Or txtCcAddresses.Text.Length <> 0 Or txtMessageBody.Text.Length <> 0 Then
-                NewPost(strFolderName)
+                If Not NewPost(strFolderName) Then
+                    e.Cancel = True
+                    Exit Sub
+                End If
             End If
         ElseIf txtToAddresses.Text.Length <> 0 Or txtCcAddresses.Text.Length <> 0 Or txtMessageBody.Text.Length <> 0 Then
             If MsgBox("This message has not been posted. Close anyway?",
@@ -947,14 +950,21 @@ Public Class MessageEditor
         ' ProcessAddressList validates, strips @tortatra.org, expands groups and removes
         ' duplicates, so this list can hold more entries than the user typed.
         Dim lstToAddresses As List(Of String) = ProcessAddressList(txtToAddresses.Text)
-        ' This is also reached when the first token is invalid. ProcessAddressList returns only
-        ' the addresses accepted before an invalid one, which is then none.
+        ' ProcessAddressList returns Nothing after reporting an invalid token.
+        If lstToAddresses Is Nothing Then
+            txtToAddresses.Focus()
+            Return False
+        End If
         If lstToAddresses.Count = 0 Then
             MessageBox.Show("You must specify at least one recipient.")
             txtToAddresses.Focus()
             Return False
         End If
         Dim lstCcAddresses As List(Of String) = ProcessAddressList(txtCcAddresses.Text)
+        If lstCcAddresses Is Nothing Then
+            txtCcAddresses.Focus()
+            Return False
+        End If
 
         ' Now check the message for various P2P, radio-only checks and set "Message Server" value
 
@@ -1596,8 +1606,7 @@ Public Class MessageEditor
 
     ''' <summary>
     ''' Returns a de-duplicated list of validated, group-expanded addresses. The first invalid radio
-    ''' address ends processing after a message box, and only addresses accepted before it are
-    ''' returned.
+    ''' address ends processing after a message box, and Nothing is returned.
     ''' </summary>
     Private Function ProcessAddressList(strAddresses As String) As List(Of String)
         Dim lstCleanAddresses As New List(Of String)
@@ -1608,8 +1617,8 @@ Public Class MessageEditor
         End If
 
         CleanSpaces(strAddresses, False)
-        strAddresses.Replace(" ", ";")
-        strAddresses.Replace(",", ";")      ' We allow commas to be accepted from other programs,
+        strAddresses = strAddresses.Replace(" ", ";")
+        strAddresses = strAddresses.Replace(",", ";")      ' We allow commas to be accepted from other programs,
         ' but never generate them.
 
         For Each strAddress As String In strAddresses.Split(";"c)
@@ -1630,7 +1639,7 @@ Public Class MessageEditor
                     If IsValidCallsign(strAddress) = False And IsValidTacticalAddress(strAddress, True, 24) = False And
                             IsContactOrGroupaddress(strAddress) = False Then
                         MsgBox("'" & strAddress & "' is not a valid radio callsign, tactical address, contact or group address", MsgBoxStyle.Information)
-                        Return lstCleanAddresses
+                        Return Nothing
                     End If
                 End If
 
@@ -1700,7 +1709,7 @@ Public Class MessageEditor
                         If IsValidCallsign(strToken) = False And IsValidTacticalAddress(strToken, True, 24) = False And
                                 IsContactOrGroupaddress(strToken) = False Then
                             MsgBox("'" & strToken & "' is not a valid radio callsign, tactical address, contact or group address", MsgBoxStyle.Information)
-                            Exit Sub
+                            Continue For
                         End If
 
                     End If
@@ -1945,6 +1954,8 @@ Public Class MessageEditor
 
         ' Set the sender address and the Reply-to address
         cmbSender.Text = strReplyToSender
+        ' SetUpSenders in Load reselects the sender from strSender.
+        strSender = strReplyToSender
 
         ' Set up to send the original message ID with this message for any reply
         strAcknowledgeID = strMessageId
