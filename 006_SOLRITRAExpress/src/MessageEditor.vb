@@ -574,9 +574,9 @@ SkipRouteType:
 
     ''' <summary>
     ''' Fills the sender list with the main callsign plus every enabled auxiliary callsign, then
-    ''' picks the sender. A reply uses the original message, an edit uses strSender, and anything
-    ''' else uses the INI "Default Sender", falling back to the main callsign when that comes out
-    ''' empty.
+    ''' picks the sender. A reply uses the original message, an edit or an acknowledgement uses
+    ''' strSender, and anything else uses the INI "Default Sender", falling back to the main
+    ''' callsign when that comes out empty.
     ''' </summary>
     Private Sub SetUpSenders()
 
@@ -967,7 +967,11 @@ SkipRouteType:
             If (txtToAddresses.Text.Length <> 0 Or txtCcAddresses.Text.Length <> 0 Or txtMessageBody.Text.Length <> 0) Then
                 ' EditMessage deleted the stored copy, so this save is what keeps an edited
                 ' message from being lost.
-                NewPost(strFolderName)
+                If Not NewPost(strFolderName) Then
+                    e.Cancel = True
+                    ResumeAfterCancelledClose()
+                    Exit Sub
+                End If
             End If
 
 
@@ -976,6 +980,7 @@ SkipRouteType:
             If MsgBox("This message has not been posted. Close anyway?", vbQuestion Or vbYesNo) <> vbYes Then
                 ' Answering No keeps the form open.
                 e.Cancel = True
+                ResumeAfterCancelledClose()
                 Exit Sub
             End If
 
@@ -1007,6 +1012,15 @@ SkipRouteType:
             MainForeground()
         End If
 
+    End Sub
+
+    Private Sub ResumeAfterCancelledClose()
+        blnFormClosing = False
+        AddHandler SpellChecker.DeletedWord, AddressOf SpellChecker_DeletedWord
+        AddHandler SpellChecker.DoubledWord, AddressOf SpellChecker_DoubledWord
+        AddHandler SpellChecker.MisspelledWord, AddressOf SpellChecker_MisspelledWord
+        AddHandler SpellChecker.ReplacedWord, AddressOf SpellChecker_ReplacedWord
+        AddHandler SpellChecker.EndOfText, AddressOf SpellChecker_EndOfText
     End Sub
 
     Private Sub mnuAttachments_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAttachments.Click
@@ -1154,8 +1168,9 @@ SkipRouteType:
         txtCcAddresses.Text = txtCcAddresses.Text.Trim.ToUpper.Replace(","c, ";"c)
 
         ' Groups are expanded and duplicates dropped here. An invalid radio address shows a
-        ' message and returns only the addresses collected before it.
+        ' message and returns Nothing.
         lstToAddresses = ProcessAddressList(txtToAddresses.Text)
+        If lstToAddresses Is Nothing Then Return False
         ' Check that there's at least one "to" address.
         If lstToAddresses.Count = 0 Then
             MessageBox.Show("You must specify at least one recipient.")
@@ -1164,6 +1179,7 @@ SkipRouteType:
         End If
 
         lstCcAddresses = ProcessAddressList(txtCcAddresses.Text)
+        If lstCcAddresses Is Nothing Then Return False
 
         Dim blnHasInternet As Boolean = False
 
@@ -1784,8 +1800,8 @@ SkipRouteType:
         If strAddresses = "" Then Return lst
         CleanSpaces(strAddresses, False)
 
-        strAddresses.Replace(" "c, ";"c)
-        strAddresses.Replace(","c, ";"c)
+        strAddresses = strAddresses.Replace(" "c, ";"c)
+        strAddresses = strAddresses.Replace(","c, ";"c)
 
         For Each strAddress In strAddresses.Split(";"c)
             If strAddress <> "" Then
@@ -1800,7 +1816,7 @@ SkipRouteType:
                     If (Not IsValidCallsign(strAddress)) And (Not IsValidTacticalAddress(strAddress, True, 24)) And (IsContactOrGroupaddress(strAddress) = False) Then
                         MsgBox("'" & strAddress & "' is not a valid radio callsign, tactical address, contact or group address", MsgBoxStyle.Information)
 
-                        Return lst
+                        Return Nothing
                     End If
                 End If
 
@@ -1857,7 +1873,7 @@ SkipRouteType:
 
                                 If (Not IsValidCallsign(strAddress)) And (Not IsValidTacticalAddress(strAddress, True, 24)) And (IsContactOrGroupaddress(strAddress) = False) Then
                                     MsgBox("'" & strAddress & "' is not a valid radio callsign, tactical address, contact or group address", MsgBoxStyle.Information)
-                                    Exit Sub
+                                    Continue For
                                 End If
                             End If
                             If strAddress.Trim() <> "" Then txtCcAddresses.AppendText(strAddress.Trim() & ";")
@@ -1879,8 +1895,8 @@ SkipRouteType:
     End Sub
 
     ''' <summary>
-    ''' Same normalisation for To, except that an invalid radio address is reported and dropped
-    ''' while the rest are kept. It runs on Leave and after the entry points fill To.
+    ''' Same normalisation for To: an invalid radio address is reported and dropped while the
+    ''' rest are kept. It runs on Leave and after the entry points fill To.
     ''' </summary>
     Private Sub ProcessToAddresses()
 
@@ -2136,6 +2152,8 @@ SkipRouteType:
         End If
 
         cmbSender.Text = strXSender
+        ' SetUpSenders in Load reselects the sender from strSender.
+        strSender = strXSender
         ' disallow edit
 
         strAcknowledgeID = strMessageId
