@@ -178,7 +178,7 @@ Public Class MessageReader
                 count += 1
             End While
 
-            If (nextLine <> "" Or Not IsNothing(line)) Then
+            If (nextLine <> "" Or objPrinterStream.Peek() <> -1) Then
                 e.HasMorePages = True
             Else
                 e.HasMorePages = False
@@ -187,6 +187,8 @@ Public Class MessageReader
         Catch
             Exceptions("[Main.PrintMessage] " & Err.Description, True)
             e.HasMorePages = False
+        Finally
+            printFont.Dispose()
         End Try
 
     End Sub
