@@ -226,8 +226,15 @@ Namespace My
             Try
                 ' A Software\Wine key under either the current-user hive or the local-machine hive
                 ' counts as a sign of Wine.
-                Dim blnWineRegistry As Boolean = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Wine") IsNot Nothing OrElse
-                    Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Wine") IsNot Nothing
+                Dim blnWineRegistry As Boolean = False
+                Using keyCU As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Wine")
+                    blnWineRegistry = keyCU IsNot Nothing
+                End Using
+                If Not blnWineRegistry Then
+                    Using keyLM As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Wine")
+                        blnWineRegistry = keyLM IsNot Nothing
+                    End Using
+                End If
                 sb.Append("; WineRegistry=" & blnWineRegistry.ToString())
             Catch ex As Exception
                 sb.Append("; WineRegistry=Unknown:" & ex.GetType().Name)
