@@ -45,6 +45,7 @@ Public Class P2PChannelSelector
                 If strTemp Is Nothing Then
                     Exit Do
                 End If
+                If strTemp.Trim = "" Then Continue Do
                 strSplitVals = strTemp.Split("|"c)
 
                 HFPeerStationRow = New DataGridViewRow
@@ -138,7 +139,7 @@ Public Class P2PChannelSelector
             End If
         Next
 
-        ' A failed write is ignored, so the column widths below are still saved.
+        ' A failed write is reported, and the column widths below are still saved.
         Try
             If strCurrentSession.StartsWith("Packet") Then
                 ' The file is overwritten, not appended, so rows skipped above drop out of it; an
@@ -149,7 +150,8 @@ Public Class P2PChannelSelector
             ElseIf strCurrentSession.StartsWith("Robust") Then
                 My.Computer.FileSystem.WriteAllText(strDataDirectory & "Robust PR Peer Stations.dat", sb.ToString, False)
             End If
-        Catch
+        Catch ex As Exception
+            MessageBox.Show("Unable to save the peer station list: " & ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
         'Columns widths
