@@ -50,9 +50,11 @@ Public Class PacketHost
 
     Public Sub Close()
 
-        tmrPoll.Stop()
-        tmrPoll.Close()
-        tmrPoll = Nothing
+        If Not tmrPoll Is Nothing Then
+            tmrPoll.Stop()
+            tmrPoll.Close()
+            tmrPoll = Nothing
+        End If
 
         If Not objSerial Is Nothing AndAlso objSerial.IsOpen Then
             objSerial.Write(bytExitHostMode, 0, bytExitHostMode.Length)
@@ -72,19 +74,19 @@ Public Class PacketHost
 
             ' No Relays
 
-            HostCommand("CO" & strRemoteCallsign)
+            HostCommand("CO" & Me.strRemoteCallsign)
 
         ElseIf (strRelayOne <> "") And (strRelayTwo = "") Then
 
             ' One Relay
 
-            HostCommand("CO" & strRemoteCallsign & " VIA " & strRelayOne)
+            HostCommand("CO" & Me.strRemoteCallsign & " VIA " & strRelayOne)
 
         ElseIf (strRelayOne <> "") And (strRelayTwo <> "") Then
 
             ' Two Relays
 
-            HostCommand("CO" & strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
+            HostCommand("CO" & Me.strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
 
         End If
 
@@ -172,7 +174,7 @@ Public Class PacketHost
             blnHostMode = False
         End If
 
-        If blnHostMode = False Then Exceptions("[PacketHost.ConfigureTNC] " & strPacketTNCType & "/" & strPacketTNCModel & " failed to enter host mode. Response to HO cmd: " & strResponse) : Return False
+        If blnHostMode = False Then Exceptions("[PacketHost.ConfigureTNC] " & strPacketTNCType & "/" & strPacketTNCModel & " failed to enter host mode. Response to HO cmd: " & strResponse) : Close() : Return False
 
         quePacketTNCEvents.Enqueue("*** " & strPacketTNCModel & " TNC opened" & vbCr)
 
@@ -321,7 +323,9 @@ Public Class PacketHost
         End If
 
         ' First dispose of what's already been received
-        ProcessDataReceivedQueue()
+        SyncLock objPollOutgoingLock
+            ProcessDataReceivedQueue()
+        End SyncLock
 
         SyncLock objPollOutgoingLock
 
@@ -423,7 +427,7 @@ Public Class PacketHost
                     ElseIf bPort = ETB And Not blnBuildingPacketTNCFrame Then
                         ' End of unescaped frame:
                         bytHostFrame(intHostFrameCurrentByte) = bPort
-                        ProcessReceivedFrame(bytHostFrame, intHostFrameCurrentByte)
+                        If intHostFrameCurrentByte > 0 Then ProcessReceivedFrame(bytHostFrame, intHostFrameCurrentByte)
                         intHostFrameCurrentByte = 0
                     Else
                         ' Not beginning and not an ETB; take whatever it is:
