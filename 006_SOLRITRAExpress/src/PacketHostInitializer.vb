@@ -17,6 +17,13 @@ Public Class PacketHostInitializer
     Private bytExitKissMode() As Byte = New Byte() {&HC0, &HFF, &HC0}
 
     Private strCommandResponse As String = ""
+    Private objResponseLock As New Object
+
+    Private Sub ClearCommandResponse()
+        SyncLock objResponseLock
+            strCommandResponse = ""
+        End SyncLock
+    End Sub
 
     Private strErrorDescription As String = ""
     Private WithEvents objSerial As SerialPort
@@ -45,7 +52,9 @@ Public Class PacketHostInitializer
         If intBytesRead <> intBytesExpected Then Exceptions("[PacketHost.DataReceivedEvent] Byte count received does not match byte count expected")
         ' Appended rather than replaced because a prompt can arrive split across several
         ' DataReceived events.
-        strCommandResponse &= GetString(bytData, 0, -1)
+        SyncLock objResponseLock
+            strCommandResponse &= GetString(bytData, 0, -1)
+        End SyncLock
 
     End Sub
 
@@ -154,7 +163,7 @@ Public Class PacketHostInitializer
 
         ' Clearing first means a later wait only sees text received after this command;
         ' NonHostCommand itself never checks the reply.
-        strCommandResponse = ""
+        ClearCommandResponse()
         objSerial.Write(strCommand & vbCr)
         System.Threading.Thread.Sleep(intTimeout)
     End Sub
@@ -164,31 +173,35 @@ Public Class PacketHostInitializer
     ''' </summary>
     Private Function RecoverTNC() As Boolean
         Dim n As Integer
-        strCommandResponse = ""
+        ClearCommandResponse()
         objSerial.Write("*")
         If WaitOnNonHostCommandResponse() Then Return True
 
-        strCommandResponse = ""
+        ClearCommandResponse()
         objSerial.Write(Chr(3))
         If WaitOnNonHostCommandResponse() Then Return True
 
         'Port may have been in KISS mode, 
         'try to exit it before doing anything else with the port
+        ClearCommandResponse()
         objSerial.Write(bytExitHostMode, 0, bytExitHostMode.Length)
         ' Longer two-second waits give the modem time to leave host mode.
         If WaitOnNonHostCommandResponse(2) Then Return True
 
+        ClearCommandResponse()
         objSerial.Write(bytExitKissMode, 0, bytExitKissMode.Length)
         If WaitOnNonHostCommandResponse(2) Then Return True
 
         ' Asterisk, pause, then carriage return, repeated up to eight times.
         For n = 1 To 8
+            ClearCommandResponse()
             objSerial.Write("*")
             Threading.Thread.Sleep(200)
             objSerial.Write(vbCr)
             If WaitOnNonHostCommandResponse() Then Return True
         Next n
 
+        ClearCommandResponse()
         objSerial.Write(Chr(3))
         If WaitOnNonHostCommandResponse() Then Return True
 
