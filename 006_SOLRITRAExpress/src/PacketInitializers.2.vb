@@ -258,7 +258,11 @@ Public Class PacketInitializers
                     ' the edges of a chunk are lost. Every prompt search in this file ("cmd:",
                     ' "CMD", "PAC", "***", "CHANNEL") therefore has to match text that survives
                     ' this trimming.
-                    strCommandResponse &= GetString(bytInBuffer, 0, -1).Trim
+                    Dim strChunk As String = GetString(bytInBuffer, 0, -1).Trim
+                    Dim strOld As String
+                    Do
+                        strOld = strCommandResponse
+                    Loop While Threading.Interlocked.CompareExchange(strCommandResponse, strOld & strChunk, strOld) IsNot strOld
                 End If
             End If
 
@@ -795,13 +799,13 @@ Public Class PacketInitializers
             If intPacketAirDataRate <> 9600 Then
                 Command("MAX " & intPacketMaxFrames.ToString, 50)        'Max number of frames to send before link with remote station is formed
                 Command("PE " & intPacketPersistance.ToString, 50)       'Persistance value 1-256 (Probability of transmitting when the channel is clear = (P+1)/256)
-                Command("TX " & intPacketTXDelay.ToString, 50)          'Set transmitter key delay in 10ms increments
+                Command("TX " & (intPacketTXDelay \ 10).ToString, 50)          'Set transmitter key delay in 10ms increments
                 Command("TXL A " & intPacketTXLevel.ToString(), 50)          'TNC transmit level (Adjust for 1200 baud data rate)
                 Command("SL " & intPacketSlotTime.ToString, 50)           'Set Persistance Timer value for CSMA algorithm
             Else
                 Command("MAX " & intPacket9600MaxFrames.ToString, 50)       'Max number of frames to send before link with remote station is formed
                 Command("PE " & intPacket9600Persistance.ToString, 50)      'Persistance value 1-256 (Probability of transmitting when the channel is clear = (P+1)/256)
-                Command("TX " & intPacket9600TXDelay.ToString, 50)         'Set transmitter key delay in 10ms increments
+                Command("TX " & (intPacket9600TXDelay \ 10).ToString, 50)         'Set transmitter key delay in 10ms increments
                 Command("TXL F " & intPacket9600TXLevel.ToString(), 50)         'TNC transmit level (Adjust for 9600 baud data rate)
                 Command("SL " & intPacket9600SlotTime.ToString, 50)          'Set Persistance Timer value for CSMA algorithm
             End If
