@@ -258,7 +258,11 @@ Public Class PacketInitializers
                             Exceptions("[PacketHost.DataReceivedEvent] Byte count received does not match byte count expected", True)
                         End If
                         ' convert byte array to string
-                        strCommandResponse += GetString(bytData, 0, -1).Trim
+                        Dim strChunk As String = GetString(bytData, 0, -1).Trim
+                        Dim strOld As String
+                        Do
+                            strOld = strCommandResponse
+                        Loop While Interlocked.CompareExchange(strCommandResponse, strOld & strChunk, strOld) IsNot strOld
                     End If
                 End If
             Catch ex As Exception
@@ -862,18 +866,18 @@ Public Class PacketInitializers
 
                 Command("S 0", 50)
                 Command("MYCALL " & PacketCallsign)
-                ' Exactly 9600 selects the 9600 values. Here TX sends the delay value undivided,
-                ' unlike the classes that divide it by 10.
+                ' Exactly 9600 selects the 9600 values. TX takes the delay in 10 ms units, as in
+                ' the classes above, so 300 becomes TX 30.
                 If intPacketAirDataRate <> 9600 Then
                     Command("MAX " & intPacketMaxFrames.ToString)
                     Command("PE " & intPacketPersistance.ToString)
-                    Command("TX " & intPacketTXDelay.ToString)
+                    Command("TX " & (intPacketTXDelay \ 10).ToString)
                     Command("TXL A " & intPacketTXLevel.ToString)
                     Command("SL " & intPacketSlotTime.ToString)
                 Else
                     Command("MAX " & intPacket9600MaxFrames.ToString)
                     Command("PE " & intPacket9600Persistance.ToString)
-                    Command("TX " & intPacket9600TXDelay.ToString)
+                    Command("TX " & (intPacket9600TXDelay \ 10).ToString)
                     Command("TXL F " & intPacket9600TXLevel.ToString)
                     Command("SL " & intPacket9600SlotTime.ToString)
                 End If
