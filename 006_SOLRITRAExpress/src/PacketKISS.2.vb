@@ -38,6 +38,8 @@ Public Class PacketKISS
     Private objConnectionParamBuf As TNCKissInterface.Connection.ConnectionParameterBuf
 
     Private tmrPoll As System.Timers.Timer
+    Private ReadOnly objPollLock As New Object 'Held by OnPoll while it runs
+    Private blnPollStopped As Boolean 'True once Close has stopped polling
     Private objLastChannelEventTime As DateTime
     ''' <summary>
     ''' Both queues are wrapped with Queue.Synchronized because library event threads and the timer
@@ -67,6 +69,13 @@ Public Class PacketKISS
     ''' The pauses give each layer time to finish before the one beneath it closes.
     ''' </summary>
     Public Sub Close() Implements IPacketTNC.Close
+
+        If tmrPoll IsNot Nothing Then
+            SyncLock objPollLock
+                blnPollStopped = True
+                tmrPoll.Stop()
+            End SyncLock
+        End If
 
         If objConnection IsNot Nothing Then
             objConnection.DisconnectNoWait()
@@ -106,10 +115,8 @@ Public Class PacketKISS
             Globals.Exceptions("[PacketTNC.Close] " & Err.Description, True)
         End Try
 
-        ' The poll timer is stopped last, so OnPoll may still fire while the layers above are
-        ' closing.
+        ' The poll timer was stopped before the layers above were closed, and is released here.
         If tmrPoll IsNot Nothing Then
-            tmrPoll.Stop()
             tmrPoll.Close()
         End If
 
@@ -477,7 +484,8 @@ Public Class PacketKISS
         Static CurState As Connection.ConnectionState = Connection.ConnectionState.Disconnected
         Static CurReadState As Connection.ConnectionState = Connection.ConnectionState.Disconnected
 
-        If objConnection Is Nothing Then Return
+        SyncLock objPollLock
+        If blnPollStopped OrElse objConnection Is Nothing Then Return
 
         While queConnection.Count > 0
             ' CurState keeps the last state dequeued, and data is read below only while it is
@@ -553,6 +561,7 @@ Public Class PacketKISS
         ' AutoReset is False, so each poll re-arms the timer only after it finishes, and polls
         ' never overlap.
         tmrPoll.Enabled = True
+        End SyncLock
 
     End Sub
 
