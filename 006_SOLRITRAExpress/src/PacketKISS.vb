@@ -64,6 +64,8 @@ Public Class PacketKISS
     ''' once.
     ''' </summary>
     Private tmrPoll As System.Timers.Timer
+    Private ReadOnly objPollLock As New Object 'Held by OnPoll while it runs
+    Private blnPollStopped As Boolean 'True once Close has stopped polling
     Private objLastChannelEventTime As DateTime
 
     ''' <summary>
@@ -97,12 +99,21 @@ Public Class PacketKISS
     End Sub
 
     ''' <summary>
-    ''' Tears down in reverse order of Open: detach handlers, disconnect and close the connection,
-    ''' remove it from the provider, close the channel, then the COM port and serial port, and
-    ''' finally stop the timer. Each step has its own Try, so one failure does not skip the rest.
+    ''' Stops polling, then tears down in reverse order of Open: detach handlers, disconnect and
+    ''' close the connection, remove it from the provider, close the channel, then the COM port and
+    ''' serial port, and finally release the timer. Each step has its own Try, so one failure does
+    ''' not skip the rest.
     ''' </summary>
     Public Sub Close() Implements IPacketTNC.Close
         'Closes modem
+        ' Polling is stopped first, after a running poll ends, so no poll uses what is closed below.
+        If tmrPoll IsNot Nothing Then
+            SyncLock objPollLock
+                blnPollStopped = True
+                tmrPoll.Stop()
+            End SyncLock
+        End If
+
         If objConnection IsNot Nothing Then
             ' Handlers are detached first so no more events are queued while the connection is
             ' being closed.
@@ -653,7 +664,8 @@ Public Class PacketKISS
         Static intReadState As Connection.ConnectionState
         Static intLastReadState As Connection.ConnectionState
 
-        If Not objConnection Is Nothing Then
+        SyncLock objPollLock
+        If Not blnPollStopped AndAlso Not objConnection Is Nothing Then
 
             'Check to see if there are any connection events (like Connected or Disconnected)
             While queConnection.Count > 0
@@ -718,6 +730,7 @@ Public Class PacketKISS
                     If Not TryEnqueueBoundedP2PInput(queReceivedData, bytRecvData) Then
                         EventsLog("*** Packet KISS input queue limit exceeded. Disconnecting.", True)
                         Disconnect(True)
+                        tmrPoll.Enabled = True
                         Return
                     End If
                     KeepAlive()
@@ -739,6 +752,7 @@ Public Class PacketKISS
             ' after this one ends.
             tmrPoll.Enabled = True
         End If
+        End SyncLock
 
     End Sub
 
