@@ -50,6 +50,7 @@ Public Class PacketKantronics
     Private intPosted As Integer
     Private intReceived As Integer
     Private objPollOutgoingLock As Object = New Object
+    Private ReadOnly objPollIncomingLock As New Object 'Lets only one tick at a time parse input in PollIncoming
     Private WithEvents objSerial As SerialPort
     Private WithEvents tmrPoll As Timers.Timer
     Private queDataBlockOut As Queue = Queue.Synchronized(New Queue)
@@ -94,18 +95,17 @@ Public Class PacketKantronics
     End Sub
 
     ''' <summary>
-    ''' The stored callsign has "-0" removed, but the connect command below uses the argument as
-    ''' given.
+    ''' The callsign has "-0" removed, both where it is stored and in the connect command below.
     ''' </summary>
     Public Sub Connect(ByVal strRemoteCallsign As String, Optional ByVal strRelayOne As String = "", Optional ByVal strRelayTwo As String = "", Optional ByVal strConnectionType As String = "Direct") Implements IPacketTNC.Connect
         Me.strRemoteCallsign = strRemoteCallsign.Replace("-0", "")
         ' With relay two set and relay one empty, no connect command is queued.
         If strRelayOne = "" And strRelayTwo = "" Then
-            HostCommand("C " & strRemoteCallsign)
+            HostCommand("C " & Me.strRemoteCallsign)
         ElseIf strRelayOne <> "" And strRelayTwo = "" Then
-            HostCommand("C " & strRemoteCallsign & " VIA " & strRelayOne)
+            HostCommand("C " & Me.strRemoteCallsign & " VIA " & strRelayOne)
         ElseIf strRelayOne <> "" And strRelayTwo <> "" Then
-            HostCommand("C " & strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
+            HostCommand("C " & Me.strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
         End If
         WaitOnHostCommandResponse("C")
     End Sub
@@ -234,6 +234,7 @@ Public Class PacketKantronics
         Try
 
             ' set up poll timer
+            blnHostMode = False
             tmrPoll = New Timers.Timer
             tmrPoll.Interval = 333
             tmrPoll.Enabled = False
@@ -252,6 +253,7 @@ Public Class PacketKantronics
             objSerial.Write("RESET" & vbCr)
             If WaitOnHostMode() = False Then
                 Exceptions("[PacketKantronics.ConfigureTNC] " & strPacketTNCType & "/" & strPacketTNCModel & " failed to enter host mode.", True)
+                Close()
                 Return False
             Else
                 queTNCEvents.Enqueue("*** " & strPacketTNCModel & " TNC opened" & vbCr)
@@ -272,6 +274,7 @@ Public Class PacketKantronics
             End If
         Catch
             Exceptions("[PacketKantronics.InitializeDevice] " & strPacketTNCType & "/" & strPacketTNCModel & " Error initializing device: " & Err.Description, True)
+            Close()
             Return False
         End Try
 
@@ -430,6 +433,9 @@ Public Class PacketKantronics
         Static bytPreviousByteRead As Byte = 0
         Dim bytInput() As Byte
 
+        ' A tick that finds another still parsing leaves the input for a later tick.
+        If Not Threading.Monitor.TryEnter(objPollIncomingLock) Then Return
+        Try
         While quePortInput.Count > 0
 
             Try
@@ -497,6 +503,9 @@ Public Class PacketKantronics
                 bytPreviousByteRead = bytByte
             Next bytByte
         End While
+        Finally
+            Threading.Monitor.Exit(objPollIncomingLock)
+        End Try
     End Sub
 
     Private Sub PollOutgoing()
@@ -573,10 +582,10 @@ Public Class PacketKantronics
         Dim intStartPtr As Integer
 
         ' Example: ### CONNECTED TO W12ABC, via DIGI-1 VIA DIGI-2
+        ' Chr(7) is the bell character; it is stripped before the text is shown.
+        strStatus = strStatus.Replace(Chr(7), "")
         intStartPtr = strStatus.ToUpper.IndexOf("CONNECTED TO")
         If intStartPtr <> -1 Then
-            ' Chr(7) is the bell character; it is stripped before the text is shown.
-            strStatus = strStatus.Replace(Chr(7), "")
             queTNCEvents.Enqueue(strStatus.ToUpper.Trim & vbCr)
             ' Counters restart on each new connection.
             intPosted = 0
@@ -604,7 +613,8 @@ Public Class PacketKantronics
         ' process modem data frames
         Select Case bytHostFrame(1)
             Case Command ' ASC("C")
-                ProcessStatusReports(GetString(bytHostFrame, 4, intHostFrameUpperBound - 1))
+                strCommandResponse = GetString(bytHostFrame, 4, intHostFrameUpperBound - 1)
+                ProcessStatusReports(strCommandResponse)
             Case Data ' ASC("D")
                 intReceived += RemoveEscapes(bytHostFrame, intHostFrameUpperBound).Length
                 queDataBlocksReceived.Enqueue(RemoveEscapes(bytHostFrame, intHostFrameUpperBound))
@@ -664,12 +674,15 @@ Public Class PacketKantronics
         ' Example: FREE BYTES / TOTAL BYTES	56612 / 56612
         '          FREE BYTES / TOTAL BYTES	36264 / 37180
         If strStatus.StartsWith("FREE BYTES") Then
-            Dim enaStatus() As String = strStatus.Split((" /" & vbCrLf).ToCharArray)
-            If IsNumeric(enaStatus(2)) Then
-                ' Only a numeric third field updates the estimate. 600 bytes are held back from
-                ' the reported free space, so 1000 free gives an estimate of 400.
-                intAvailableBufferOut = CInt(enaStatus(2)) - 600
-            End If
+            ' The first number is the free bytes, in this form and in FREE BYTES 1500/1500.
+            For Each strField As String In strStatus.Split((" /" & vbTab & vbCrLf).ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+                If IsNumeric(strField) Then
+                    ' Only a numeric free bytes field updates the estimate. 600 bytes are held back from
+                    ' the reported free space, so 1000 free gives an estimate of 400.
+                    intAvailableBufferOut = CInt(strField) - 600
+                    Exit For
+                End If
+            Next
         End If
     End Sub
 
