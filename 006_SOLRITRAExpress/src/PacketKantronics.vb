@@ -71,6 +71,10 @@ Public Class PacketKantronics
     ''' Serializes PollOutgoing, because ticks of a Timers.Timer can overlap when one runs long.
     ''' </summary>
     Private ReadOnly objPollOutgoingLock As New Object
+    ''' <summary>
+    ''' Lets only one tick at a time parse input in PollIncoming.
+    ''' </summary>
+    Private ReadOnly objPollIncomingLock As New Object
 
     Private WithEvents objSerial As IO.Ports.SerialPort
     Private WithEvents tmrPoll As Timers.Timer
@@ -87,8 +91,9 @@ Public Class PacketKantronics
     Private quePortInput As Queue = Queue.Synchronized(New Queue)
 
     ''' <summary>
-    ''' strCommandResponse collects raw text received before host mode. strCommandToSend is a
-    ''' one-command slot, which a later HostCommand overwrites if PollOutgoing has not yet sent it.
+    ''' strCommandResponse collects raw text received before host mode, and in host mode holds the
+    ''' text of the last command frame. strCommandToSend is a one-command slot, which a later
+    ''' HostCommand overwrites if PollOutgoing has not yet sent it.
     ''' </summary>
     Private strCommandResponse As String = ""
     Private strCommandToSend As String = ""
@@ -170,17 +175,17 @@ Public Class PacketKantronics
 
     Public Sub Connect(ByVal strRemoteCallsign As String, Optional ByVal strRelayOne As String = "", Optional ByVal strRelayTwo As String = "", Optional ByVal strConnectionType As String = "Direct") Implements IPacketTNC.Connect
 
-        ' The field keeps the callsign with any "-0" removed, e.g. N0CALL-0 is stored as N0CALL.
+        ' The field keeps the callsign with any "-0" removed, e.g. N0CALL-0 is stored and called as N0CALL.
         Me.strRemoteCallsign = strRemoteCallsign.Replace("-0", "")
 
         ' Builds C <call>, C <call> VIA <relay1>, or C <call> VIA <relay1>, <relay2>. The command
         ' is only queued here, and PollOutgoing sends it on a later tick.
         If strRelayOne = "" And strRelayTwo = "" Then
-            HostCommand("C " & strRemoteCallsign)
+            HostCommand("C " & Me.strRemoteCallsign)
         ElseIf strRelayOne <> "" And strRelayTwo = "" Then
-            HostCommand("C " & strRemoteCallsign & " VIA " & strRelayOne)
+            HostCommand("C " & Me.strRemoteCallsign & " VIA " & strRelayOne)
         ElseIf strRelayOne <> "" And strRelayTwo <> "" Then
-            HostCommand("C " & strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
+            HostCommand("C " & Me.strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
         End If
 
         ' Blocks the caller for up to the default two seconds while the timer thread handles
@@ -359,6 +364,7 @@ Public Class PacketKantronics
 
             ' The timer starts before the setup text is written because host mode is detected in
             ' PollIncoming on its ticks, and WaitOnHostMode below depends on that.
+            blnHostMode = False
             tmrPoll = New Timers.Timer
             tmrPoll.Interval = 333 ' milliseconds
             tmrPoll.Enabled = False
@@ -412,6 +418,7 @@ Public Class PacketKantronics
             ' Fails if five seconds pass without two consecutive FEND bytes on input.
             If Not WaitOnHostMode() Then
                 Globals.Exceptions("[PacketKantronics.ConfigureTNC] " & Globals.strPacketTNCType & "/" & Globals.strPacketTNCModel & " failed to enter host mode.", True)
+                Close()
                 Return False
             End If
 
@@ -439,6 +446,7 @@ Public Class PacketKantronics
 
         Catch
             Globals.Exceptions("[PacketKantronics.InitializeDevice] " & Globals.strPacketTNCType & "/" & Globals.strPacketTNCModel & " Error initializing device: " & Err.Description, True)
+            Close()
             Return False
         End Try
 
@@ -643,6 +651,9 @@ Public Class PacketKantronics
         Static intHostFrameSize As Integer = 0
         Static bytLastByte As Byte = 0
 
+        ' A tick that finds another still parsing leaves the input for a later tick.
+        If Not Threading.Monitor.TryEnter(objPollIncomingLock) Then Return
+        Try
         Do While quePortInput.Count > 0
             Dim bytInputBuffer() As Byte
             Try
@@ -700,6 +711,9 @@ AddByteToFrame:     intHostFrameSize += 1
                 bytLastByte = bytNext
             Next bytNext
         Loop
+        Finally
+            Threading.Monitor.Exit(objPollIncomingLock)
+        End Try
 
     End Sub
 
@@ -810,13 +824,13 @@ AddByteToFrame:     intHostFrameSize += 1
 
         ' Check if "connected to" appears in the status report. If so, process the connection.
 
+        ' Removes BEL characters before the phrase is looked for and logged.
+        strStatus = strStatus.Replace(Chr(7), "")
         Dim intConnectedTo As Integer = strStatus.ToUpper.IndexOf("CONNECTED TO")
 
         ' CONNECTED TO is checked first, so a report containing both phrases counts as a
         ' connection.
         If intConnectedTo <> -1 Then
-            ' Removes BEL characters before logging.
-            strStatus = strStatus.Replace(Chr(7), "")
             Globals.queTNCEvents.Enqueue(strStatus.ToUpper.Trim & vbCr)
             ' A new connection restarts the byte counters and the outstanding count.
             intPosted = 0
@@ -849,7 +863,8 @@ AddByteToFrame:     intHostFrameSize += 1
         ' the text for status parsing is taken from offset 4 up to it.
         Select Case bytHostFrame(1)
             Case &H43 ' Command
-                ProcessStatusReports(Globals.GetString(bytHostFrame, 4, intHostFrameUpperBound - 1))
+                strCommandResponse = Globals.GetString(bytHostFrame, 4, intHostFrameUpperBound - 1)
+                ProcessStatusReports(strCommandResponse)
             Case &H44 ' Data
                 ' RemoveEscapes runs twice, once for the count and once for the queued copy. Both
                 ' calls produce the same bytes.
@@ -909,12 +924,15 @@ AddByteToFrame:     intHostFrameSize += 1
         End If
 
         If strStatus.StartsWith("FREE BYTES") Then
-            ' Splitting on space, slash, CR and LF puts the number third. For example, 'FREE BYTES
-            ' 1500/...' gives 1500, stored as 900 after the 600-byte margin.
-            Dim arrData() As String = strStatus.Split((" /" & vbCrLf).ToCharArray)
-            If IsNumeric(arrData(2)) Then
-                intAvailableBufferOut = CInt(arrData(2)) - 600
-            End If
+            ' The first number after splitting on space, slash, tab, CR and LF is the free bytes.
+            ' For example, 'FREE BYTES 1500/...' and 'FREE BYTES / TOTAL BYTES<tab>1500 / ...'
+            ' give 1500, stored as 900 after the 600-byte margin.
+            For Each strField As String In strStatus.Split((" /" & vbTab & vbCrLf).ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+                If IsNumeric(strField) Then
+                    intAvailableBufferOut = CInt(strField) - 600
+                    Exit For
+                End If
+            Next
         End If
 
     End Sub
@@ -965,8 +983,8 @@ AddByteToFrame:     intHostFrameSize += 1
     ''' <summary>
     ''' Polls every 50 ms for a response that contains strMatch or equals OK, and returns it. After
     ''' the timeout (two seconds by default) it returns an empty string, and it returns OK if
-    ''' shutdown or Abort ends the wait. strCommandResponse is filled only by PollIncoming while
-    ''' host mode is off.
+    ''' shutdown or Abort ends the wait. strCommandResponse is filled by PollIncoming, in host mode
+    ''' from command frames.
     ''' </summary>
     Private Function WaitOnHostCommandResponse(ByVal strMatch As String, Optional ByVal intTimeoutSeconds As Integer = 2) As String
 
