@@ -28,17 +28,17 @@ Public Class PacketP2PChannelSelector
             Dim strPeers As String = My.Computer.FileSystem.ReadAllText(strDataDirectory & "Packet Peer Stations.dat")
             Dim objStringReader As New IO.StringReader(strPeers)
 
-            ' Reading stops at the end of the text and also at the first blank line, because =
-            ' Nothing on a String also matches an empty string.
+            ' Reading stops at the end of the text; a blank line is skipped.
             Do While True
 
                 'Read the next line ...
                 Dim strLine As String = objStringReader.ReadLine
 
                 'If there are no more lines, then we're done
-                If strLine = Nothing Then
+                If strLine Is Nothing Then
                     Exit Do
                 End If
+                If strLine = "" Then Continue Do
 
                 'Tokenize the P2P configuration line ...
                 Dim strTokens() As String = strLine.Split("|"c)
@@ -227,15 +227,39 @@ Public Class PacketP2PChannelSelector
 
             'Update the selected row with the edited station
             objStation = frmEditStation.objStation
-            ' Only the grid changes here; the file is rewritten from the grid when the form
-            ' closes.
+            ' The grid is updated and then written to the file, so a later add or remove keeps
+            ' the change.
             Dim objRow As DataGridViewRow = grdChannels.SelectedRows(0)
             objRow.Cells(0).Value = objStation.Callsign
             objRow.Cells(1).Value = objStation.RelayOne
             objRow.Cells(2).Value = objStation.RelayTwo
             objRow.Cells(3).Value = objStation.Baud
             objRow.Cells(4).Value = objStation.Frequency
+            Call SaveGridToFile()
         End If
+
+    End Sub
+
+    Private Sub SaveGridToFile()
+
+        Dim sb As New Text.StringBuilder
+
+        For Each objRow As DataGridViewRow In grdChannels.Rows
+            If objRow.Cells(0).Value IsNot Nothing AndAlso objRow.Cells(0).Value.ToString <> "" Then
+                Try
+                    sb.AppendLine(objRow.Cells(0).Value.ToString & "|" & objRow.Cells(1).Value.ToString & "|" & objRow.Cells(2).Value.ToString & "|" & objRow.Cells(3).Value.ToString & "|" & objRow.Cells(4).Value.ToString)
+                Catch ex As Exception
+                End Try
+            End If
+        Next
+
+        Dim sData As String = strDataDirectory & "Packet Peer Stations.dat"
+
+        Try
+            System.IO.File.WriteAllText(sData, sb.ToString)
+        Catch ex As Exception
+            MessageBox.Show("Excpetion writing to " & sData & " " & ex.Message)
+        End Try
 
     End Sub
 
