@@ -143,7 +143,7 @@ Public Class PacketP2PSession : Implements Session
             strInBuffer = ""
         End If
         Dim strNewStation As String = strCallsign & "|" & strRelayOne & "|" & strRelayTwo & "|" & intPacketAirDataRate.ToString & "|" & intVHFFrequency.ToString & vbCrLf
-        If strInBuffer.IndexOf(strNewStation) = -1 Then
+        If (vbCrLf & strInBuffer).IndexOf(vbCrLf & strNewStation) = -1 Then
             strInBuffer = strInBuffer & strNewStation
             Try
                 My.Computer.FileSystem.WriteAllText(strDataDirectory & "Packet Peer Stations.dat", strInBuffer, False)
@@ -333,6 +333,8 @@ Public Class PacketP2PSession : Implements Session
             Dim strFileName As String = cmbConnectScript.Text.Trim
             If strFileName = "" Then
                 Log("*** Error.  No packet script was selected." & vbCr)
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             End If
             Dim strPath As String = strScriptsDirectory & strFileName & ".txt"
@@ -341,6 +343,8 @@ Public Class PacketP2PSession : Implements Session
                 strScriptText = System.IO.File.ReadAllText(strPath)
             Catch
                 Log("*** Error.  Unable to open packet script: " & strPath & vbCr)
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             End Try
 
@@ -366,9 +370,13 @@ Public Class PacketP2PSession : Implements Session
             '   Must have an even number of lines
             If intConnectLines < 2 Then
                 Log("*** Error: Connection script is less than 2 lines long." & vbCr)
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             ElseIf intConnectLines Mod 2 <> 0 Then
                 Log("*** Error: There are an odd number of lines in script.  Scripts must have matching Connect/Response lines." & vbCr)
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             End If
 
@@ -421,6 +429,8 @@ Public Class PacketP2PSession : Implements Session
                 strRelayTwo = ""
                 lstUserScriptAbortWords = New List(Of String)
                 If Not objB2Protocol Is Nothing Then objB2Protocol.SetCurrentDownloadServer("")
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             End If
 
@@ -916,8 +926,11 @@ Public Class PacketP2PSession : Implements Session
         intTNCProcessId = objINIFile.GetInteger("Packet TNC", "KISS Modem Process Id", -1)
         If intTNCProcessId <> -1 Then
             Try
-                Process.GetProcessById(intTNCProcessId).Kill()
-                Threading.Thread.Sleep(500)
+                Dim objOldModem As Process = Process.GetProcessById(intTNCProcessId)
+                If objOldModem.ProcessName = Path.GetFileNameWithoutExtension(strKISSmodem.Trim().Trim(""""c)) Then
+                    objOldModem.Kill()
+                    Threading.Thread.Sleep(500)
+                End If
             Catch
             End Try
             intTNCProcessId = -1
@@ -1072,6 +1085,7 @@ nocheck:
                     txtPacketSession.Clear()
                     txtPacketSession.Text = strStatus & vbCrLf
                 End If
+                mnuChannelSelection.Enabled = False
                 mnuBaud.Enabled = mnuChannelSelection.Enabled
                 mnuStart.Enabled = False
                 mnuStop.Enabled = True
@@ -1227,12 +1241,11 @@ nocheck:
         strPath = strScriptsDirectory & objScriptEditor.strScriptName.Trim & ".txt"
 
         Try
-            System.IO.File.Delete(strOldPath)
-        Catch
-        End Try
-
-        Try
             System.IO.File.WriteAllText(strPath, strScript)
+            Try
+                If Not strPath = strOldPath Then System.IO.File.Delete(strOldPath)
+            Catch
+            End Try
             objINIFile.WriteString(CallsignAndQualifier, "Last P2P Connection Script", objScriptEditor.strScriptName.Trim)
         Catch ex As Exception
             MessageBox.Show("Error writing script to " & strPath)
