@@ -432,7 +432,7 @@ Public Class PacketP2PSession
         Dim strLine As String = strCallsign & "|" & strRelayOne & "|" & strRelayTwo & "|" & Globals.intPacketAirDataRate.ToString() & "|" & intVHFFrequency.ToString & vbCrLf
 
         ' Find out if already in the file
-        If strDataIn.IndexOf(strLine) = -1 Then
+        If (vbCrLf & strDataIn).IndexOf(vbCrLf & strLine) = -1 Then
             ' Add new station to end of data file
             strDataIn = strDataIn & strLine
             ' Duplicates are detected by searching for the whole line, including its CRLF. For
@@ -702,6 +702,8 @@ Public Class PacketP2PSession
             ' call is placed.
             If strScriptFileName = "" Then
                 Log("*** Error.  No packet script was selected." & vbCr)
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             End If
 
@@ -715,6 +717,8 @@ Public Class PacketP2PSession
                 strScriptIn = File.ReadAllText(strScriptFileName)
             Catch
                 Log("*** Error.  Unable to open packet script: " & strScriptFileName & vbCr)
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             End Try
 
@@ -744,10 +748,14 @@ Public Class PacketP2PSession
             ' 1 are rejected before anything is sent.
             If intMaxScriptLines < 2 Then
                 Log("*** Error: Connection script is less than 2 lines long." & vbCr)
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             End If
             If intMaxScriptLines Mod 2 <> 0 Then
                 Log("*** Error: There is an odd number of lines in the script.  Scripts must have matching Connect/Response lines." & vbCr)
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
                 Exit Sub
             End If
             ' Leading lines for which CheckScriptCommand returns True are logged with 1-based
@@ -805,6 +813,9 @@ Public Class PacketP2PSession
                 strRelayTwo = ""
                 lstUserScriptAbortWords = New List(Of String)                       ' Init empty connection-retry keyword list
                 If objB2Protocol IsNot Nothing Then objB2Protocol.SetCurrentDownloadServer("")
+                blnCalling = False
+                intAutoConnectCount = intAutoConnectInitCount
+                Exit Sub
             End If
 
         Else
@@ -1443,12 +1454,16 @@ Public Class PacketP2PSession
 
         ' Check to see if modem is running.  If so shut it down and close it so we can run it.
         intTNCProcessId = objINIFile.GetInteger("Packet TNC", "KISS Modem Process Id", -1)
-        ' A modem id saved by an earlier run is killed, followed by a 500 ms wait, and the saved
-        ' id is cleared and flushed so the new launch starts from a known state.
+        ' A modem id saved by an earlier run is killed if it still runs the modem program, followed
+        ' by a 500 ms wait, and the saved id is cleared and flushed so the new launch starts from a
+        ' known state.
         If intTNCProcessId <> -1 Then
             Try
-                System.Diagnostics.Process.GetProcessById(intTNCProcessId).Kill()
-                System.Threading.Thread.Sleep(500)
+                Dim objOldModem As Process = System.Diagnostics.Process.GetProcessById(intTNCProcessId)
+                If objOldModem.ProcessName = Path.GetFileNameWithoutExtension(strKISSmodem.Trim().Trim(""""c)) Then
+                    objOldModem.Kill()
+                    System.Threading.Thread.Sleep(500)
+                End If
             Catch
             End Try
             intTNCProcessId = -1
@@ -1699,8 +1714,9 @@ Public Class PacketP2PSession
                     txtPacketSession.Clear()
                     txtPacketSession.Text = strEvent & vbCrLf
                 End If
-                ' For our own call, Baud stays disabled as DoStart left it; for an incoming call
-                ' it follows channel selection.
+                ' Channel selection and Baud stay disabled for the length of the connection,
+                ' whether we placed the call or the remote station did.
+                mnuChannelSelection.Enabled = False
                 mnuBaud.Enabled = mnuChannelSelection.Enabled
                 mnuStart.Enabled = False
                 mnuStop.Enabled = True
@@ -1954,15 +1970,15 @@ Public Class PacketP2PSession
                 Dim strFileName As String = fconEdit.strScriptName.Trim
                 If strFileName.StartsWith("/") Or strFileName.StartsWith("\") Then strFileName = strFileName.Substring(1)
                 strScriptFileName = strScriptsDirectory & strFileName & ".txt"
-                ' The old file is deleted first so a renamed script replaces it. When the name is
-                ' unchanged, the same path is written again below.
-                Try
-                    ' Try to remove the old script file, if it fails, so what!
-                    File.Delete(strOldFileName)
-                Catch
-                End Try
+                ' The old file is deleted only after the new one is written, so a renamed script
+                ' replaces it and a failed write keeps it. An unchanged name is written again.
                 Try
                     File.WriteAllText(strScriptFileName, fconEdit.txtScript.Text.Trim)
+                    Try
+                        ' Try to remove the old script file, if it fails, so what!
+                        If Not strScriptFileName = strOldFileName Then File.Delete(strOldFileName)
+                    Catch
+                    End Try
                     ' Remembering the new name makes LoadScriptList preselect it.
                     objINIFile.WriteString(CallsignAndQualifier(), "Last P2P Connection Script", strFileName)
                 Catch
