@@ -49,6 +49,7 @@ Public Class PacketSCSTracker
     Public Function Open(strSerialPort As String, intSerialBaud As Integer) As Boolean Implements IPacketTNC.Open
 
         blnConnected = False
+        blnCloseMe = False
 
         'Attempt to open serial port
         If objSerialPort IsNot Nothing Then
@@ -140,6 +141,7 @@ Public Class PacketSCSTracker
     Public Sub Close() Implements IPacketTNC.Close
 
         If tmrPoll IsNot Nothing Then tmrPoll.Stop()
+        queTNCCommands.Clear()
 
         'Kill Host Mode
         HostCommand(DATA, CMD, "JHOST0")
@@ -195,9 +197,11 @@ Public Class PacketSCSTracker
         If intReceived > 0 Then
             Dim bytTemp(intReceived - 1) As Byte
             objSerialPort.Read(bytTemp, 0, intReceived)
-            For Each bytTempByte In bytTemp
-                lstTNCFrame.Add(bytTempByte)
-            Next
+            SyncLock lstTNCFrame
+                For Each bytTempByte In bytTemp
+                    lstTNCFrame.Add(bytTempByte)
+                Next
+            End SyncLock
             intBytesReceived += intReceived
         End If
 
@@ -289,6 +293,7 @@ Public Class PacketSCSTracker
 
                 'Send the command
 
+                SyncLock lstTNCFrame
                 lstTNCFrame.Clear()
                 ' The reply collector is seeded with one byte before anything arrives. For a
                 ' single-character command this is that character, so the reply handler can tell
@@ -299,6 +304,7 @@ Public Class PacketSCSTracker
                 Else
                     lstTNCFrame.Add(DATA)
                 End If
+                End SyncLock
                 Try
                     objSerialPort.Write(bytCommand, 0, bytCommand.Length)
                 Catch
@@ -311,6 +317,7 @@ Public Class PacketSCSTracker
                 Dim dtmWait As DateTime = Now.AddSeconds(5)
                 While dtmWait >= Now
                     Threading.Thread.Sleep(10)
+                    SyncLock lstTNCFrame
                     If lstTNCFrame.Count > 2 Then
                         Select Case lstTNCFrame(2)
                             ' A code of 0 means success with no text, so no frame is kept for
@@ -343,6 +350,7 @@ Public Class PacketSCSTracker
                                 End If
                         End Select
                     End If
+                    End SyncLock
                 End While
 
                 If bytFrame IsNot Nothing Then
@@ -449,9 +457,11 @@ Public Class PacketSCSTracker
 
     Private Sub OnPoll(s As Object, e As ElapsedEventArgs) Handles tmrPoll.Elapsed
 
+        If queTNCCommands.Count > 0 Then Exit Sub
+
         HostCommand(CMD, CMD, "G")                          'Get outstanding and retries status
 
-        ' Static, so the count survives across timer ticks. "G" is queued on every tick, while
+        ' Static, so the count survives across timer ticks. "G" is queued on every tick that finds no commands waiting, while
         ' sending data and queuing "L" happen on every second tick after the first two. With the
         ' 200 ms timer that is about every 400 ms.
         Static intPick As Integer
