@@ -81,6 +81,8 @@ Public Class PacketSCSTracker
     Public Function Open(strSerialPort As String, intSerialBaud As Integer) As Boolean Implements IPacketTNC.Open
 
         blnConnected = False
+        blnCloseMe = False
+        Interlocked.Exchange(intPollTimerClosing, 0)
 
         If Not objSerialPort Is Nothing Then
             If objSerialPort.IsOpen Then
@@ -230,7 +232,10 @@ Public Class PacketSCSTracker
             pollTimer.Dispose()
         End If
 
-        ' Channel 0, type 1, so the modem receives JHOST0 as a host command frame.
+        ' Commands still waiting are dropped, so JHOST0 and the port cleanup are not held up by
+        ' their five-second waits. Channel 0, type 1, so the modem receives JHOST0 as a host
+        ' command frame.
+        queTNCCommands.Clear()
         HostCommand(0, 1, "JHOST0")
         Thread.Sleep(100)
 
@@ -566,10 +571,8 @@ Public Class PacketSCSTracker
                                 If Not TryEnqueueBoundedP2PInput(queDataReceived, bytData) Then
                                     EventsLog("*** SCS Tracker input queue limit exceeded. Disconnecting.", True)
                                     Disconnect(True)
-                                    ' Returns directly from the thread, so the port cleanup after
-                                    ' the loop and the clearing of blnHostThreadRunning are not
-                                    ' reached on this path.
-                                    Exit Sub
+                                    ' The thread keeps running, so the queued disconnect commands
+                                    ' are written and the port cleanup after the loop still runs.
                                 End If
 
                         End Select
@@ -614,14 +617,18 @@ Public Class PacketSCSTracker
     End Sub
 
     ''' <summary>
-    ''' Runs on a timer thread every 200 ms and queues a "G" poll on every tick. The static counter
-    ''' lets data and the "L" status request go out on the third tick and then on every second tick:
-    ''' the counter runs 0 to 1 to 2, resets, and does the work.
+    ''' Runs on a timer thread every 200 ms and queues a "G" poll on every tick that finds no
+    ''' commands waiting. The static counter lets data and the "L" status request go out on the
+    ''' third such tick and then on every second one: the counter runs 0 to 1 to 2, resets, and
+    ''' does the work.
     ''' </summary>
     Private Sub OnPoll(s As Object, e As Timers.ElapsedEventArgs) Handles tmrPoll.Elapsed
 
         SyncLock objPollTimerLock
             If Interlocked.CompareExchange(intPollTimerClosing, 0, 0) <> 0 Then Exit Sub
+            ' A tick that finds commands still waiting queues nothing, so a slow modem does not
+            ' make the queue grow.
+            If queTNCCommands.Count > 0 Then Exit Sub
             HostCommand(CMD, 1, "G")
             If Interlocked.CompareExchange(intPollTimerClosing, 0, 0) <> 0 Then Exit Sub
 
