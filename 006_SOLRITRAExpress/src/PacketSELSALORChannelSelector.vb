@@ -133,6 +133,7 @@ REPEAT:
         If ValidateGridSquare(arrChannel(1)) <> "" Then GoTo REPEAT
 
         ' Confirm the provided frequency and wide/narrow values
+        intWideNarrow = 0
         If Not Integer.TryParse(arrChannel(2), intFrequency) OrElse (arrChannel(4) <> "" AndAlso Not Integer.TryParse(arrChannel(4), intWideNarrow)) Then
             ' Only numeric parse failures are logged as errors before the record is skipped.
             Exceptions("Invalid SOLRITRA VHF channel record: " & strChannelRecord, True)
