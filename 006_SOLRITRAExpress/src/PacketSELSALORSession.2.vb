@@ -309,14 +309,16 @@ Public Class PacketSELSALORSession
     End Sub
 
     Public Sub LoadKISSmodemProgram()
-        ' A process id left in the INI file from an earlier session is killed first, and the
-        ' half-second pause gives it time to exit before a new modem starts.
+        ' A process id left in the INI file from an earlier session is killed first if it still runs
+        ' the modem program, and the half-second pause gives it time to exit before a new modem starts.
         intTNCProcessId = Globals.objINIFile.GetInteger("Packet TNC", "KISS Modem Process Id", -1)
         If intTNCProcessId <> -1 Then
             Try
                 Dim objProc As Process = Process.GetProcessById(intTNCProcessId)
-                objProc.Kill()
-                System.Threading.Thread.Sleep(500)
+                If objProc.ProcessName = System.IO.Path.GetFileNameWithoutExtension(Globals.strKISSmodem.Trim().Trim(""""c)) Then
+                    objProc.Kill()
+                    System.Threading.Thread.Sleep(500)
+                End If
             Catch ex As Exception
                 ' It's likely that the user has closed the app. Just go through the motions.
             End Try
@@ -660,12 +662,12 @@ Public Class PacketSELSALORSession
             If mnuBaud.Text.StartsWith("1200") And Not objChannel.Baud = "1200" Then
                 Globals.intPacketAirDataRate = CInt(objChannel.Baud)
                 Globals.objINIFile.WriteInteger("Packet TNC", "Air Data Rate", Globals.intPacketAirDataRate)
-                mnuBaud.Text = "1200 Baud"
+                mnuBaud.Text = Globals.intPacketAirDataRate.ToString & " Baud"
                 Globals.RestartSession(True)
             ElseIf mnuBaud.Text.StartsWith("9600") And Not objChannel.Baud = "9600" Then
                 Globals.intPacketAirDataRate = CInt(objChannel.Baud)
                 Globals.objINIFile.WriteInteger("Packet TNC", "Air Data Rate", Globals.intPacketAirDataRate)
-                mnuBaud.Text = "9600 Baud"
+                mnuBaud.Text = Globals.intPacketAirDataRate.ToString & " Baud"
                 Globals.RestartSession(True)
             End If
             lblStatus.Text = Globals.strPacketSessionStatus
@@ -855,6 +857,7 @@ Public Class PacketSELSALORSession
                     If Not objB2Protocol Is Nothing Then objB2Protocol.SetCurrentDownloadServer("")
                     Globals.intConnectScriptLines = 0
                     Globals.intConnectScriptPtr = -1
+                    Exit Sub
                 End If
             End If
 
@@ -1309,12 +1312,12 @@ Public Class PacketSELSALORSession
                 strScript = objDlg.txtScript.Text.Trim()
                 strTarget = strScriptsDirectory & objDlg.strScriptName.Trim() & ".txt"
                 Try
-                    System.IO.File.Delete(strPathOriginal)
-                Catch
-
-                End Try
-                Try
                     System.IO.File.WriteAllText(strTarget, strScript)
+                    Try
+                        If Not strTarget = strPathOriginal Then System.IO.File.Delete(strPathOriginal)
+                    Catch
+
+                    End Try
                     Globals.objINIFile.WriteString(Globals.CallsignAndQualifier(), "Last SELSALOR Connection Script", objDlg.strScriptName.Trim())
 
                 Catch ex As Exception
