@@ -150,6 +150,7 @@ Public Class PacketSession
 
 			Catch
 				Exceptions("[PacketSession.mnuStart_Click] " & Err.Description)
+				Exit Sub
 			End Try
 
 			If txtRelayOne.Text = "" Then
@@ -192,11 +193,12 @@ Public Class PacketSession
 
 			Catch
 				Exceptions("[PacketSession.mnuStart_Click] " & Err.Description)
+				Exit Sub
 			End Try
 
 		End If
 
-		' This is reached even when Connect raised an error. The error is only logged.
+		' This is reached only when Connect raised no error.
 		mnuStart.Enabled = False
 		mnuStop.Enabled = True
 
