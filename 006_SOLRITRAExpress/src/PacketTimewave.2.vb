@@ -96,11 +96,11 @@ Public Class PacketTimewave
         ' If only relay two is given, no branch matches and no connect command is queued, so the
         ' wait below simply times out.
         If strRelayOne = "" And strRelayTwo = "" Then
-            HostCommand("CO" & strRemoteCallsign)
+            HostCommand("CO" & Me.strRemoteCallsign)
         ElseIf strRelayOne <> "" And strRelayTwo = "" Then
-            HostCommand("CO" & strRemoteCallsign & " VIA " & strRelayOne)
+            HostCommand("CO" & Me.strRemoteCallsign & " VIA " & strRelayOne)
         ElseIf strRelayOne <> "" And strRelayTwo <> "" Then
-            HostCommand("CO" & strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
+            HostCommand("CO" & Me.strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
         End If
         ' HostCommand only stores the text. PollOutgoing writes it on a later tick, so the reply
         ' must be awaited here.
@@ -160,7 +160,10 @@ Public Class PacketTimewave
             objSerial.DtrEnable = True
             ' Up to five attempts, 90 ms apart.
             For intRetry = 1 To 5
-                objSerial.Open()
+                Try
+                    objSerial.Open()
+                Catch When intRetry < 5
+                End Try
                 If objSerial.IsOpen Then Exit For
                 Thread.Sleep(90)
             Next
@@ -206,6 +209,7 @@ Public Class PacketTimewave
         End If
         If Not blnHostMode Then
             Exceptions("[PacketTimewave.Open] " & strPacketTNCType & "/" & strPacketTNCModel & " failed to enter host mode. Response to HO cmd: " & strResponse, True)
+            Close()
             Return False
         End If
 
@@ -372,7 +376,9 @@ Public Class PacketTimewave
             queDataBlockOut.Clear()
         End If
 
-        ProcessDataReceivedQueue()
+        SyncLock objPollOutgoingLock
+            ProcessDataReceivedQueue()
+        End SyncLock
 
         PollOutgoing()
 
@@ -574,6 +580,7 @@ Public Class PacketTimewave
                 Dim bytDataBlock = RemoveFrame(bytHostFrame, intHostFrameUpperBound, 3)
                 intReceived += bytDataBlock.Length
                 queDataBlocksReceived.Enqueue(bytDataBlock)
+                RaiseEvent BytesReceived(intReceived)
 
             Case Port2Report
                 ProcessConnectionReports(GetString(bytHostFrame, 3, intHostFrameUpperBound - 1))
