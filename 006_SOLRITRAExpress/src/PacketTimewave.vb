@@ -182,7 +182,7 @@ Public Class PacketTimewave
     ''' <summary>
     ''' Builds one CO host command with zero, one or two relays joined by VIA and a comma, then
     ''' blocks up to five seconds for a response starting with "CO" or equal to "OK". The callsign
-    ''' field loses any "-0", so "N0CALL-0" is stored as "N0CALL".
+    ''' loses any "-0", so "N0CALL-0" is stored and called as "N0CALL".
     ''' </summary>
     Public Sub Connect(strRemoteCallsign As String, Optional strRelayOne As String = "", Optional strRelayTwo As String = "", Optional strConnectionType As String = "Direct") Implements IPacketTNC.Connect
 
@@ -191,11 +191,11 @@ Public Class PacketTimewave
         Me.strRemoteCallsign = strRemoteCallsign.Replace("-0", "")
 
         If strRelayOne = "" And strRelayTwo = "" Then
-            HostCommand("CO" & strRemoteCallsign)
+            HostCommand("CO" & Me.strRemoteCallsign)
         ElseIf strRelayOne <> "" And strRelayTwo = "" Then
-            HostCommand("CO" & strRemoteCallsign & " VIA " & strRelayOne)
+            HostCommand("CO" & Me.strRemoteCallsign & " VIA " & strRelayOne)
         ElseIf strRelayOne <> "" And strRelayTwo <> "" Then
-            HostCommand("CO" & strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
+            HostCommand("CO" & Me.strRemoteCallsign & " VIA " & strRelayOne & ", " & strRelayTwo)
         End If
 
         ' The command is only queued. OnPoll writes it on its next tick, and
@@ -272,12 +272,15 @@ Public Class PacketTimewave
             objSerial.Handshake = Handshake.None
             objSerial.RtsEnable = True
             objSerial.DtrEnable = True
-            ' SerialPort.Open throws when the port cannot be opened, so a failure normally ends in
-            ' the Catch below rather than another pass of this loop.
+            ' SerialPort.Open throws when the port cannot be opened; the first four failures are
+            ' retried, and the fifth ends in the Catch below.
             For intTries As Integer = 1 To 5
                 RecordSerialPortDiagnostic("PK", strPacketTNCSerialPort, "?")
-                objSerial.Open()
-                RecordSerialPortDiagnostic("PK", strPacketTNCSerialPort, "+")
+                Try
+                    objSerial.Open()
+                    RecordSerialPortDiagnostic("PK", strPacketTNCSerialPort, "+")
+                Catch When intTries < 5
+                End Try
                 If objSerial.IsOpen Then Exit For
                 Thread.Sleep(90)
             Next
@@ -340,6 +343,7 @@ Public Class PacketTimewave
         End If
         If Not blnHostMode Then
             Exceptions("[PacketTimewave.Open] " & strPacketTNCType & "/" & strPacketTNCModel & " failed to enter host mode. Response to HO cmd: " & strResponse, True)
+            Close()
             Return False
         End If
         queTNCEvents.Enqueue("*** " & strPacketTNCModel & " TNC opened" & vbCr)
@@ -544,7 +548,9 @@ Public Class PacketTimewave
 
         ' Mono raises no DataReceived event for a serial port; there the port is read on this tick.
         If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso objSerial IsNot Nothing AndAlso objSerial.IsOpen AndAlso objSerial.BytesToRead > 0 Then DataReceivedEvent(objSerial, Nothing)
-        ProcessDataReceivedQueue()
+        SyncLock objPollOutgoingLock
+            ProcessDataReceivedQueue()
+        End SyncLock
         PollOutgoing()
 
     End Sub
@@ -703,7 +709,7 @@ Public Class PacketTimewave
                         ' So for the frame SOH 30 41 42 ETB the bound is 4 and the payload spans
                         ' indexes 2 to 3.
                         bytHostFrame(intHostFrameUpperBound) = bytValue
-                        ProcessReceivedFrame(bytHostFrame, intHostFrameUpperBound)
+                        If intHostFrameUpperBound <> 0 Then ProcessReceivedFrame(bytHostFrame, intHostFrameUpperBound)
                         intHostFrameUpperBound = 0
                     Else
                         blnDataLinkEscape = False
@@ -767,7 +773,7 @@ AnotherCharacter:
             intReceived += bytData.Length
             If Not TryEnqueueBoundedP2PInput(queDataBlocksReceived, bytData) Then
                 EventsLog("*** Timewave packet input queue limit exceeded. Disconnecting.", True)
-                Disconnect(True)
+                HostCommand("DI")
                 Exit Sub
             End If
             RaiseEvent BytesReceived(intReceived)
@@ -785,9 +791,10 @@ AnotherCharacter:
             intReceived += bytData.Length
             If Not TryEnqueueBoundedP2PInput(queDataBlocksReceived, bytData) Then
                 EventsLog("*** Timewave packet input queue limit exceeded. Disconnecting.", True)
-                Disconnect(True)
+                HostCommand("DI")
                 Exit Sub
             End If
+            RaiseEvent BytesReceived(intReceived)
         Case &H5E
             ProcessConnectionReports(GetString(bytHostFrame, 3, intHostFrameUpperBound - 1))
         Case &H4E
