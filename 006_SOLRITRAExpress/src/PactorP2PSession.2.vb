@@ -231,7 +231,7 @@ Public Class PactorP2PSession
                     ' followed by CRLF. An exact match of the whole line is skipped as a
                     ' duplicate.
                     Dim strThisLine As String = strCallsign & "|" & ConvertDoubleToString(dblFrequency, "0.000") & vbCrLf
-                    If strStationsP2P.IndexOf(strThisLine) = -1 Then
+                    If (vbCrLf & strStationsP2P).IndexOf(vbCrLf & strThisLine) = -1 Then
                         strStationsP2P &= strThisLine
                         Try
                             ' The whole file is rewritten. A write failure is reported in a
@@ -932,7 +932,7 @@ Public Class PactorP2PSession
         If KHzToHz(strFieldFrequency) >= 1800000 And KHzToHz(strFieldFrequency) < 450000000 Then
             ' Dial is center minus the radio offset, in kHz. With an offset of 1500 Hz, center
             ' 14101.500 gives dial 14100.000.
-            txtDialFrequency.Text = Format((KHzToHz(strFieldFrequency) / 1000) - (objRadio.GetOffset / 1000), "0.000")
+            If objRadio IsNot Nothing Then txtDialFrequency.Text = Format((KHzToHz(strFieldFrequency) / 1000) - (objRadio.GetOffset / 1000), "0.000")
 
             If objB2Protocol IsNot Nothing Then objB2Protocol.SetFrequency(txtCenterFrequency.Text)
             If objRadio IsNot Nothing Then objRadio.SetFrequency(KHzToHz(strFieldFrequency), "", True)
@@ -1189,9 +1189,9 @@ Public Class PactorP2PSession
             Dim Result As MsgBoxResult = MessageBox.Show("Add " & StripPathQuality(strEntry) & " to favorites?", "Confirm adding favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
             If Result = MsgBoxResult.Ok Then    'Insert the entry if ok
                 cmbFavoriteChannels.Items.Insert(0, strEntry)
+                cmbFavoriteChannels.Text = strEntry
+                Call StoreFavoriteChannelList()
             End If
-            cmbFavoriteChannels.Text = strEntry
-            Call StoreFavoriteChannelList()
         Else
             MessageBox.Show("You already have an entry for this channel in your favorites list")
         End If
@@ -1243,7 +1243,7 @@ Public Class PactorP2PSession
             ' Setting the center field also runs txtCenterFrequency_TextChanged, which tunes the
             ' radio as well.
             txtCenterFrequency.Text = strFrequency
-            txtDialFrequency.Text = Format(ConvertStringToDouble(txtCenterFrequency.Text, "PactorP2P 4") - (objRadio.GetOffset() / 1000), "0.000")
+            If objRadio IsNot Nothing Then txtDialFrequency.Text = Format(ConvertStringToDouble(txtCenterFrequency.Text, "PactorP2P 4") - (objRadio.GetOffset() / 1000), "0.000")
             txtBearing.Text = LookupChannelBearing(strCallsign)
             txtRange.Text = LookupChannelDistance(strCallsign)
 
