@@ -364,7 +364,7 @@ Public Class PactorP2PSession
                 strLine = strCallsign & "|" & strFrequency & vbCrLf
 
                 ' If our callsign and frequency are already there, don't add them again
-                If strPeerStations.IndexOf(strLine) <> -1 Then Exit Sub
+                If (vbCrLf & strPeerStations).IndexOf(vbCrLf & strLine) <> -1 Then Exit Sub
 
                 ' Update the peer stations string and write it back to the peer stations file
                 strPeerStations = strPeerStations & strLine
@@ -454,6 +454,7 @@ Public Class PactorP2PSession
         If blnFormClosing Then Exit Sub
         Dim objChannelSelector As New P2PChannelSelector
         objChannelSelector.ShowDialog()
+        objChannelSelector.Dispose()
 
     End Sub
 
@@ -1661,6 +1662,7 @@ LaunchSession:
             ' Hanle changes in busy state
 
             Static enmLastBusyState As BusyState
+            If lblDirection.Text <> "Disconnected" Then enmLastBusyState = CType(-1, BusyState)
 
             ' Occupancy is only shown while disconnected, because the same labels show link level
             ' and rate during a link.
@@ -1841,7 +1843,7 @@ LaunchSession:
     ''' <summary>
     ''' Builds an entry from the callsign, center frequency, current level and looked-up path
     ''' quality. A duplicate only gets a message. Otherwise the user is asked, a confirmed entry is
-    ''' inserted first, and the entry is shown and the list saved whatever the answer.
+    ''' inserted first, shown and saved.
     ''' </summary>
     Private Sub btnAddToFavorites_Click(sender As Object, e As EventArgs) Handles btnAddToFavorites.Click
         ' Add this station to our favorites list
@@ -1865,9 +1867,9 @@ LaunchSession:
                                    MessageBoxButtons.OKCancel,
                                    MessageBoxIcon.Question) = DialogResult.OK Then
                     cmbFavoriteChannels.Items.Insert(0, strFavorite)
+                    cmbFavoriteChannels.Text = strFavorite
+                    StoreFavoriteChannelList()
                 End If
-                cmbFavoriteChannels.Text = strFavorite
-                StoreFavoriteChannelList()
             Else
                 MessageBox.Show("You already have an entry for this channel in your favorites list")
             End If
