@@ -89,6 +89,7 @@ Public Class PactorSCS
     Private strTNCCallsign As String = Globals.strMyCallsign
     Private sbdResponse As New System.Text.StringBuilder
     Private bytLastLinkStatusByte As Byte = 255
+    Private objFrameLock As New Object
 
     Public Sub New(blnPeerToPeer As Boolean)
         Me.blnPeerToPeer = blnPeerToPeer
@@ -358,7 +359,7 @@ Public Class PactorSCS
                         intFrameOffset += 1
 
                     Case 5
-                        If blnExtendedLength = True And bytValue = 0 Then
+                        If blnExtendedLength = True And intFrameLength = 0 And bytValue = 0 Then
                             intFrameLength = intFrameOffset + 2
                         End If
 
@@ -590,13 +591,15 @@ Public Class PactorSCS
                 bytCommand(i) = Asc(strCommand(i - 5))
             Next i
 
-            queCommands.Enqueue(bytCommand)
+            SyncLock objFrameLock
+                queCommands.Enqueue(bytCommand)
+            End SyncLock
             Exit Sub
         End If
 
         Globals.DebugLog("[CommandImmediate] " & Err.Description)
         strErrorDescription = "[CommandImmediate] " & Err.Description
-        NewReadyState(ReadyState.Failed, "OK")
+        NewReadyState(ReadyState.Failed, "[CommandImmediate] " & Err.Description)
     End Sub
 
     Public Sub Connect(strCallsign As String) Implements IPactorTNC.Connect
@@ -755,7 +758,7 @@ Public Class PactorSCS
         Try
             If strCallsign = "" Then strCallsign = Globals.strMyCallsign
             SendText("ST 0" & vbCr)
-            SendText("MYCALL " & strCallsign)
+            SendText("MYCALL " & strCallsign & vbCr)
         Catch
         End Try
     End Sub
@@ -1620,6 +1623,8 @@ Public Class PactorSCS
         Static blnToggle As Boolean = True
         Static blnSendNextFrameInProgress As Boolean = False
 
+        SyncLock objFrameLock
+
         If enmReadyState = ReadyState.Failed Then
             Globals.DebugLog("[SendNextFrame] ReadyState.Failed")
             Return False
@@ -1755,6 +1760,7 @@ Public Class PactorSCS
             ' unacknowledged one.
             Return False
         End If
+        End SyncLock
     End Function
 
     Public Sub SendRadioCommand(bytCommand() As Byte) Implements IPactorTNC.SendRadioCommand
