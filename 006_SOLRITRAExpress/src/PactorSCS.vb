@@ -235,7 +235,9 @@ Public Class PactorSCS
     Public Sub Abort() Implements IPactorTNC.Abort
         DebugLog("Abort called.  HostMode = " & blnHostMode.ToString)
         If blnHostMode Then
-            queCommands.Clear()
+            SyncLock queCommands
+                queCommands.Clear()
+            End SyncLock
             DebugLog("Send abort command #DD to modem")
             CommandImmediate("#DD", 31)
             SendNextFrame()
@@ -516,7 +518,7 @@ Public Class PactorSCS
                 Case 4 ' #LN
                     bytFrame(intFrameIndex) = byt
                     If blnFrameLengthSet Then
-                        If byt = 0 Then
+                        If byt = 0 And intFrameUpperBound = 0 Then
                             intFrameUpperBound = intFrameIndex + 2
                         End If
                     Else
@@ -528,7 +530,7 @@ Public Class PactorSCS
                 ' frame sent is repeated. Either way the next byte starts a new frame.
                 Case 5
                     If blnFrameLengthSet = True Then
-                        If byt = 0 Then intFrameUpperBound = intFrameIndex + 2
+                        If byt = 0 And intFrameUpperBound = 0 Then intFrameUpperBound = intFrameIndex + 2
                     End If
                     bytFrame(intFrameIndex) = byt
                     If intFrameIndex >= intFrameUpperBound And intFrameUpperBound <> 0 Then
@@ -793,11 +795,13 @@ Public Class PactorSCS
             For intChPtr As Integer = 5 To bytPendingFrame(4) + 5
                 bytPendingFrame(intChPtr) = CByte(Asc(strCommand.Chars(intChPtr - 5)))
             Next
-            queCommands.Enqueue(bytPendingFrame)
+            SyncLock queCommands
+                queCommands.Enqueue(bytPendingFrame)
+            End SyncLock
         Else
             DebugLog("[CommandImmediate] " & Err.Description)
             strErrorDescription = "[CommandImmediate] " & Err.Description
-            NewReadyState(ReadyState.Failed)
+            NewReadyState(ReadyState.Failed, strErrorDescription)
         End If
     End Sub
 
@@ -2055,7 +2059,9 @@ Public Class PactorSCS
                 ' Frames on the command queue always go first; outbound frames are taken only
                 ' when it is empty.
                 If queCommands.Count > 0 Then
-                    bytPendingFrame = queCommands.Dequeue()
+                    SyncLock queCommands
+                        bytPendingFrame = If(queCommands.Count > 0, queCommands.Dequeue(), Nothing)
+                    End SyncLock
                     If bytPendingFrame Is Nothing Then
                         blnFrameBusy = False
                         DebugLog("[SendNextFrame] Output queue count > 0 but no pending frame")
@@ -2142,6 +2148,7 @@ Public Class PactorSCS
         Else
             DebugLog("[SendNextFrame E] No PTC host mode frame acknowledged after 10 repeats")
             NewReadyState(ReadyState.Failed, "[SendNextFrame E] No PTC host mode frame acknowledged after 10 repeats")
+            blnFrameBusy = False
             Return False
         End If
         blnFrameBusy = False
@@ -2213,7 +2220,9 @@ Public Class PactorSCS
 
         'ENTER EXTENDED HOST MODE
         blnHostMode = True
-        queCommands.Enqueue(bytPollCommand)
+        SyncLock queCommands
+            queCommands.Enqueue(bytPollCommand)
+        End SyncLock
         SendNextFrame()
 
     End Function
@@ -2432,7 +2441,7 @@ Public Class PactorSCS
 
                         MessageBox.Show("Invalid response from DR-7800, DR-7400, or DR-9400.  Check modem type",
                                         "Invalid", MessageBoxButtons.OK)
-                        strErrorDescription = "[Startup L] DR-7800 or DR-9400 invalid response to PTCC command"
+                        NewReadyState(ReadyState.Failed, "[Startup L] DR-7800 or DR-9400 invalid response to PTCC command")
                         Return False
                     End If
                     intUnsentThreshold = intP4UnsentThreshold
