@@ -16,7 +16,8 @@ Partial Public Class PactorSELSALORSession
     Private blnConnected As Boolean
     Private blnEnableMenu As Boolean
     ''' <summary>
-    ''' Set to True in OnConnected, after the answering callsign has passed VerifySOLRITRACallsign.
+    ''' Set to True in OnConnected, after the answering callsign has passed VerifySOLRITRACallsign
+    ''' or when the connection is an incoming one while listening.
     ''' </summary>
     Private blnNewConnection As Boolean
     ''' <summary>
@@ -219,11 +220,9 @@ Partial Public Class PactorSELSALORSession
             If stcChannel.Frequency > 1800000 Then
                 txtRemoteCallsign.Text = stcChannel.Callsign
                 txtCenterFrequency.Text = Format((ConvertIntToDouble(stcChannel.Frequency) / 1000), "0.000")
-                ' With no radio object this returns right after filling the callsign and center
-                ' boxes, so dial frequency, bearing, range and tuning are all skipped for this
-                ' channel.
-                If objRadio Is Nothing Then Exit Sub
-                txtDialFrequency.Text = Format((ConvertStringToDouble(txtCenterFrequency.Text, "PactorSELSALOR 1") - objRadio.GetOffset() / 1000), "0.000")
+                ' With no radio object the dial frequency box is left as it was, since the offset
+                ' comes from the radio; the radio is created further down.
+                If objRadio IsNot Nothing Then txtDialFrequency.Text = Format((ConvertStringToDouble(txtCenterFrequency.Text, "PactorSELSALOR 1") - objRadio.GetOffset() / 1000), "0.000")
 
                 txtBearing.Text = LookupChannelBearing(stcChannel.Callsign)
                 txtRange.Text = LookupChannelDistance(stcChannel.Callsign)
@@ -458,7 +457,7 @@ Partial Public Class PactorSELSALORSession
                 ' This applies only to manual calls. When EnableALEscanning(False) returns True
                 ' the radio is retuned to the center frequency, with a 500 ms pause before
                 ' calling.
-                If objRadio.EnableALEscanning(False) Then
+                If objRadio IsNot Nothing AndAlso objRadio.EnableALEscanning(False) Then
                     objRadio.SetFrequency(KHzToHz(txtCenterFrequency.Text), "", True, 0)
                     System.Threading.Thread.Sleep(500)
                 End If
@@ -802,9 +801,9 @@ Partial Public Class PactorSELSALORSession
         intBytesIn = 0
         intBytesOut = 0
         Me.strRemoteCallsign = strRemoteCallsign
-        ' An answer from a station whose base callsign differs from the one requested is reported
-        ' and aborted before any connected state is set or B2Protocol is told.
-        If Not VerifySOLRITRACallsign(strRemoteCallsign) Then
+        ' On an outgoing call, an answer from a station whose base callsign differs from the one
+        ' requested is reported and aborted before any connected state is set or B2Protocol is told.
+        If Not blnListening AndAlso Not VerifySOLRITRACallsign(strRemoteCallsign) Then
             DisplayText("ERROR: Connection was requested to " & txtRemoteCallsign.Text & " but the answering station was " & strRemoteCallsign & ".  Aborting the connection." & vbCrLf)
             Exceptions("Pactor error: Connection was requested to " & txtRemoteCallsign.Text & " but the answering station was " & strRemoteCallsign, True)
             AbortSession()
