@@ -567,9 +567,9 @@ Partial Public Class PactorSELSALORSession
                 ' inserted at the top of the list.
                 If MessageBox.Show("Add " + StripPathQuality(strNewFavorite) + " to favorites?", "Confirm adding favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
                     cmbFavoriteChannels.Items.Insert(0, strNewFavorite)
+                    cmbFavoriteChannels.Text = strNewFavorite
+                    StoreFavoriteChannelList()
                 End If
-                cmbFavoriteChannels.Text = strNewFavorite
-                StoreFavoriteChannelList()
             Else
 
                 MessageBox.Show("You already have an entry for this channel in your favorites list")
@@ -695,8 +695,8 @@ Partial Public Class PactorSELSALORSession
 
     ''' <summary>
     ''' Recomputes the path quality of each favourite. An entry is rewritten only when its quality
-    ''' or normalized level differs, and a rewritten entry is formatted with empty last-time and
-    ''' description fields. A failing entry is logged and shown, and the loop moves on to the next
+    ''' or normalized level differs, and a rewritten entry keeps its last-time and description
+    ''' fields. A failing entry is logged and shown, and the loop moves on to the next
     ''' one.
     ''' </summary>
     Private Sub RecomputeFavoritesPaths()
@@ -724,7 +724,7 @@ Partial Public Class PactorSELSALORSession
                 Dim newPathQual = LookupChannelPathQuality(callsign, odd_frequency)
 
                 If newPathQual <> pathQuality OrElse odd_pactor_level <> normalized_pactor_level Then
-                    cmbFavoriteChannels.Items(c) = FormatFavoriteChannel(callsign, odd_frequency, normalized_pactor_level, newPathQual, "", "")
+                    cmbFavoriteChannels.Items(c) = FormatFavoriteChannel(callsign, odd_frequency, normalized_pactor_level, newPathQual, LastTime, Description)
                 End If
 
             Catch
