@@ -463,11 +463,11 @@ Public Class PactorSession
             End If
 
             '  Update the display on changes to free and busy 
+            ' LastBusyState starts as Unknown (0), so an initial Unknown status changes
+            ' nothing and the designer text "Channel Free" stays until the state first becomes
+            ' Busy or Free.
+            Static LastBusyState As BusyState
             If lblDirection.Text = "Disconnected" Then
-                ' LastBusyState starts as Unknown (0), so an initial Unknown status changes
-                ' nothing and the designer text "Channel Free" stays until the state first becomes
-                ' Busy or Free.
-                Static LastBusyState As BusyState
                 If LastBusyState <> enmBusyState Then
                     LastBusyState = enmBusyState
                     Select Case enmBusyState
@@ -482,6 +482,9 @@ Public Class PactorSession
                             lblBusy.Text = ""
                     End Select
                 End If
+            Else
+                '  The link rate display replaces the busy and free labels, so refresh them after the link ends
+                LastBusyState = CType(-1, BusyState)
             End If
 
             '  Any data received from the SOLRITRA can be found here in the TNC controller
