@@ -111,8 +111,9 @@ Public Class PactorSetup
 
         strPactorTNCType = cmbTNCType.Text
         strPactorSerialPort = cmbTNCSerialPort.Text
-        ' The baud combo accepts typed text, so CInt throws here on a value that is not a number.
-        intPactorSerialBaud = CInt(cmbTNCSerialBaud.Text)
+        ' The baud combo accepts typed text, so a value that is not a number keeps the previous baud.
+        Dim intBaud As Integer
+        If Integer.TryParse(cmbTNCSerialBaud.Text, intBaud) Then intPactorSerialBaud = intBaud
         strPactorIPaddress = txtIPaddress.Text.Trim
         strPactorIPport = txtIPport.Text.Trim
         intPactorFSKLevel = numFSKLevel.Value
