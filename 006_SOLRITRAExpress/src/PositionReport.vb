@@ -725,11 +725,12 @@ Friend Class PositionReport
 
 
             Try
-                dblMinutes = ConvertStringToDouble(strElements(1), "")
-                dblSeconds = ConvertStringToDouble(strElements(2), "")
+                ' CDbl throws on a part that is no number, where ConvertStringToDouble gives 0.
+                dblMinutes = CDbl(strElements(1).Replace(","c, chrDecimalSeparator))
+                dblSeconds = CDbl(strElements(2).Replace(","c, chrDecimalSeparator))
 
             Catch ex As Exception
-
+                Return "*Invalid latitude syntax"
 
             End Try
 
@@ -862,8 +863,9 @@ Friend Class PositionReport
             Dim dblSeconds As Double
 
             Try
-                dblMinutes = ConvertStringToDouble(strElements(1), "")
-                dblSeconds = ConvertStringToDouble(strElements(2), "")
+                ' CDbl throws on a part that is no number, where ConvertStringToDouble gives 0.
+                dblMinutes = CDbl(strElements(1).Replace(","c, chrDecimalSeparator))
+                dblSeconds = CDbl(strElements(2).Replace(","c, chrDecimalSeparator))
 
             Catch ex As Exception
                 Return "*Invalid longitude syntax"
