@@ -27,10 +27,10 @@ Public Class RPRP2PChannelSelector
             Do
                 strLine = objReqReader.ReadLine()
 
-                ' Comparing a String to Nothing with = is also true for an empty line, so a blank
-                ' line ends reading and later entries are not listed.
-                If strLine = Nothing Then Exit Do
-                alist.Add(strLine)          ' Load the array
+                ' Reading ends only at the end of the text; blank lines are skipped so later
+                ' entries are still listed.
+                If strLine Is Nothing Then Exit Do
+                If strLine <> "" Then alist.Add(strLine)          ' Load the array
 
             Loop
 
