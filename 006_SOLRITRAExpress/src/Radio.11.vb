@@ -86,7 +86,7 @@ Partial Public Class Radio
             Else
                 Try
                     If objControlPort IsNot Nothing AndAlso objControlPort.IsOpen Then
-                        objControlPort.Write(bytCommand, 0, bytCommand.Length)
+                        objControlPort.Write(bytCommand, 0, intLength)
                     End If
                 Catch
                     Exceptions("Radio.SendBinaryCommandLength exception: " + Err.Description, True)
