@@ -53,6 +53,8 @@ Partial Public Class Radio
             If MsgBox(strIcomAddress & " is not a valid Icom address. " &
                       "Icom address is set to default of 00. Continue?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 bytMessage(2) = 0
+            Else
+                Return False
             End If
         End Try
 
@@ -85,11 +87,12 @@ Partial Public Class Radio
                 Try
                     For n = 0 To 3     ' Assign frequency to an array
                         ' Each token is parsed as hex, so "50" stores &H50. A missing or
-                        ' unparseable token stops the loop and leaves the remaining entries at 0,
-                        ' and the save is still recorded as successful below.
+                        ' unparseable token stops the loop and the save is not recorded.
                         bytSavedIcomFrequency(n) = CByte("&H" & bytReply(n + 5))
                     Next
                 Catch
+                    RadioLog("Invalid reply received for save frequency")
+                    Return False
                 End Try
             End If
         Else
@@ -105,6 +108,8 @@ Partial Public Class Radio
                         bytSavedIcomFrequency(n) = CByte("&H" & bytReply(n + 5))
                     Next
                 Catch
+                    RadioLog("Invalid reply received for save frequency")
+                    Return False
                 End Try
             End If
         End If
@@ -147,7 +152,7 @@ Partial Public Class Radio
                           "Icom address is set to default of 00. Continue?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     bytMessage(2) = 0
                 Else
-                    ' Unlike ReadFrequency, answering No here abandons the restore.
+                    ' As in ReadFrequency, answering No here abandons the restore.
                     Exit Sub
                 End If
             End Try
@@ -259,8 +264,8 @@ Partial Public Class Radio
         Dim bytReply() = strMuxStateResponse.Split(",")
         ' Tokens 5 and 6 hold the mode and filter. A reply with fewer tokens throws here, with no
         ' Try, and blnSavedOperatingMode stays False.
-        bytInitialIcomMode = Convert.ToByte(bytReply(5))
-        bytInitialIcomFilter = Convert.ToByte(bytReply(6))
+        bytInitialIcomMode = Convert.ToByte(bytReply(5), 16)
+        bytInitialIcomFilter = Convert.ToByte(bytReply(6), 16)
         RadioLog("Initial mode = " & bytReply(5) & ",  Initial filter = " & bytReply(6))
         blnSavedOperatingMode = True
 
