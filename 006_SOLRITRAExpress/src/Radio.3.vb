@@ -617,17 +617,17 @@ Partial Public Class Radio
             chkTTL.Checked = True
         End If
         ' No control port: in a soundcard session, "External" and the serial port names are added
-        ' to the existing PTT items and External is chosen. The control-port settings and TTL are
-        ' disabled and cleared.
+        ' to the existing PTT items when missing and External is chosen. The control-port settings
+        ' and TTL are disabled and cleared.
         If cmbControlPort.Text = "None" Or cmbControlPort.Text = "" Then
             If SoundcardSession() Then
-                cmbPTTPort.Items.Add("External")
+                If Not cmbPTTPort.Items.Contains("External") Then cmbPTTPort.Items.Add("External")
                 If ports.Length > 0 Then
                     cmbPTTBaud.Enabled = True
                     chkPTTDTR.Enabled = True
                     chkPTTRTS.Enabled = True
                     For Each port As String In ports
-                        cmbPTTPort.Items.Add(CleanSerialPort(port))
+                        If Not cmbPTTPort.Items.Contains(CleanSerialPort(port)) Then cmbPTTPort.Items.Add(CleanSerialPort(port))
                     Next
                 Else
                     cmbPTTBaud.Enabled = False
