@@ -151,6 +151,7 @@ Partial Public Class Radio
                         Globals.Exceptions("Radio.OnRadioResponse exception getting Icom marine bytes to read: " & Err.Description, False)
                         intBytes = 0
                     End Try
+                    Dim blnLineEnded As Boolean = False
 
                     For intNth = 1 To intBytes
                         Dim intByte As Integer
@@ -164,20 +165,20 @@ Partial Public Class Radio
                         ' port for the next event. CR and NUL bytes are dropped.
                         If intByte = 10 Then
                             ' End of response detected, time to parse
-
+                            blnLineEnded = True
                             Exit For
                         ElseIf intByte <> 0 And intByte <> 13 Then
                             ' Save this byte
                             strIcomMarineInput &= Convert.ToChar(intByte)
                         End If
                     Next
-                    ' The split runs after every event, even before an LF has arrived, so a
-                    ' partial sentence that already has five fields can be parsed.
+                    ' The split runs after every event, but the sentence is parsed only once its
+                    ' LF has arrived.
                     strFields = strIcomMarineInput.Split(","c)
                     ' Expected layout: $PICOA,x,y,NAME,value*hh. Field 3 names the setting and
                     ' field 4 carries its value. For example, "$PICOA,x,y,RXF,8.123000*hh" stores
                     ' "8.123000" in strSavedIcomMarineRXF.
-                    If strFields.Length >= 5 AndAlso strFields(0) = "$PICOA" Then
+                    If blnLineEnded AndAlso strFields.Length >= 5 AndAlso strFields(0) = "$PICOA" Then
                         Dim strValue As String = strFields(4)
                         Dim intCheck = strValue.IndexOf("*"c)
 
@@ -376,11 +377,11 @@ Partial Public Class Radio
 
                     Try
                         For intNth = 1 To intBytes
-                            ' The test uses the upper bound, so the array's last slot is never
-                            ' filled. Once the buffer is full, the loop keeps going without
+                            ' The test includes the upper bound, so every slot can be filled.
+                            ' Once the buffer is full, the loop keeps going without
                             ' reading, leaving extra bytes in the port. If bytMicomRcv is Nothing,
                             ' the resulting exception is swallowed by the empty outer Catch.
-                            If intMicomRcvIndex < bytMicomRcv.GetUpperBound(0) Then
+                            If intMicomRcvIndex <= bytMicomRcv.GetUpperBound(0) Then
                                 Try
                                     bytMicomRcv(intMicomRcvIndex) = CByte(objControlPort.ReadByte)
                                 Catch
