@@ -384,9 +384,9 @@ Partial Public Class Radio
         ' Select antenna
         If strAntennaSelectionOverride = "" Then
             If strAntennaSelection = "Internal 1" Then
-                SendASCIICommand("*KABNN" & vbCr, 50, "", Nothing)
+                SendASCIICommand("*CIV" & BinaryString(0, 1) & vbCr, 50, "", Nothing)
             ElseIf strAntennaSelection = "Internal 2" Then
-                SendASCIICommand("*KANBN" & vbCr, 50, "", Nothing)
+                SendASCIICommand("*CIV" & BinaryString(1, 1) & vbCr, 50, "", Nothing)
             End If
         Else
             If strAntennaSelectionOverride = "Internal 1" Then
