@@ -102,6 +102,7 @@ Public Class RadioNetworkParameters
     Private Function UpdateMPSList() As String
         Me.Cursor = Cursors.WaitCursor
         UpdateMPSList = UpdateMPSListViaInternet()
+        dicAvailableMPS = Nothing   ' Cause a reload of dicAvailableMPS
         If UpdateMPSList = "" Then DisplayMPSList()
         dicMPS = Nothing            ' Cause a reload of dicMPS if needed
         Me.Cursor = Cursors.Default
@@ -145,7 +146,7 @@ Public Class RadioNetworkParameters
         strResponse = objSELSALORInterop.GetNetworkParameter(strCallsign, strMyPassword, "PendingMessageNotification")
         '	If the response is not an error response, update the file
         If Not strResponse.StartsWith("---") Then
-            objINIFile.WriteString(strMyCallsign, "Pending MPS email", strResponse)
+            objINIFile.WriteString(GetBaseCallsign(strCallsign), "Pending MPS email", strResponse)
         End If
 
     End Sub
@@ -187,7 +188,7 @@ Public Class RadioNetworkParameters
             Next
         Else
             ' Different number of MPS
-            If lstNewMPS.Count > 0 Then blnMPSchanged = True
+            blnMPSchanged = True
         End If
 
         ' Register MPS via Internet
