@@ -17,6 +17,7 @@ Public Class SELSALORServers
     ''' 0 means no current site, and GetCurrentCMSHost and GetCurrentCMSCity then return "".
     ''' </summary>
     Private intCurrentSiteIndex As Integer = 0
+    Private ReadOnly objSiteLock As New Object
     ''' <summary>
     ''' Starting above any test interval makes the first pass of Cycle launch the probes at once.
     ''' </summary>
@@ -142,12 +143,11 @@ Public Class SELSALORServers
         ' Round robin starting after the current site and wrapping from 4 back to 1, so each site
         ' is tried at most once per call. Sites already marked down are skipped without a
         ' connection, and a site that fails here stays down until its next probe.
+        SyncLock objSiteLock
         For intLoops As Integer = 1 To 4
 
-            intCurrentSiteIndex += 1
-            If intCurrentSiteIndex > 4 Then
-                intCurrentSiteIndex = 1
-            End If
+            ' One assignment, so a reader on another thread never sees an index past 4.
+            intCurrentSiteIndex = intCurrentSiteIndex Mod 4 + 1
 
             If CMSState(intCurrentSiteIndex) Then
                 If TestServer(MyDNS(CMSSites(intCurrentSiteIndex))) Then
@@ -163,6 +163,7 @@ Public Class SELSALORServers
         intCurrentSiteIndex = 0
 
         Return ""
+        End SyncLock
 
     End Function
 
@@ -175,7 +176,7 @@ Public Class SELSALORServers
 
         For intLoops As Integer = 1 To 4
             If CMSState(intLoops) Then
-                If TestServer(GetCurrentCMSHost()) Then
+                If TestServer(MyDNS(GetCurrentCMSHost())) Then
                     Return True
                 Else
                     ' It is not available so get the next non-null result
@@ -358,7 +359,7 @@ Public Class SELSALORServers
 
         If strIPAddress = "" Then Return False
 
-        Dim objIPPort As nsoftware.IPWorks.Ipport = New nsoftware.IPWorks.Ipport()
+        Dim objIPPort As nsoftware.IPWorks.Ipport = Nothing
         Try
             objIPPort = New nsoftware.IPWorks.Ipport
             objIPPort.Config("AbsoluteTimeout=True")
@@ -366,7 +367,7 @@ Public Class SELSALORServers
             objIPPort.Connect(strIPAddress, c_intWritingPort)
 
         Catch ex As Exception
-            objIPPort.Dispose()
+            If Not objIPPort Is Nothing Then objIPPort.Dispose()
             objIPPort = Nothing
             Return False
 
