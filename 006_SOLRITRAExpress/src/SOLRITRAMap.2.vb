@@ -97,6 +97,7 @@ Public Class SOLRITRAMap
         End Try
 
         MapImage = New Drawing.Bitmap(objPhoto)
+        objPhoto.Dispose()
         ZoomImage(1)
 
         objOurPosition = Globals.GetOurPosition
@@ -253,8 +254,10 @@ Public Class SOLRITRAMap
                     Dim strChannel As String = FormatChannel(objChannel)
                     cmbChannels.Items.Add(strChannel)
                 Next
-                cmbChannels.Text = cmbChannels.Items(0).ToString
-                btnSelectChannel.Enabled = True
+                If cmbChannels.Items.Count > 0 Then
+                    cmbChannels.Text = cmbChannels.Items(0).ToString
+                    btnSelectChannel.Enabled = True
+                End If
             End If
 
         Else
@@ -433,6 +436,9 @@ Public Class SOLRITRAMap
         intMarkerULY = Max(0, intY - (intCenterMarker \ 2))
         CenterPen = New Pen(Color.Yellow, 1)
         g.DrawEllipse(CenterPen, intMarkerULX, intMarkerULY, intCenterMarker, intCenterMarker)
+        MarkerPen.Dispose()
+        TailPen.Dispose()
+        CenterPen.Dispose()
 
     End Sub
 
@@ -484,9 +490,12 @@ Public Class SOLRITRAMap
         Dim gr As Graphics = Graphics.FromImage(bm)
         'Use Hight quality bicubic interpolation to keep it sharp
         gr.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
+        gr.Dispose()
         'Set the PictureBox Image property to this new, larger image
+        Dim objOldImage As Image = Me.pbMapImage.Image
         Me.pbMapImage.Image = Nothing
         Me.pbMapImage.Image = bm
+        If objOldImage IsNot Nothing Then objOldImage.Dispose()
         ' ZoomFactor is updated before SetCenter so the saved position is converted with the new
         ' scale.
         ZoomFactor = dblNewZoomFactor
