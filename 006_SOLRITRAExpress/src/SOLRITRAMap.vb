@@ -369,8 +369,10 @@ Public Class SOLRITRAMap
                 Next objChannel
                 ' The first channel is preselected and Select enabled, so clicking Select at once
                 ' returns that channel.
-                cmbChannels.Text = cmbChannels.Items(0).ToString
-                btnSelectChannel.Enabled = True
+                If cmbChannels.Items.Count > 0 Then
+                    cmbChannels.Text = cmbChannels.Items(0).ToString
+                    btnSelectChannel.Enabled = True
+                End If
             End If
         Else
             cmbCallsign.Text = ""
