@@ -129,9 +129,13 @@ Public Class SelectCsvColumns
 
         ' Set the notes column.
 
-        If intNotesIndex < 0 Then intNotesIndex = 0
-        cmbNotesColumnName.SelectedIndex = intNotesIndex
-        cmbNotesColumnName.Text = m_strColumnNames(intNotesIndex)
+        If intNotesIndex < 0 Then
+            cmbNotesColumnName.SelectedIndex = 0
+            cmbNotesColumnName.Text = "(none)"
+        Else
+            cmbNotesColumnName.SelectedIndex = intNotesIndex + 1
+            cmbNotesColumnName.Text = m_strColumnNames(intNotesIndex)
+        End If
 
         ' Set the mail server column.
 
