@@ -98,7 +98,7 @@ Public Class SelectSummaryFields
     Private Sub grdFields_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles grdFields.CellContentClick
         ' The grid is read-only, so the check box does not toggle itself, and column 0 is flipped
         ' here instead.
-        If e.ColumnIndex = 0 Then
+        If e.ColumnIndex = 0 AndAlso e.RowIndex >= 0 Then
             grdFields.Rows(e.RowIndex).Cells(0).Value = Not CBool(grdFields.Rows(e.RowIndex).Cells(0).Value)
             grdFields.Rows(e.RowIndex).Cells(0).Selected = False
         End If
