@@ -73,7 +73,7 @@ Public Class StandardFormsUpdate
             ' Converts minutes to milliseconds, e.g. 1080 * 60 * 1000 = 64,800,000 ms for 18
             ' hours. More than 35,791 minutes overflows Integer.
             Thread.Sleep(intSleepMinutes * 60 * 1000)
-        Loop
+        Loop Until blnAutoupdateClosing
 
     End Sub
     Private Sub CheckForNewForms()
@@ -112,6 +112,7 @@ Public Class StandardFormsUpdate
                 objMain.Enabled = False
                 Dim frmUpdate As New DialogFormsAutoupdate(strUpdateVersion)
                 intAns = frmUpdate.ShowDialog
+                frmUpdate.Dispose()
                 objMain.Enabled = True
             End If
 
@@ -272,7 +273,7 @@ Public Class StandardFormsUpdate
                 ' The entry is accepted only when the current version is at least its strInfo(0)
                 ' value and its strInfo(1) version is newer than the current one.
                 ' blnFormsUpdateForce drops the "newer" requirement.
-                If (CompareVersions(strAppVersion, strInfo(0)) >= 0) And ((CompareVersions(strInfo(1), strAppVersion) > 0) Or blnFormsUpdateForce) Then  ' We have info, it is meant for us
+                If (CompareVersions(strAppVersion, strInfo(0)) >= 0) And ((CompareVersions(strInfo(1), strAppVersion) = 1) Or (CompareVersions(strInfo(1), strAppVersion) = 2 And strInfo(1) <> strAppVersion) Or blnFormsUpdateForce) Then  ' We have info, it is meant for us
                     ' For now, only look at newer than or equal to program version (ignores data version)
                     If CompareVersions(strInfo(1), strMaxUpToDateUpdate) >= 0 And CompareVersions(strInfo(0), strMaxUpdate) >= 0 Then
                         ' if this update implements all the data of cases we've found so far and has a higher program version than the max found so far... 
@@ -320,6 +321,11 @@ Public Class StandardFormsUpdate
     Private Function ExtractUpdateVersion(strFileName As String) As String
         '--- FileName is: Standard_Forms_1_0_0_21.zip -- This IS the version number
         ' May be missing forst number: Standard_Forms_1_0_21.zip - in form 1.0-21
+        ' Strip alternate server info if exists
+        Dim intPos As Integer = strFileName.IndexOf("|")
+        If intPos > 0 Then
+            strFileName = strFileName.Substring(0, intPos)
+        End If
         ' Remove the extension
         Dim strBase As String = strFileName.Substring(0, strFileName.Length - 4)
         Dim strInfo() As String = strBase.Split("_")
