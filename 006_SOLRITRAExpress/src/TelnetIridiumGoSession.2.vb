@@ -550,6 +550,14 @@ L0:
         ' ------ Display incoming text
         If strEntry Is Nothing Or blnFormClosing Then Return
 
+        If InvokeRequired Then
+            Try
+                BeginInvoke(New Action(Of String)(AddressOf Log), strEntry)
+            Catch
+            End Try
+            Return
+        End If
+
         If Not strEntry.EndsWith(vbCr) Then strEntry &= vbCr
         Try
             ' Example: "Done" becomes "Done" followed by CR LF. DoEvents lets queued UI events run
@@ -1135,8 +1143,10 @@ SendDataToSession:
 
         ' Nothing is sent when the device is unreachable or already reports Disconnected. Both
         ' cases count as success, so it is harmless to call this from every teardown path.
-        If Not blnCanAccessIridium Then Return True
-        If enmConnectionStatus = IridiumConnectionStates.Disconnected Then Return True
+        If Not blnCanAccessIridium OrElse enmConnectionStatus = IridiumConnectionStates.Disconnected Then
+            blnIridiumConnectionActive = False
+            Return True
+        End If
 
         ' Failed is set before the request so that any IridiumConnect wait loop still pumping
         ' messages sees it and stops waiting.
@@ -1159,7 +1169,6 @@ SendDataToSession:
         Try
             Dim objServer As New SOLRITRA_Express.IridiumGo.sdkClient
             SyncLock objDeviceLock
-                enmIridiumConnecting = IridiumConnectingStates.Idle
                 rptConnect = objServer.performTask(request)
             End SyncLock
 
@@ -1396,9 +1405,9 @@ SendDataToSession:
                     Dim strSpeedMS As String = GetItem(dicStatus, "Ground speed")
                     Dim sngSpeedKnots As Double = 0
                     Try
-                        ' The factor is the number of nautical miles in one metre. Example: 1000 ×
-                        ' 0.000539957 ≈ 0.54.
-                        sngSpeedKnots = ConvertStringToDouble(strSpeedMS, "") * 0.000539957
+                        ' The factor is the number of knots in one metre per second. Example: 10 ×
+                        ' (3600 / 1852) ≈ 19.44.
+                        sngSpeedKnots = ConvertStringToDouble(strSpeedMS, "") * (3600.0 / 1852.0)
                     Catch
                     End Try
 
