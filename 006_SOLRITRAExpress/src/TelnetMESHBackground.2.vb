@@ -161,6 +161,11 @@ Public Class TelnetMESHBackground
         ' Any previous socket or CMS connection is dropped before a new attempt.
         If objTCPPort IsNot Nothing Then
             If objTCPPort IsNot Nothing Then objTCPPort.Connected = False
+            RemoveHandler objTCPPort.OnConnected, AddressOf OnConnected
+            RemoveHandler objTCPPort.OnDataIn, AddressOf OnDataIn
+            RemoveHandler objTCPPort.OnDisconnected, AddressOf OnDisconnected
+            RemoveHandler objTCPPort.OnError, AddressOf OnError
+            objTCPPort.Dispose()
             objTCPPort = Nothing
         End If
         If objCMSconnection IsNot Nothing Then
@@ -395,6 +400,7 @@ ErrorHandler:
                 intCnt += 1
                 Resume
             End If
+            Log("*** Send failed: " & Err.Description)
         End If
     End Sub
     Private Sub DataToSendSSL(bytOutput As Byte())
@@ -428,7 +434,7 @@ ErrorHandler:
 
         Try
             ' The timer is stopped while the queue drains, so Elapsed events do not overlap on
-            ' pool threads. It is restarted at ExitSub.
+            ' pool threads. It is restarted at ExitSub, or after an exception.
             tmrPoll.Stop()
 
             ' When the protocol disables the connection timeout, the counter is zeroed on every
@@ -448,7 +454,7 @@ ErrorHandler:
 
                 If intTimeout > intMaxTimeout Then
                     intTimeout = 0
-                    Log("*** No connection to Post Office Server (" & strSOLRITRARelayHost & " port " & intSOLRITRARelayPort.ToString & ") at " & Format(Date.UtcNow, "yyyy\/MM\/dd HH\:mm UTC"))
+                    Log("*** No connection to Post Office Server (" & strRemoteHost & " port " & intRemotePort.ToString & ") at " & Format(Date.UtcNow, "yyyy\/MM\/dd HH\:mm UTC"))
                     If objTCPPort IsNot Nothing Then
                         objTCPPort.Connected = False
                         objTCPPort.Dispose()
@@ -517,8 +523,9 @@ ErrorHandler:
 
 ExitSub:
             tmrPoll.Start()
-        Catch
-
+        Catch ex As Exception
+            Log("*** " & ex.Message)
+            tmrPoll.Start()
         End Try
     End Sub
 
