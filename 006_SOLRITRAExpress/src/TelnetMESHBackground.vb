@@ -163,6 +163,9 @@ Public Class TelnetMESHBackground
         tmrPoll.AutoReset = True
         tmrPoll.Interval = 100
         tmrPoll.Start()
+
+        tmrDisconnect = New Timers.Timer
+        tmrDisconnect.AutoReset = False
     End Sub
 
     ''' <summary>
@@ -192,6 +195,7 @@ Public Class TelnetMESHBackground
             t.Dispose()
         End If
 
+        If Not tmrDisconnect Is Nothing Then tmrDisconnect.Stop()
         If Not objB2Protocol Is Nothing Then objB2Protocol.Close()
     End Sub
 
@@ -512,6 +516,7 @@ Public Class TelnetMESHBackground
                 ' Err.Description carries the exception text from the failed connect into both the
                 ' log and the returned error.
                 Log("*** " & Err.Description)
+                enmState = ELinkStates.Undefined
                 Return "Error connecting to " & objCurrentStation.strCallsign & ": " & Err.Description
             End Try
 
@@ -661,8 +666,8 @@ Public Class TelnetMESHBackground
 L0:
 
             ' Only "Operation would block" errors are retried, at most 20 times, about 20 seconds
-            ' in all. Any other error, or a 21st blocking error, ends the call without sending the
-            ' rest.
+            ' in all. Any other error, or a 21st blocking error, is logged and starts a disconnect
+            ' without sending the rest.
             If intErrors < 20 And Err.Description.StartsWith("Operation would block") Then 'Socket buffer full
                 intLastAttempt = objTCPPort.BytesSent
                 ' BytesSent reports how much of the failed send went out, and only the rest is
@@ -681,6 +686,9 @@ L0:
                 ' Resume re-runs the DataToSendB assignment that failed, now with the shortened
                 ' array. The byte count added earlier is not added again.
                 Resume 'Try again to send the message
+            Else
+                Log("*** " & Err.Description)
+                Disconnect(5000)
             End If
         End If
     End Sub
@@ -733,7 +741,11 @@ L0:
         ' closing has begun.
         SyncLock objPollTimerLock
             If Interlocked.CompareExchange(intPollTimerClosing, 0, 0) <> 0 Then Exit Sub
-            PollTimerTick()
+            Try
+                PollTimerTick()
+            Finally
+                If Interlocked.CompareExchange(intPollTimerClosing, 0, 0) = 0 AndAlso Not tmrPoll Is Nothing Then tmrPoll.Start()
+            End Try
         End SyncLock
     End Sub
 
@@ -773,7 +785,7 @@ L0:
             If intTimeout > intTimeoutLimit Then
                 'Reset to disconnect
                 intTimeout = 0
-                Log("*** No connection to Post Office Server (" & strSOLRITRARelayHost & " port " & intSOLRITRARelayPort.ToString & ") at " & Format(DateTime.UtcNow, "yyyy\/MM\/dd HH\:mm UTC"))
+                Log("*** No connection to Post Office Server (" & strRemoteHost & " port " & intRemotePort.ToString & ") at " & Format(DateTime.UtcNow, "yyyy\/MM\/dd HH\:mm UTC"))
                 If Not objTCPPort Is Nothing Then
                     objTCPPort.Connected = False
                     Try
@@ -876,8 +888,8 @@ L0:
         Catch
         End Try
 
-        'Disconnect from the mail server, wait another 5 seconds, then disconnect from WRM
-        Disconnect(5000)
+        'Disconnect from the mail server
+        enmState = ELinkStates.Disconnecting
 
         ' Drops the TCP link first, then stops the SSL reader before its CMS connection is closed
         ' and cleared.
@@ -898,14 +910,15 @@ L0:
 
     '--- Tell the input data processing state machine to terminate the current data transfer
     Private Sub OnB2Abort() Handles objB2Protocol.B2Abort
-        ' Closes the link without running ProcessDisconnected; for TCP sessions the port's
-        ' OnDisconnected event follows.
+        ' Closes the link and runs ProcessDisconnected; for TCP sessions the port's
+        ' OnDisconnected event follows and is ignored by the _disconnectStarted guard.
         If Not objTCPPort Is Nothing Then objTCPPort.Disconnect()
 		StopTcpClientRead()
 		If Not objCMSconnection Is Nothing Then
 			objCMSconnection.Close()
 			objCMSconnection = Nothing
 		End If
+		ProcessDisconnected()
 	End Sub 'OnB2Abort
 
     '--- Send data in response to an inquiry from the B2F protocol object
