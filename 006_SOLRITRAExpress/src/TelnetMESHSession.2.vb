@@ -168,12 +168,21 @@ Public Class TelnetMESHSession
     ' first.
     If objTCPPort IsNot Nothing Then
       If objTCPPort IsNot Nothing Then objTCPPort.Connected = False
+      RemoveHandler objTCPPort.OnConnected, AddressOf OnConnected
+      RemoveHandler objTCPPort.OnDataIn, AddressOf OnDataIn
+      RemoveHandler objTCPPort.OnDisconnected, AddressOf OnDisconnected
+      RemoveHandler objTCPPort.OnError, AddressOf OnError
+      Try
+        objTCPPort.Dispose()
+      Catch
+      End Try
       objTCPPort = Nothing
     End If
 
     objCurrentStation = GetSelectedStation()
     If objCurrentStation Is Nothing Then
       MsgBox("You must select a server to connect to.", MsgBoxStyle.Exclamation)
+      mnuStart.Enabled = True
       Return False
     End If
 
@@ -217,6 +226,7 @@ Public Class TelnetMESHSession
       objTCPPort.Connect(strRemoteHost, intRemotePort)
     Catch
       Log("*** " & Err.Description & vbCr)
+      enmState = ELinkStates.Undefined
       mnuStart.Enabled = True
       Return False
     End Try
@@ -498,7 +508,7 @@ ErrorHandler:
           If enmState = ELinkStates.Accepted Then intLimit = 300 * 60
           If intTimeout > intLimit Then
             intTimeout = 0
-            Log("*** No connection to Post Office Server (" & strSOLRITRARelayHost & " port " & intSOLRITRARelayPort.ToString & ") at " & Format(Date.UtcNow, "yyyy\/MM\/dd HH\:mm UTC") & vbCr)
+            Log("*** No connection to Post Office Server (" & strRemoteHost & " port " & intRemotePort.ToString & ") at " & Format(Date.UtcNow, "yyyy\/MM\/dd HH\:mm UTC") & vbCr)
             objTCPPort.Connected = False
             Try
               objTCPPort.Dispose()
