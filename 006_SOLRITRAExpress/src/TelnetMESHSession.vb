@@ -202,6 +202,11 @@ Public Class TelnetMESHSession
         If objTCPPort IsNot Nothing Then
             Try
                 objTCPPort.Connected = False
+                RemoveHandler objTCPPort.OnConnected, AddressOf OnConnected
+                RemoveHandler objTCPPort.OnDataIn, AddressOf OnDataIn
+                RemoveHandler objTCPPort.OnDisconnected, AddressOf OnDisconnected
+                RemoveHandler objTCPPort.OnError, AddressOf OnError
+                objTCPPort.Dispose()
             Catch
             End Try
             objTCPPort = Nothing
@@ -212,6 +217,7 @@ Public Class TelnetMESHSession
 
         If objCurrentStation Is Nothing Then
             MsgBox("You must select a server to connect to.", MsgBoxStyle.Exclamation)
+            SetStartEnabled(True)
             Return False
         End If
         Me.Cursor = Cursors.WaitCursor  'Show we are busy.
@@ -282,6 +288,7 @@ Public Class TelnetMESHSession
                 Catch
                 End Try
                 objTCPPort = Nothing
+                enmState = ELinkStates.Undefined
                 Me.Cursor = Cursors.Default
                 SetStartEnabled(True)
                 Return False
@@ -360,7 +367,7 @@ SendError:
         If objTCPPort Is Nothing Then Exit Sub
         ' When the socket reports it would block, the part already sent is cut off and the send is
         ' retried after a one-second pause, up to 20 times; any other error, or a further block,
-        ' ends the method without sending the rest.
+        ' logs the error and closes the link without sending the rest.
         If intCount < 20 And Err.Description.StartsWith("Operation would block") Then
             intSend = objTCPPort.BytesSent
             If intSend > 0 Then
@@ -375,6 +382,19 @@ SendError:
             intCount += 1
             Resume
         End If
+        DropLink(Err.Description)
+    End Sub
+
+    ''' <summary>
+    ''' Logs a send failure and closes the socket; the socket's disconnect handling then resets the
+    ''' state and tells the protocol the link is gone.
+    ''' </summary>
+    Private Sub DropLink(strReason As String)
+        Log("*** " & strReason & vbCr)
+        Try
+            If objTCPPort IsNot Nothing Then objTCPPort.Disconnect()
+        Catch
+        End Try
     End Sub
 
     ''' <summary>
@@ -641,7 +661,7 @@ SendError:
                 End If
                 If intTimeout > intLimit Then
                     intTimeout = 0
-                    Log("*** No connection to Post Office Server (" & strSOLRITRARelayHost & " port " & intSOLRITRARelayPort.ToString & ") at " & _
+                    Log("*** No connection to Post Office Server (" & strRemoteHost & " port " & intRemotePort.ToString & ") at " & _
                         Format(DateTime.UtcNow, "yyyy\/MM\/dd HH\:mm UTC") & vbCr)
                     objTCPPort.Connected = False
                     Try
