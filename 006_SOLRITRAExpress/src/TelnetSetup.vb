@@ -46,9 +46,10 @@ Public Class TelnetSetup
     End Sub
 
     Private Sub chkUseSOLRITRARelay_CheckedChanged(sender As Object, e As EventArgs) Handles chkUseSOLRITRARelay.CheckedChanged
+        Dim blnWasInitializing As Boolean = blnInitializing
         blnInitializing = True
         EnableFields()
-        blnInitializing = False
+        blnInitializing = blnWasInitializing
     End Sub
 
     Private Sub btnClose_Click(sender As Object, e As EventArgs) Handles btnClose.Click
@@ -56,21 +57,21 @@ Public Class TelnetSetup
     End Sub
 
     Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
-        blnUseSOLRITRARelay = chkUseSOLRITRARelay.Checked
-        strSOLRITRARelayHost = txtSOLRITRARelayHost.Text
-        strAutoConnectTelnet = cmbAutoConnect.Text
-        blnTelnetRelayLocal = chkRelayLocalConnection.Checked
-        blnTelnetBackgroundSendOutbox = chkAutoMailServerSendOutgoing.Checked
-
         Try
-            ' Runs after the other fields are copied to the globals; on a bad port those copies
-            ' remain, nothing is written to the file and the dialog stays open.
+            ' Runs before the other fields are copied to the globals; on a bad port no global
+            ' changes, nothing is written to the file and the dialog stays open.
             intSOLRITRARelayPort = Convert.ToInt32(txtSOLRITRARelayPort.Text)
         Catch ex As Exception
             MessageBox.Show("Invalid SOLRITRA Relay port number: " & txtSOLRITRARelayPort.Text)
             txtSOLRITRARelayPort.Focus()
             Exit Sub
         End Try
+
+        blnUseSOLRITRARelay = chkUseSOLRITRARelay.Checked
+        strSOLRITRARelayHost = txtSOLRITRARelayHost.Text
+        strAutoConnectTelnet = cmbAutoConnect.Text
+        blnTelnetRelayLocal = chkRelayLocalConnection.Checked
+        blnTelnetBackgroundSendOutbox = chkAutoMailServerSendOutgoing.Checked
 
         If cmbAutoMonitorTime.Text = "Automatic" Then
             intTelnetBackgroundMonitorTime = -1
