@@ -18,8 +18,6 @@ Public Class TelnetSetupRadioOnly
     End Sub
 
     Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
-        strRORMSRelayHost = txtSOLRITRARelayHost.Text
-        strROAutoConnectTelnet = cmbAutoConnect.Text
         Try
             ' A non-numeric or out-of-range port throws. The dialog then stays open and nothing is
             ' written to the file.
@@ -29,6 +27,8 @@ Public Class TelnetSetupRadioOnly
             txtSOLRITRARelayPort.Focus()
             Return
         End Try
+        strRORMSRelayHost = txtSOLRITRARelayHost.Text
+        strROAutoConnectTelnet = cmbAutoConnect.Text
         ' Note: the configuration file value is in minutes
         intROTelnetBackgroundMonitorTime = ParseInterval(cmbAutoMonitorTime.Text) \ 60
         objINIFile.WriteInteger(CallsignAndQualifier, "Radio-only Telnet Background Monitor Time", intROTelnetBackgroundMonitorTime)
