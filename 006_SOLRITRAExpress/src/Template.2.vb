@@ -230,6 +230,7 @@ Public Class Template
 
             ' Remove the Def statement from the body template just read in
             strBodyTemp = strBodyTemp.Substring(0, intIndex1) & strBodyTemp.Substring(intIndex2)
+            intIndexEndOfBody -= intIndex2 - intIndex1
         End While
 
 
@@ -256,6 +257,7 @@ Public Class Template
             End If
             ' remove the form statement from the txt file
             strBodyTemp = strBodyTemp.Substring(0, intIndex1) & strBodyTemp.Substring(intIndex2)
+            intIndexEndOfBody -= intIndex2 - intIndex1
         End While
 
         ' Parse out subject and attachments from current template variables
