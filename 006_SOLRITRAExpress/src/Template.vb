@@ -182,7 +182,7 @@ Public Class Template
         intEndOfInitialization = strFileContents.IndexOf("msg:", StringComparison.InvariantCultureIgnoreCase)
         ' Header lines count only before the first msg: or message: marker, found in any case.
         ' With neither marker the whole file is header. The bound is worked out once, before any
-        ' Def or Form lines are removed.
+        ' Def or Form lines are removed, and moved back by the length of each line cut.
         If intEndOfInitialization < 0 Then
             intEndOfInitialization = strFileContents.IndexOf("message:", StringComparison.InvariantCultureIgnoreCase)
             If intEndOfInitialization < 0 Then intEndOfInitialization = strFileContents.Length
@@ -263,6 +263,7 @@ Public Class Template
                 MsgBox("Invalid ""Def"" statement in template: " + strInput)
             End If
             ' The CR-LF is kept, so a blank line takes the place of the Def text.
+            intEndOfInitialization -= intEnd - intStart
             strFileContents = strFileContents.Substring(0, intStart) + strFileContents.Substring(intEnd)
         End While
 
@@ -290,6 +291,7 @@ Public Class Template
             If ParseFormStatement(strInput) = False Then Return False  ' error processing the "Form" statement
 
             '   Continue looking for additional "Form" statements
+            intEndOfInitialization -= intEnd - intStart
             strFileContents = strFileContents.Substring(0, intStart) + strFileContents.Substring(intEnd)
         End While
 
