@@ -192,26 +192,28 @@ Public Class TemplateManager
                         Dim strFileName As String = objEditor.GetTemplateName()
                         Dim strNewText As String = objEditor.GetTemplateText()
 
-                        ' Any dot counts as an extension here. A name like "notes.md" is kept as
+                        ' Any extension in the file name counts here. A name like "notes.md" is kept as
                         ' it is, unlike the ".txt" test used when adding.
-                        If Not strFileName.Contains(".") Then
+                        If IO.Path.GetExtension(strFileName) = "" Then
                             strFileName = strFileName & ".txt"
                         End If
 
                         Try
-                            ' The old file is deleted before the new one is written, so a rename
-                            ' does not leave a copy under the old name.
-                            IO.File.Delete(strDeleteFile)
-                        Catch ex As Exception
-
-                        End Try
-
-                        Try
                             System.IO.File.WriteAllText(strFileName, strNewText)
+                            ' The old file is deleted after the new one is written, so a rename
+                            ' does not leave a copy under the old name.
+                            If Not String.Equals(IO.Path.GetFullPath(strFileName), IO.Path.GetFullPath(strDeleteFile), StringComparison.OrdinalIgnoreCase) Then
+                                Try
+                                    IO.File.Delete(strDeleteFile)
+                                Catch exDelete As Exception
+
+                                End Try
+                            End If
                         Catch ex As Exception
                             MessageBox.Show("Error writing template to " & strFileName)
                         End Try
 
+                        objSelectedTemplate = Nothing
                         DisplayTemplates()
 
                     End If
