@@ -303,7 +303,7 @@ Partial Public Class TwArdopSession
                     Continue For
                 Case 5
                     If Not blnStatus0 Then
-                        If blnStatus1 Then
+                        If blnStatus1 And intExpectedFrameLen = 0 Then
                             If bytByte = 0 Then
                                 intExpectedFrameLen = intReceivedFrameLen + 2 'Dont bother with CRC test with V2.25 of DRLCK or earlier
                             End If
@@ -366,7 +366,7 @@ Partial Public Class TwArdopSession
                     bytBuffer(intReceivedFrameLen) = bytByte
                     If intReceivedFrameLen >= intExpectedFrameLen And intExpectedFrameLen <> 0 Then
                         ' This branch completes every frame whose last index is 7 or more.
-                        If crc_on_every_packet Or CheckCRC(bytBuffer, intExpectedFrameLen) Then
+                        If Not crc_on_every_packet OrElse CheckCRC(bytBuffer, intExpectedFrameLen) Then
                             blnAcknowledged = True
                             ParseReceivedHostFrame(bytBuffer, intExpectedFrameLen)
                         Else
