@@ -134,8 +134,9 @@ Partial Public Class TwArdopSession
         ' A blank or whitespace-only callsign opens no forecast.
         If txtRemoteCallsign.Text.Trim = "" Then Return
         ' The form is shown modally, so the session window waits until the forecast is closed.
-        Dim objForm As New PropagationForecast(txtRemoteCallsign.Text.Trim, 40, 43)
-        objForm.ShowDialog()
+        Using objForm As New PropagationForecast(txtRemoteCallsign.Text.Trim, 40, 43)
+            objForm.ShowDialog()
+        End Using
 
     End Sub
 
