@@ -22,15 +22,15 @@ Public Class TwArdopSetup
         If blnArdop2 Then
             cmbBandwidth.Items.Add("500")
             cmbBandwidth.Items.Add("2500")
-            If strArdopBandwidth = "2000" Or strArdopBandwidth = "1000" Then
-                strArdopBandwidth = "2500"
+            If strTwArdopBandwidth = "2000" Or strTwArdopBandwidth = "1000" Then
+                strTwArdopBandwidth = "2500"
             End If
         Else
             cmbBandwidth.Items.Add("500")
             cmbBandwidth.Items.Add("1000")
             cmbBandwidth.Items.Add("2000")
-            If strArdopBandwidth = "2500" Then
-                strArdopBandwidth = "2000"
+            If strTwArdopBandwidth = "2500" Then
+                strTwArdopBandwidth = "2000"
             End If
         End If
 
