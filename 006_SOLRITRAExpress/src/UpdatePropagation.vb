@@ -61,12 +61,12 @@ Public Class UpdatePropagation
 
     ''' <summary>
     ''' Goes online for fresh gateway data if it can, otherwise recomputes from the files already on
-    ''' disk. Returns True on both paths.
+    ''' disk. Returns True unless the online refresh fails.
     ''' </summary>
     Public Function DoUpdate() As Boolean
 
         If objSELSALORInterop.HaveInternetConnection("Update propagation estimates", False) Then
-            GetHFChannelRecords()
+            If GetHFChannelRecords() <> "" Then Return False
         Else
             Dim Prop As New Propagation(Nothing)
             Prop.RefreshPathQuality()
