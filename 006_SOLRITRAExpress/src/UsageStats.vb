@@ -219,6 +219,11 @@ Public Class UsageStats
         ReportStatistics = True
 
         SyncLock objUsageLock
+            ' Another thread may have posted while this one waited for the lock.
+            If (Not blnNeedReport) Or ((Date.UtcNow - dttLastReport).TotalHours < intReportingInterval) Then
+                Exit Function
+            End If
+
             ' Convert the statistics to a usage record
             ' Post the usage record
             Dim strUsageRecord As String
