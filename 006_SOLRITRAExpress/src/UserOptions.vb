@@ -27,7 +27,7 @@ Public Class UserOptions
 
     Private Sub btnPost_Click(sender As Object, e As EventArgs) Handles btnPost.Click
         ' validate the fields
-        strAlternateAddress = txtAlternateAddress.Text.Trim
+        txtAlternateAddress.Text = txtAlternateAddress.Text.Trim
         If txtAlternateAddress.Text <> "" AndAlso txtAlternateAddress.Text.IndexOf("@") = -1 Then
             txtAlternateAddress.Text = txtAlternateAddress.Text.ToUpper()
             If IsValidCallsign(txtAlternateAddress.Text) Then
@@ -38,6 +38,7 @@ Public Class UserOptions
                 Return
             End If
         End If
+        strAlternateAddress = txtAlternateAddress.Text
         objINIFile.WriteString(strMyCallsign, "Alternate Address", strAlternateAddress)
 
         strAddressPrefix = txtPrefix.Text.Trim()
