@@ -63,7 +63,7 @@ Public Class VaraFMSetup
                 Exit Sub
             End If
         Catch ex As Exception
-            MessageBox.Show("Invalid Vara FM modem path: " & strResolvedPath, "Invalid TNC modem path",
+            MessageBox.Show("Invalid Vara FM modem path: " & strRequestedPath, "Invalid TNC modem path",
                 MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtVaraProgram.Focus()
             Exit Sub
