@@ -118,6 +118,7 @@ Partial Public Class VaraSession
             ' keys.
             If blnPeerToPeer = False Then
                 intVaraBandwidth = objINIFile.GetInteger(CallsignAndQualifier, "Vara SELSALOR Bandwidth", 2750)
+                If intVaraBandwidth <= 0 Then intVaraBandwidth = 2750
                 If blnRememberFrequency Then
                     txtRemoteCallsign.Text = objINIFile.GetString(CallsignAndQualifier, "Vara SELSALOR Remote Callsign", "")
                     txtCenterFrequency.Text = objINIFile.GetString(CallsignAndQualifier, "Vara SELSALOR Center Frequency", "0.000")
@@ -152,6 +153,7 @@ Partial Public Class VaraSession
                 txtBearing.Text = objINIFile.GetString(CallsignAndQualifier, "Vara P2P Bearing", "")
                 txtDistance.Text = objINIFile.GetString(CallsignAndQualifier, "Vara P2P Range", "")
                 intVaraBandwidth = objINIFile.GetInteger(CallsignAndQualifier, "Vara P2P Bandwidth", 2750)
+                If intVaraBandwidth <= 0 Then intVaraBandwidth = 2750
                 ' The P2P channel bandwidth defaults to the P2P maximum that was just read, so the
                 ' box always shows a number.
                 intVaraChannelBandwidth = objINIFile.GetInteger(CallsignAndQualifier, "Vara P2P Channel Bandwidth", intVaraBandwidth)
@@ -370,7 +372,9 @@ Partial Public Class VaraSession
                         End If
                     End If
                 Catch ex As Exception
-
+                    Cursor = Cursors.Default
+                    Log("*** Unable to set the radio frequency: " & ex.Message & vbCr)
+                    Exceptions("Exception in tmrStartup_Tick (" & strProgress & ") -- " & ex.Message, True)
                 End Try
 
                 strProgress = "Menu set 2"
@@ -434,15 +438,17 @@ Partial Public Class VaraSession
 
     Private Function InitializeVara() As Boolean
         ' A PID left in the settings means an earlier run ended without clearing it. That process
-        ' is killed, and after a 500 ms pause the stored PID is reset to -1 and flushed, so it is
+        ' is killed if it still runs the TNC program, and after a 500 ms pause the stored PID is reset to -1 and flushed, so it is
         ' not killed again next time.
         intTNCProcessId = objINIFile.GetInteger("Vara TNC", "Process Id", -1)
         If intTNCProcessId <> -1 Then ' Kill the previous process if Express crashed
             Try
                 Dim objProcess As Process = Process.GetProcessById(intTNCProcessId)
-                objProcess.Kill()
-                ' allow time for the TNC to release the serial port
-                System.Threading.Thread.Sleep(500)
+                If objProcess.ProcessName = IO.Path.GetFileNameWithoutExtension(strVaraProgramFile) Then
+                    objProcess.Kill()
+                    ' allow time for the TNC to release the serial port
+                    System.Threading.Thread.Sleep(500)
+                End If
             Catch
                 ' Do nothing if PID not found
             End Try
@@ -476,7 +482,7 @@ Partial Public Class VaraSession
                     intTNCProcessId = Shell("""" & strVaraProgramFile & """ TCPIP " & strVaraTNCAddress & " " & intVaraCommandPort.ToString, AppWinStyle.NormalNoFocus)
                 Else
                     ' Launch the TNC with window minimized
-                    intTNCProcessId = Shell("""" & strVaraProgramFile & """ TCPIP " & strVaraTNCAddress & " " & intVaraCommandPort.ToString, AppWinStyle.MinimizedFocus)
+                    intTNCProcessId = Shell("""" & strVaraProgramFile & """ TCPIP " & strVaraTNCAddress & " " & intVaraCommandPort.ToString, AppWinStyle.MinimizedNoFocus)
                 End If
             Catch ex As Exception
                 Log("Unable to launch " & strVaraProgramFile & "  " & Err.Description)
