@@ -37,14 +37,18 @@ Partial Public Class VaraSession
 
         intTNCProcessId = Globals.objINIFile.GetInteger("Vara TNC", "Process Id", -1)
         ' -1 is the "no process recorded" value, so any other number in the INI is treated as a
-        ' TNC process this program started and never killed.
+        ' TNC process this program started and never killed; it is killed if it still runs the TNC
+        ' program.
         If intTNCProcessId <> -1 Then
             Try
                 'Should throw an exception if the process no longer exists 
-                Process.GetProcessById(intTNCProcessId).Kill()
-                ' Gives the killed process a moment to exit before a new one is launched and its
-                ' ports are opened again.
-                System.Threading.Thread.Sleep(500)
+                Dim objOldTNC As Process = Process.GetProcessById(intTNCProcessId)
+                If objOldTNC.ProcessName = IO.Path.GetFileNameWithoutExtension(Globals.strVaraProgramFile) Then
+                    objOldTNC.Kill()
+                    ' Gives the killed process a moment to exit before a new one is launched and its
+                    ' ports are opened again.
+                    System.Threading.Thread.Sleep(500)
+                End If
             Catch
             End Try
             ' The stored id is cleared and flushed whether the kill succeeded or threw, so a stale
@@ -79,7 +83,7 @@ Partial Public Class VaraSession
                     ' without taking focus, or started minimized.
                     intTNCProcessId = Shell("""" & Globals.strVaraProgramFile & """", AppWinStyle.NormalNoFocus, False)
                 Else
-                    intTNCProcessId = Shell("""" & Globals.strVaraProgramFile & """", AppWinStyle.MinimizedFocus, False)
+                    intTNCProcessId = Shell("""" & Globals.strVaraProgramFile & """", AppWinStyle.MinimizedNoFocus, False)
                 End If
             Catch ex As Exception
                 Log("Unable to launch " & Globals.strVaraProgramFile & "  " & Err.Description)
@@ -619,7 +623,7 @@ Partial Public Class VaraSession
 
                 ' A duplicate is detected by searching the whole file text for the exact line, so
                 ' the same callsign on another frequency is still added.
-                If strStations.IndexOf(strNewLine) <> -1 Then Return 'we already have this station/frequency
+                If (vbCrLf & strStations).IndexOf(vbCrLf & strNewLine) <> -1 Then Return 'we already have this station/frequency
                 strStations &= strNewLine
 
 
@@ -712,6 +716,7 @@ Partial Public Class VaraSession
         Else
             Dim objP2PChannel As New P2PChannelSelector
             objP2PChannel.ShowDialog()
+            objP2PChannel.Dispose()
         End If
         If Globals.blnRecomputeFavoritePaths Then RecomputeFavoritesPaths()
     End Sub
