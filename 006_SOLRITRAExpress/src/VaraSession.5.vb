@@ -287,9 +287,9 @@ Partial Public Class VaraSession
                 If MessageBox.Show("Add " & StripPathQuality(strFavoriteEntry) & " to favorites?",
                                    "Confirm adding favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
                     cmbFavoriteChannels.Items.Insert(0, strFavoriteEntry)
+                    cmbFavoriteChannels.Text = strFavoriteEntry
+                    StoreFavoriteChannelList()
                 End If
-                cmbFavoriteChannels.Text = strFavoriteEntry
-                StoreFavoriteChannelList()
             End If
         End If
 
@@ -456,9 +456,8 @@ Partial Public Class VaraSession
 
                     intPathQuality = LookupChannelPathQuality(strCallsign, strCenterFreq)
                     If intPathQuality <> intCurrentPQ Then
-                        ' The rebuilt entry passes empty strings for the last two
-                        ' FormatFavoriteChannel arguments.
-                        cmbFavoriteChannels.Items(intI) = FormatFavoriteChannel(strCallsign, strCenterFreq, intBW, intPathQuality, "", "")
+                        ' The rebuilt entry keeps the entry's last two fields.
+                        cmbFavoriteChannels.Items(intI) = FormatFavoriteChannel(strCallsign, strCenterFreq, intBW, intPathQuality, strDialFreq, strNotes)
                     End If
                 End If
             Catch
@@ -640,8 +639,10 @@ Partial Public Class VaraSession
         objbandwidth.Add(intVara2300)
         objbandwidth.Add(intVara2750)
         objFore = New PropagationForecast(txtRemoteCallsign.Text.Trim, objbandwidth)
-        If objFore.ShowDialog() = DialogResult.OK And mnuStart.Enabled Then
-            objChan = objFore.GetHFchannel
+        Dim enmResult As DialogResult = objFore.ShowDialog()
+        objChan = objFore.GetHFchannel
+        objFore.Dispose()
+        If enmResult = DialogResult.OK And mnuStart.Enabled Then
             If objChan Is Nothing Then Exit Sub
             Try
                 If IsNumeric(txtBearing.Text.Trim) Then objChan.Bearing = CInt(txtBearing.Text.Trim)
