@@ -411,13 +411,12 @@ Partial Public Class VaraSession
             If blnGotEntry = False Then
                 Dim strMsg As String = "Add " & StripPathQuality(strNewChannel) & " to favorites?"
                 Dim intChoice As Integer = MessageBox.Show(strMsg, "Confirm adding favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
-                ' The entry is only inserted on OK. The combo text is set and the list is stored
-                ' whichever button is pressed.
+                ' The entry is only inserted, shown and stored on OK.
                 If intChoice = DialogResult.OK Then
                     cmbFavoriteChannels.Items.Insert(0, strNewChannel)
+                    cmbFavoriteChannels.Text = strNewChannel
+                    StoreFavoriteChannelList()
                 End If
-                cmbFavoriteChannels.Text = strNewChannel
-                StoreFavoriteChannelList()
             Else
                 MessageBox.Show("You already have an entry for this channel in your favorites list")
             End If
@@ -496,8 +495,10 @@ Partial Public Class VaraSession
                         strStep = "Set frequency"
 
                         'At this point, txtCenterFrequency.Text contains the right value
-                        Dim dblDialFreq As Double = ConvertStringToDouble(txtCenterFrequency.Text, "VaraHF 5") - objRadio.GetOffset / 1000
-                        txtDialFrequency.Text = Format(dblDialFreq, "0.000")
+                        If objRadio IsNot Nothing Then
+                            Dim dblDialFreq As Double = ConvertStringToDouble(txtCenterFrequency.Text, "VaraHF 5") - objRadio.GetOffset / 1000
+                            txtDialFrequency.Text = Format(dblDialFreq, "0.000")
+                        End If
 
                         txtBandwidth.Text = sngBW.ToString
 
@@ -555,7 +556,7 @@ Partial Public Class VaraSession
                     End If
                     intPQ = LookupChannelPathQuality(strCallsign, strCenterFrequency)
                     If intPQ <> intQ Then
-                        cmbFavoriteChannels.Items(i) = FormatFavoriteChannel(strCallsign, strCenterFrequency, intBW, intPQ, "", "")
+                        cmbFavoriteChannels.Items(i) = FormatFavoriteChannel(strCallsign, strCenterFrequency, intBW, intPQ, strGridSquare, strMode)
                     End If
                 End If
             Catch
@@ -688,8 +689,10 @@ Partial Public Class VaraSession
         intBandwidths.Add(intVara2750)
 
         Dim objForecast As New PropagationForecast(txtRemoteCallsign.Text.Trim, intBandwidths)
-        If objForecast.ShowDialog = DialogResult.OK And mnuStart.Enabled = True Then
-            Dim objChan As HFChannel = objForecast.GetHFchannel()
+        Dim enmResult As DialogResult = objForecast.ShowDialog
+        Dim objChan As HFChannel = objForecast.GetHFchannel()
+        objForecast.Dispose()
+        If enmResult = DialogResult.OK And mnuStart.Enabled = True Then
             If objChan IsNot Nothing Then
                 Try
                     ' Bearing and distance must hold whole numbers. Anything else, including blank
