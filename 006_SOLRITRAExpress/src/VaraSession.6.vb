@@ -254,6 +254,7 @@ Partial Public Class VaraSession
 
         ' Setting this back to Nothing lets the timers run again; they skip their work while the
         ' dialog is open.
+        objAutoPollSetup.Dispose()
         objAutoPollSetup = Nothing
 
     End Sub
