@@ -360,6 +360,7 @@ Partial Public Class VaraSession
         End Select
 
         ' While objAutoPollSetup is set, both timer handlers skip their work.
+        objAutoPollSetup.Dispose()
         objAutoPollSetup = Nothing      'Destroy dialog object
     End Sub
 
