@@ -282,7 +282,7 @@ Public Class TortatraInterop
     Private Function CallService(Of TRequest As Class, TResponse As Dto.WebServiceResponse)(strRoute As String, objRequest As TRequest) As TResponse
         Try
             Using objClient As New WebClientExtended With {.Timeout = intWebTimeout}
-                objClient.Encoding = Text.Encoding.Default
+                objClient.Encoding = Text.Encoding.UTF8
                 objClient.Headers(HttpRequestHeader.ContentType) = "application/json"
                 Dim strReply As String = objClient.UploadString(WebServicesURL.TrimEnd("/"c) & strRoute & "?format=json", JsonSerializer(Of TRequest).Serialize(objRequest))
                 Dim objResponse As TResponse = JsonSerializer(Of TResponse).DeSerialize(strReply)

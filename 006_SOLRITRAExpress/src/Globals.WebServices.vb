@@ -40,7 +40,7 @@ Partial Public Module Globals
     ' The gateway channels in the frequency range that run one of strModes for one of strServiceCodes; Nothing if the download fails
     Public Function GetChannelsList(intFrequencyMinimum As Integer, intFrequencyMaximum As Integer, strServiceCodes As String, strModes As String) As List(Of TortatraServiceClasses.GatewayChannelReportRecord)
         Try
-            Using objClient As New Net.WebClient
+            Using objClient As New Net.WebClient With {.Encoding = Text.Encoding.UTF8}
                 Dim strJson As String = objClient.DownloadString(objSELSALORInterop.WebServicesURL.TrimEnd("/"c) & "/gateway/channel/report?format=json&key=" & QueryValue(strWebServiceKey) &
                     "&ServiceCodes=" & QueryValue(CleanServiceCodes(strServiceCodes, True)) & "&FrequencyMinimum=" & intFrequencyMinimum.ToString &
                     "&FrequencyMaximum=" & intFrequencyMaximum.ToString & "&Modes=" & QueryValue(strModes))
