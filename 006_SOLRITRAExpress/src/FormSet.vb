@@ -203,15 +203,16 @@ Public Class FormSet
 
 
             ' Six decimal places set the matching precision: 47.1234564 and 47.1234561 both become
-            ' 47.123456. Records left at 0,0 with the same formatted date also match each other
-            ' here.
-            strRecordId = objForm.dblLatitude.ToString("0.000000") & "|" & objForm.dblLongitude.ToString("0.000000") _
-                    & "|" & FormatNetworkDate(objForm.dttDate)
+            ' 47.123456. Records left at 0,0 have no position and are not checked against this key.
+            If objForm.dblLatitude <> 0.0 OrElse objForm.dblLongitude <> 0.0 Then
+                strRecordId = objForm.dblLatitude.ToString("0.000000") & "|" & objForm.dblLongitude.ToString("0.000000") _
+                        & "|" & FormatNetworkDate(objForm.dttDate)
 
-            If dicRecordID.ContainsKey(strRecordId) Then
-                AddFormRecord = False
-            Else
-                dicRecordID.Add(strRecordId, objForm)
+                If dicRecordID.ContainsKey(strRecordId) Then
+                    AddFormRecord = False
+                Else
+                    dicRecordID.Add(strRecordId, objForm)
+                End If
             End If
 
             If AddFormRecord Then
