@@ -159,7 +159,7 @@ Partial Public Module Globals
         If objSELSALORInterop.IsValidCallsign(strCallsign) AndAlso ValidateGridSquare(strGridSquare.Trim.ToUpper) = "" Then
             SyncLock objGridSquaresLock
                 If dicGridSquares.ContainsKey(strCallsign) Then dicGridSquares.Remove(strCallsign)
-                dicGridSquares.Add(strCallsign.ToUpper, strGridSquare.ToUpper)
+                dicGridSquares.Add(strCallsign.ToUpper, strGridSquare.Trim.ToUpper)
             End SyncLock
         End If
 
@@ -849,19 +849,18 @@ Partial Public Module Globals
         If dttDate = New Date Then
             Return "(never)"
         ElseIf blnSeconds Then
-            Return CStr(Format(dttDate, "yyyy-MM-dd HH\:mm:ss"))
+            Return CStr(Format(dttDate, "yyyy-MM-dd HH\:mm\:ss"))
         Else
             Return CStr(Format(dttDate, "yyyy-MM-dd HH\:mm"))
         End If
 
     End Function
     ''' <summary>
-    ''' CDate parses using the current culture and throws InvalidCastException for text it cannot
-    ''' read.
+    ''' Parsed as ParseTortatraDate does, so "." and ":" are both accepted whatever the culture.
     ''' </summary>
     Public Function FormatDate(ByVal strDate As String) As String
 
-        Return CStr(Format(CDate(strDate), "yyyy\/MM\/dd HH\:mm"))
+        Return FormatDate(ParseTortatraDate(strDate))
 
     End Function
 
