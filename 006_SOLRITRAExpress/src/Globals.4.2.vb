@@ -344,9 +344,8 @@ Partial Public Module Globals
             Dim stReader As StringReader = New StringReader(strFileData)
             Do
                 Dim strTemp As String = stReader.ReadLine()
-                ' ReadLine returns Nothing at the end of the text, but VB also treats an empty
-                ' string as equal to Nothing here, so the first blank line stops reading as well.
-                If strTemp = Nothing Then Exit Do
+                ' Only the end of the text stops reading; a blank line is skipped below.
+                If strTemp Is Nothing Then Exit Do
                 Dim strParts() As String = strTemp.Split("|"c)
                 ' Each line is call|grid|frequency|mode|hours|service. Lines with fewer than six
                 ' fields are skipped, but a non-numeric frequency or mode throws.
