@@ -103,7 +103,7 @@ Public Class ImportMessages
                 For Each strFolder As String In lstFolders
                     ' Entries have the form "type:folder", built in ImportMessage. Part 0 is the
                     ' folder type and part 1 is the folder name.
-                    Dim strParts() As String = strFolder.Split(":")
+                    Dim strParts() As String = strFolder.Split(New Char() {":"c}, 2)
                     Globals.objMain.UpdateFolder(strParts(0), strParts(1))
                     If strMessage <> "" Then
                         strMessage &= ","
