@@ -479,14 +479,15 @@ Partial Public Class Main
             If strTemplateFile <> "" Then
                 Dim objTemplateAttachment As New Attachment
                 objTemplateAttachment.FileName = strTemplateShort
-                ' A file that can't be read is silently left off the attachments, and the message
-                ' is still saved.
+                ' A file that can't be read is reported and left off the attachments, and the
+                ' message is still saved.
                 Try
                     objTemplateAttachment.Image = File.ReadAllBytes(strTemplateFile)
                     objTemplateAttachment.FileSize = objTemplateAttachment.Image.Length
 
                     .Attachments.Add(objTemplateAttachment)
-                Catch
+                Catch ex As Exception
+                    MessageBox.Show("Could not read " & strTemplateFile & ": " & ex.Message, "File error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
             End If
 
@@ -498,7 +499,8 @@ Partial Public Class Main
                     objDataAttachment.FileSize = objDataAttachment.Image.Length
 
                     .Attachments.Add(objDataAttachment)
-                Catch
+                Catch ex As Exception
+                    MessageBox.Show("Could not read " & strDataFile & ": " & ex.Message, "File error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
             End If
 
