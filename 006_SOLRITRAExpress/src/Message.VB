@@ -967,7 +967,7 @@ Public Class Message
     Public ReadOnly Property CompressedSize() As Integer
         ' Return the compressed message size
         Get
-            If bytCompressed.Length = 0 Then B2AssembleMessage()
+            If bytCompressed.Length <= 1 Then B2AssembleMessage()
             Return bytCompressed.Length
         End Get
     End Property
@@ -1078,6 +1078,9 @@ Public Class Message
 
             ElseIf lncurrent.StartsWith("X-AcknowledgeID:") Then
                 AcknowledgeID = lncurrent.Substring(16).Trim()
+
+            ElseIf lncurrent.StartsWith("X-Acknowledge:") Then
+                AcknowledgeID = lncurrent.Substring(14).Trim()
 
             ElseIf lncurrent.StartsWith("X-SOLRITRA-Originator:") Then
                 SOLRITRAOriginator = Trim(lncurrent.Substring(22))
@@ -1442,7 +1445,7 @@ Public Class Message
         ' Return true if this message has exactly one To: address and no Cc: addresses, and that
         ' the To: address matches the specified callsign.
         If lstCcAddresses.Count > 0 Then Return False
-        If lstToAddresses.Count > 1 Then Return False
+        If lstToAddresses.Count <> 1 Then Return False
         Return lstToAddresses(0) = strCallsign
     End Function
 
@@ -1571,7 +1574,7 @@ Public Class Message
     Public ReadOnly Property UncompressedSize() As Integer
         ' Return the uncompressed message size.
         Get
-            If bytUncompressed.Length = 0 Then B2AssembleMessage()
+            If bytUncompressed.Length <= 1 Then B2AssembleMessage()
             Return bytUncompressed.Length
         End Get
     End Property
