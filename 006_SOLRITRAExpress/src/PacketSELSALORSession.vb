@@ -483,13 +483,17 @@ Public Class PacketSELSALORSession : Implements Session
     Public Sub LoadKISSmodemProgram()
         ' First, kill any existing KISS modem process.
         intTNCProcessId = objINIFile.GetInteger("Packet TNC", "KISS Modem Process Id", -1)
-        ' The stored id may belong to a process that has already ended. The resulting exception is
+        ' The stored id may belong to a process that has already ended, or to another program, which
+        ' is left running. The resulting exception is
         ' swallowed and the id cleared either way.
         If intTNCProcessId <> -1 Then
             Try
-                Process.GetProcessById(intTNCProcessId).Kill()
-                ' Gives the killed process half a second before a new modem is started.
-                Thread.Sleep(500)
+                Dim objOldModem As Process = Process.GetProcessById(intTNCProcessId)
+                If objOldModem.ProcessName = Path.GetFileNameWithoutExtension(strKISSmodem.Trim().Trim(""""c)) Then
+                    objOldModem.Kill()
+                    ' Gives the killed process half a second before a new modem is started.
+                    Thread.Sleep(500)
+                End If
             Catch
             End Try
             intTNCProcessId = -1
@@ -964,12 +968,12 @@ Public Class PacketSELSALORSession : Implements Session
             If mnuBaud.Text.StartsWith("1200") And objChannel.Baud <> "1200" Then
                 intPacketAirDataRate = CInt(objChannel.Baud)
                 objINIFile.WriteInteger("Packet TNC", "Air Data Rate", intPacketAirDataRate)
-                mnuBaud.Text = "1200 Baud"
+                mnuBaud.Text = intPacketAirDataRate.ToString & " Baud"
                 RestartSession(True)
             ElseIf mnuBaud.Text.StartsWith("9600") And objChannel.Baud <> "9600" Then
                 intPacketAirDataRate = CInt(objChannel.Baud)
                 objINIFile.WriteInteger("Packet TNC", "Air Data Rate", intPacketAirDataRate)
-                mnuBaud.Text = "9600 Baud"
+                mnuBaud.Text = intPacketAirDataRate.ToString & " Baud"
                 RestartSession(True)
             End If
             ' Puts the hint on the status label and starts the flash.
@@ -1143,8 +1147,7 @@ Public Class PacketSELSALORSession : Implements Session
                     Loop
                     strConnectScript(intConnectScriptPtr) = "CONNECTED" ' Dummy line to prevent errors if the user puts a CONNECTED before the first node.
                 Else
-                    ' Clears the script state, so the call continues as a plain call to the
-                    ' callsign already taken from the text box.
+                    ' Clears the script state and ends the start, as the other script errors do.
                     Log("*** Error: Unable to find initial node callsign in connection script: " & strConnectScript(0) & vbCr)
                     blnInScript = False
                     strRelayOne = ""
@@ -1155,6 +1158,7 @@ Public Class PacketSELSALORSession : Implements Session
                     If objB2Protocol IsNot Nothing Then objB2Protocol.SetCurrentDownloadServer("")
                     intConnectScriptLines = 0
                     intConnectScriptPtr = -1
+                    Exit Sub
                 End If
             End If
 
@@ -1699,14 +1703,13 @@ Public Class PacketSELSALORSession : Implements Session
             ' the folder path.
             If strNewName.StartsWith("/") Or strNewName.StartsWith("\") Then strNewName = strNewName.Substring(1)
             strPath = strScriptsDirectory & strNewName & ".txt"
-            ' Remove the original config file.
-            Try
-                File.Delete(strOriginalPath)
-            Catch
-            End Try
-            ' Write the new or updated file.
+            ' Write the new or updated file, then remove the original one if the name changed.
             Try
                 File.WriteAllText(strPath, strScript)
+                Try
+                    If Not strPath = strOriginalPath Then File.Delete(strOriginalPath)
+                Catch
+                End Try
                 objINIFile.WriteString(CallsignAndQualifier(), "Last SELSALOR Connection Script", strNewName)
             Catch
                 MessageBox.Show("Error writing script to " & strPath & " -- " & Err.Description, "Error writing script", MessageBoxButtons.OK, MessageBoxIcon.Error)
