@@ -62,13 +62,14 @@ Partial Public Class PactorSELSALORSession
         Dim objForecast As New PropagationForecast(txtRemoteCallsign.Text.Trim, 10, 19)
         Dim objChannel As HFChannel
 
-        If objForecast.ShowDialog = Windows.Forms.DialogResult.OK Then
+        Dim enmResult As DialogResult = objForecast.ShowDialog
+        objChannel = objForecast.GetHFchannel
+        objForecast.Dispose()
+        If enmResult = Windows.Forms.DialogResult.OK Then
 
             ' A channel picked in the forecast is used only while mnuStart is enabled; otherwise
             ' the dialog result is dropped.
             If Not mnuStart.Enabled Then Exit Sub
-
-            objChannel = objForecast.GetHFchannel
 
             If objChannel Is Nothing Then
             Else
@@ -131,6 +132,7 @@ Partial Public Class PactorSELSALORSession
         End Select
 
         ' Clearing this reference lets the auto-connect timer resume.
+        objAutoPollSetup.Dispose()
         objAutoPollSetup = Nothing
 
     End Sub

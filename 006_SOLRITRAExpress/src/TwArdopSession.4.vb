@@ -191,7 +191,7 @@ Partial Public Class TwArdopSession
             Dim strEntry As String = strCallsign & "|" & ConvertDoubleToString(sngFrequency, "0.000") & vbCrLf
             ' Duplicates are detected by the exact text of the whole entry, so the same callsign
             ' on a different frequency is appended as a new line.
-            If strContents.IndexOf(strEntry) <> -1 Then Exit Sub ' Station is already in the file
+            If (vbCrLf & strContents).IndexOf(vbCrLf & strEntry) <> -1 Then Exit Sub ' Station is already in the file
             strContents = strContents & strEntry
 
             ' Add station to the list
@@ -269,6 +269,7 @@ Partial Public Class TwArdopSession
         Else
             Dim objSelector As New P2PChannelSelector()
             objSelector.ShowDialog()
+            objSelector.Dispose()
         End If
 
         If blnRecomputeFavoritePaths = True Then RecomputeFavoritesPaths()
