@@ -58,7 +58,11 @@ Public Class RPRInitializer
                     ' Each chunk is trimmed before it is appended, so whitespace and line ends at
                     ' chunk edges are lost. The searches for "***" and "CHANNEL" run on the joined
                     ' text.
-                    strCommandResponse &= Globals.GetString(strBuffer, 0, -1).Trim()
+                    Dim strChunk As String = Globals.GetString(strBuffer, 0, -1).Trim()
+                    Dim strOld As String
+                    Do
+                        strOld = strCommandResponse
+                    Loop While Threading.Interlocked.CompareExchange(strCommandResponse, strOld & strChunk, strOld) IsNot strOld
                 End If
             End If
         Catch

@@ -37,7 +37,11 @@ Public Class RPRInitializer
                 If intBytesToRead <> intBytesRead Then Exceptions("[RPRInitializer.DataReceivedEvent] Byte count received does not match byte count expected")
                 ' This runs on the port's event thread while the init code polls the same string.
                 ' Each chunk is trimmed, so spaces at chunk edges are lost.
-                strCommandResponse &= GetString(bytReceived).Trim
+                Dim strChunk As String = GetString(bytReceived).Trim
+                Dim strOld As String
+                Do
+                    strOld = strCommandResponse
+                Loop While Threading.Interlocked.CompareExchange(strCommandResponse, strOld & strChunk, strOld) IsNot strOld
             End If
         End If
 
