@@ -245,7 +245,7 @@ Public Class RadioNetworkParameters
                     If lstOldMPS(I) <> lstNewMPS(I) Then blnRegister = True
                 Next
             Else
-                If lstNewMPS.Count > 0 Then blnRegister = True
+                blnRegister = True
             End If
             If blnRegister Then RegisterMPSviaInternet(lstNewMPS)
 
