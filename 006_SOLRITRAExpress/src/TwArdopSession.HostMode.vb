@@ -207,7 +207,7 @@ Partial Public Class TwArdopSession
                 If intFavoriteBandwidth = 0 Then intFavoriteBandwidth = 2500
                 intPathQuality = LookupChannelPathQuality(strRmtCallsign, strCenterFrequency)
                 If intPathQuality <> intCurrPathQuality Then
-                    cmbFavoriteChannels.Items(intChan) = FormatFavoriteChannel(strRmtCallsign, strCenterFrequency, intFavoriteBandwidth, intPathQuality, "", "")
+                    cmbFavoriteChannels.Items(intChan) = FormatFavoriteChannel(strRmtCallsign, strCenterFrequency, intFavoriteBandwidth, intPathQuality, strRadioOne, strRadioTwo)
                 End If
             Catch
                 If blnFormClosing Then Exit Sub
@@ -239,9 +239,9 @@ Partial Public Class TwArdopSession
             If CheckFavoriteEntry(cmbFavoriteChannels, strChannel) = False Then
                 If MessageBox.Show("Add " & StripPathQuality(strChannel) & " to favorites?", "Confirm adding favorite", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
                     cmbFavoriteChannels.Items.Insert(0, strChannel)
+                    cmbFavoriteChannels.Text = strChannel
+                    StoreFavoriteChannelList()
                 End If
-                cmbFavoriteChannels.Text = strChannel
-                StoreFavoriteChannelList()
             Else
                 MessageBox.Show("You already have an entry for this channel in your favorites list")
             End If
