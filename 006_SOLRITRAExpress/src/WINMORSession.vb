@@ -125,7 +125,7 @@ Public Class WINMORSession
 		End If
 
 		Dim strEntry As String = strCallsign & "|" & Format(dblFrequency, "0.000") & vbCrLf
-		If strTempData.IndexOf(strEntry) <> -1 Then Return
+		If (vbCrLf & strTempData).IndexOf(vbCrLf & strEntry) <> -1 Then Return
 
 		strTempData &= strEntry
 		My.Computer.FileSystem.WriteAllText(strDataDirectory & "WINMOR Peer Stations.dat", strTempData, False)
@@ -755,7 +755,8 @@ Public Class WINMORSession
 		objB2Protocol = New B2Protocol
 		objB2Protocol.B2PeerToPeer = blnPeerToPeer
 
-		' A process id left in the INI file from an earlier run is killed first. Errors are
+		' A process id left in the INI file from an earlier run is killed first if that process still
+		' runs the WINMOR TNC. Errors are
 		' ignored because that process may already be gone.
 		intTNCProcessId = objINIFile.GetInteger("WINMOR TNC", "Process Id", -1)
 
@@ -763,9 +764,11 @@ Public Class WINMORSession
 
 			Try
 				Dim objProc As System.Diagnostics.Process = Process.GetProcessById(intTNCProcessId)
-				objProc.Kill()
-				Log("*** Existing WINMOR TNC process " & intTNCProcessId.ToString & " killed." & Chr(13))
-				System.Threading.Thread.Sleep(1000)
+				If objProc.ProcessName = "WINMOR TNC" Then
+					objProc.Kill()
+					Log("*** Existing WINMOR TNC process " & intTNCProcessId.ToString & " killed." & Chr(13))
+					System.Threading.Thread.Sleep(1000)
+				End If
 			Catch
 			End Try
 
