@@ -388,7 +388,7 @@ Public Class StandardFormsUpdate
             If strLine.ToLower.StartsWith(strAppName.ToLower) And strLine.ToLower.Contains(".zip") Then
                 strAfileVersionParts = GetAutoupdateVersionInfo(strLine)
                 If CompareVersions(strAppVersion, strAfileVersionParts(0)) >= 0 _
-                        And (CompareVersions(strAfileVersionParts(1), strAppVersion) > 0 Or blnFormsUpdateForce) _
+                        And (CompareVersions(strAfileVersionParts(1), strAppVersion) = 1 Or (CompareVersions(strAfileVersionParts(1), strAppVersion) = 2 And strAfileVersionParts(1) <> strAppVersion) Or blnFormsUpdateForce) _
                         And CompareVersions(strAfileVersionParts(1), strMaxApp) >= 0 _
                         And CompareVersions(strAfileVersionParts(0), strMaxData) >= 0 Then
                     strResult = strLine
@@ -437,6 +437,7 @@ Public Class StandardFormsUpdate
     ''' App_1-0-0-0_2-0-0-0.zip gives 2.0.0.0.
     ''' </summary>
     Private Function ExtractUpdateVersion(strFileName As String) As String
+        If strFileName IsNot Nothing AndAlso strFileName.IndexOf("|") > 0 Then strFileName = strFileName.Substring(0, strFileName.IndexOf("|"))
         ' The length guard keeps the Substring that removes the four-character extension from
         ' failing on short input.
         If strFileName Is Nothing OrElse strFileName.Length < 6 Then Return ""
