@@ -286,6 +286,11 @@ Public Class FormsTemplatesTests
         ResetPathQualityIndices()
         Assert.Equal(Date.UtcNow.Hour, LookupChannelPathQuality("K1ABC", "14105"))
         Assert.Equal(96, LookupChannelPathQuality("W1AW", "7103.5"))
+
+        ' A blank line in the channel list ends no reading: the gateway after it keeps its quality
+        File.WriteAllText(strDataDirectory & "SOLRITRA Channels.dat", "W1AW|FN31PR|7103500|50|00-23|PUBLIC" & vbCrLf & vbCrLf & "K1ABC|FN42AA|14105000|21|00-23|PUBLIC" & vbCrLf)
+        ResetCallsignToGridSquare()
+        Assert.Equal(Date.UtcNow.Hour, LookupChannelPathQuality("K1ABC", "14105"))
     End Sub
 
     <Fact>
@@ -374,6 +379,28 @@ Public Class FormsTemplatesTests
         Assert.True(blnAutoupdateRestart)
         Assert.Equal("new help", File.ReadAllText(strExecutionDirectory & "Docs/Help.txt"))
         Assert.False(Directory.Exists(strExecutionDirectory & "Autoupdate"))
+    End Sub
+
+    <Fact>
+    Public Sub ProgramUpdateThatCannotBeUnpackedDoesNotRestart()
+        Dim strUpdates As String = strFolder & "/updates"
+        Directory.CreateDirectory(strUpdates)
+        File.WriteAllText(strUpdates & "/SOLRITRA Express_0-0-0-0_99-0-0-0.zip", "not a zip")
+        Dim intHandle As IntPtr = frmMain.Handle
+        blnAutoupdateRestart = False
+
+        Using objServer As Process = StartWebServices(strUpdates), objAnswerer As New ModalAnswerer
+            Dim objUpdate As New Autoupdate(False)
+            Try
+                objUpdate.SetAutoudateCheckInterval(0)
+                Assert.True(WaitFor(Function() Directory.GetFiles(strLogsDirectory, "* Autoupdate *.log").Any(Function(f) File.ReadAllText(f).Contains("Autoupdate check is finished")), 30))
+                WaitFor(Function() blnAutoupdateRestart, 3)
+            Finally
+                objUpdate.Close()
+                objServer.Kill()
+            End Try
+        End Using
+        Assert.False(blnAutoupdateRestart)
     End Sub
 
     <Fact>
@@ -487,5 +514,27 @@ Public Class FormsTemplatesTests
         tmrPerson.Dispose()
         Return intPins
     End Function
+
+    <Fact>
+    Public Sub TwoReportsWithNoPositionAtOneTimeAreBothKept()
+        Dim dttSent As Date = Date.UtcNow
+        For Each strSender As String In {"W1AW", "K1ABC"}
+            Dim objMessage As New Message With {.MessageDate = dttSent, .Sender = strSender, .Source = strSender, .Subject = "Status", .Body = "Fine"}
+            Assert.True(objFormData.ParseFormDataFile(objMessage, "MapFileName=Status" & vbCrLf & "Condition:M:Good,Bad=Good" & vbCrLf))
+        Next
+        Assert.Equal(2, objFormData.GetFormSet("Status").lstRecords.Count)
+    End Sub
+
+    <Fact>
+    Public Sub FormLabelEarlyInTheBodyOfATemplateWithDefsStaysInTheMessage()
+        File.WriteAllText(strExecutionDirectory & "N0CALL\Templates\Relay.txt", "Def: station=Town hall shelter" & vbCrLf & "Def: contact=Desk officer on duty" & vbCrLf &
+            "Subj: Relay from <station>" & vbCrLf & "Msg:" & vbCrLf & "Form: paper copy follows" & vbCrLf)
+        Dim objTemplate As New Template(Nothing)
+        Using objAnswerer As New ModalAnswerer
+            Assert.True(objTemplate.ReadTemplate(New Template.TemplateReadArgs With {.strTemplateFile = "Relay"}), String.Join("; ", objAnswerer.lstShown))
+        End Using
+        Assert.Equal("Relay from Town hall shelter", objTemplate.strSubject)
+        Assert.StartsWith("Form: paper copy follows", objTemplate.strMessage)
+    End Sub
 
 End Class

@@ -172,4 +172,32 @@ Public Class MainJobsTests
         dlgSetup.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub RemovedContactStaysRemovedAfterClose()
+        objExpressDatabase.AddContact(New ContactEntry With {.strContact = "w1aw", .strName = "Club"})
+        objExpressDatabase.SaveContacts()
+        objExpressDatabase.RemoveContact("Club")
+        objExpressDatabase.Close()
+
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        Assert.Null(objExpressDatabase.FindContact("CLUB"))
+    End Sub
+
+    <Fact>
+    Public Sub RegisterChangeIsWrittenAtCloseAfterAFailedWrite()
+        Dim strId As String = PostToOutbox("Kept")
+        objExpressDatabase.ChangeFolder(strId, "Saved Items", False)
+        ' A folder in the place of Registry.txt makes the write fail
+        File.Delete(strDataDirectory & "Registry.txt")
+        Directory.CreateDirectory(strDataDirectory & "Registry.txt")
+        objExpressDatabase.WriteRegistry("Test")
+        Directory.Delete(strDataDirectory & "Registry.txt")
+        objExpressDatabase.Close()
+
+        objExpressDatabase = New ExpressDatabase
+        objExpressDatabase.Initialize("N0CALL")
+        Assert.True(objExpressDatabase.IsMIDInFolder(strId, "Saved Items"))
+    End Sub
+
 End Class

@@ -109,6 +109,21 @@ Public Class SessionDialTests
     End Sub
 
     <Fact>
+    Public Sub WinmorChannelWithNoPathIndexIsListedWithQualityZero()
+        File.WriteAllText(strDataDirectory & "SOLRITRA Channels.dat", "W1AW-10|FN31PR|14105000|22||PUBLIC" & vbCrLf)
+        File.WriteAllText(strDataDirectory & "SOLRITRA Path Indices.dat", "JO01AA.7100000" & vbTab & String.Join("|", Enumerable.Repeat("50", 24)) & vbCrLf)
+        Dim strQuality As String = ""
+        Using frmSelector As New ChannelsSelector
+            AddHandler frmSelector.Shown, Sub()
+                                              strQuality = frmSelector.grdChannels.Rows(0).Cells(6).Value.ToString
+                                              frmSelector.mnuExit.PerformClick()
+                                          End Sub
+            frmSelector.ShowSelector(21, 22, Nothing)
+        End Using
+        Assert.Equal("0", strQuality)
+    End Sub
+
+    <Fact>
     Public Sub ClosingPacketP2PEndsTheSessionInTheMainWindow()
         Dim intPort As Integer = FreePort()
         StartStandIn("TncHosts", "kiss=" & intPort.ToString, intPort, lstProcesses)
@@ -127,6 +142,26 @@ Public Class SessionDialTests
         frmSession.Close()
         Assert.Equal("No active session.", strStatus)
         Assert.True(blnStartEnabled)
+    End Sub
+
+    <Fact>
+    Public Sub PacketP2PAutoconnectCountsDownAgainAfterAScriptError()
+        Dim intPort As Integer = FreePort()
+        StartStandIn("TncHosts", "kiss=" & intPort.ToString, intPort, lstProcesses)
+        objINIFile.WriteString("Packet TNC", "Packet TNC", "KISS")
+        objINIFile.WriteString("Packet TNC", "Packet Serial Port", "TCP")
+        objINIFile.WriteInteger("Packet TNC", "TCPPort", intPort)
+        objINIFile.WriteString("Packet TNC", "AutoConnect", "2 seconds")
+        Dim frmSession As PacketP2PSession = CType(OpenSession("Packet P2P"), PacketP2PSession)
+        Try
+            ' Script calls with no script selected: the autoconnect fails and must count down again.
+            frmSession.cmbConnectionType.Text = "Script"
+            Assert.True(WaitFor(Function() frmSession.txtPacketSession.Text.Contains("No packet script was selected"), 30), "no autoconnect")
+            Assert.True(WaitFor(Function() frmSession.tsAutoconnect.Text.EndsWith("00:01"), 10), "the autoconnect stopped")
+        Finally
+            frmMain.Dispose()
+            frmSession.Close()
+        End Try
     End Sub
 
 End Class

@@ -143,4 +143,20 @@ Public Class SessionFormsTests
         Assert.Empty(objDialogs.lstTitles)
     End Sub
 
+    ' A baud typed into the Pactor TNC setup that is no number keeps the baud before; the rest is saved.
+    <Fact>
+    Public Sub PactorSetupWithABaudThatIsNoNumberSavesTheRest()
+        intPactorSerialBaud = 38400
+        intPactorCsDelay = 50
+        intPactorCallTries = 35
+        Dim dlgSetup As New PactorSetup("Tortatra")
+        dlgSetup.Show()
+        dlgSetup.cmbTNCSerialBaud.Text = "fast"
+        dlgSetup.txtIPport.Text = "3001"
+        dlgSetup.btnUpdate.PerformClick()
+        Assert.Equal(38400, objINIFile.GetInteger("Pactor TNC", "Baud", 0))
+        Assert.Equal("3001", objINIFile.GetString("Pactor TNC", "IP Port", ""))
+        dlgSetup.Dispose()
+    End Sub
+
 End Class

@@ -141,6 +141,23 @@ Public Class SessionSerialTncTests
     End Sub
 
     <Fact>
+    Public Sub PtcInPacketHostModeGetsTheTxDelayInTensOfMilliseconds()
+        ' The TX Delay setting is in milliseconds (400 by default); the PTC's TX takes 10 ms units.
+        Dim sbdLog As New System.Text.StringBuilder
+        Dim intPort As Integer = FreePort()
+        StartStandIn("SerialTncs", "scs=" & intPort.ToString, intPort, lstProcesses, sbdLog)
+        Dim frmSession As PacketSELSALORSession = OpenPacketSessionOnPseudoTerminal("tcp:127.0.0.1:" & intPort.ToString, "PTC-IIusb")
+        Try
+            Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 30), "the TNC was not ready")
+            SyncLock sbdLog
+                Assert.Contains("SCS < TX 40" & Environment.NewLine, sbdLog.ToString)
+            End SyncLock
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PactorCallExchangesMessagesThroughTheScsTnc()
         Dim frmSession As PactorSELSALORSession = StartPactorCall()
         Try

@@ -133,6 +133,19 @@ Public Class SessionTncTests
         End Try
     End Sub
 
+    ' Without its TNC program the form says so and closes; it launches nothing after that.
+    <Fact>
+    Public Sub ArdopFormWithoutItsTncProgramClosesAndGoesNoFurther()
+        frmMain.cmbSessionType.Text = "Ardop Tortatra"
+        frmMain.StartSession()
+        Dim frmSession As System.Windows.Forms.Form = CType(objSession, System.Windows.Forms.Form)
+        Assert.True(WaitFor(Function() frmSession.IsDisposed, 30), "the form did not close")
+        Assert.Contains("is not found in the program directory", objDialogs.lstShown(0))
+        For Each strLog As String In Directory.GetFiles(strLogsDirectory, "SOLRITRA Express Exceptions *.log")
+            Assert.DoesNotContain("ArdopSession", File.ReadAllText(strLog))
+        Next
+    End Sub
+
     <Fact>
     Public Sub VaraCallExchangesMessagesThroughTheTnc()
         Dim intPort As Integer = StartTncHosts("vara")

@@ -210,6 +210,22 @@ Public Class StartSettingsTests
     End Sub
 
     <Fact>
+    Public Sub CallsignChangedInSitePropertiesKeepsTheOtherCallsigns()
+        strCallSigns = "N0CALL.1 N0CALL"
+        InitializeExpressPasswordEncryptionSeed()
+        StorePassword("N0CALL", "Oldpass12")
+        strMyPassword = "Oldpass12"
+        OpenMain("N0CALL")
+
+        OnDialog(Of SiteProperties)(Sub(dlgSetup)
+                                        dlgSetup.txtCallsign.Text = "N1NEW"
+                                        dlgSetup.btnOK.PerformClick()
+                                    End Sub)
+        frmMain.mnuProperties.PerformClick()
+        Assert.Equal("N0CALL.1 N1NEW", objINIFile.GetString("Properties", "Call signs", ""))
+    End Sub
+
+    <Fact>
     Public Sub AutoOpenDialogOffersTheWinmorSessions()
         OpenMain("N0CALL")
         Dim lstSessions As New List(Of String)

@@ -62,6 +62,22 @@ Public Class WebServiceJobsTests
     End Sub
 
     <Fact>
+    Public Sub SaveWithEveryMpsClearedRemovesTheRegistrations()
+        File.WriteAllText(strDataDirectory & "MPS Available.dat", "K1MPS" & vbCrLf)
+        Using frmParameters As New RadioNetworkParameters, objAnswerer As New ModalAnswerer
+            frmParameters.Show()
+            Assert.True(WaitFor(Function() frmParameters.cmbMPS1.Items.Count > 1, 30))
+            frmParameters.cmbMPS1.Text = "K1MPS"
+            frmParameters.btnRegisterMPSviaInternet.PerformClick()
+            Assert.Equal({"K1MPS"}, GetAllMPS().Keys)
+            frmParameters.cmbMPS1.Text = ""
+            frmParameters.btnSave.PerformClick()
+        End Using
+        Assert.Empty(GetAllMPS())
+        Assert.Equal("", objINIFile.GetString("N0CALL", "MPS1", ""))
+    End Sub
+
+    <Fact>
     Public Sub CatalogFetchedOverTheInternetIsListedByTheCatalogDialog()
         Assert.Equal("", UpdateCatalogListViaInternet())
         Using dlgCatalog As New SELSALORCatalog
