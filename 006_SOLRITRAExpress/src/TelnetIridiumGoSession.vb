@@ -1241,15 +1241,16 @@ L0:
 
     ''' <summary>
     ''' Sends a SetState task that turns internet off. It returns True without any call when the
-    ''' device is unreachable or already reports Disconnected; once a call is attempted,
-    ''' blnConnected and blnIridiumConnectionActive are cleared whatever the outcome.
+    ''' device is unreachable or already reports Disconnected, clearing blnIridiumConnectionActive;
+    ''' once a call is attempted, blnConnected and blnIridiumConnectionActive are cleared whatever
+    ''' the outcome.
     ''' </summary>
     Private Function IridiumDisconnect() As Boolean
         'Drop the internet connectivity from the Iridium GO.
         'Return True if successful
 
-        If Not blnCanAccessIridium Then Return True
-        If enmConnectionStatus = 0 Then
+        If Not blnCanAccessIridium OrElse enmConnectionStatus = 0 Then
+            blnIridiumConnectionActive = False
             Return True
         End If
         ' Marking Failed makes any running IridiumConnect wait loop exit on its next pass.
@@ -1274,7 +1275,6 @@ L0:
         Try
             Dim objWS As New SOLRITRA_Express.IridiumGo.sdkClient
             SyncLock objDeviceLock
-                enmIridiumConnecting = IridiumConnectingStates.Idle
                 objResults = CallDevice(Function() objWS.performTask(objParams))
             End SyncLock
         Catch ex As Exception
@@ -1524,8 +1524,8 @@ L0:
 
                     Dim dblSpeed As Double = 0
                     Try
-                        ' Example: a reading of 1000 gives 0.539957; a parse error leaves 0.
-                        dblSpeed = Globals.ConvertStringToDouble(strSogKnots, "") * 0.000539957 'm/s to knots
+                        ' Example: a reading of 10 gives 19.44; a parse error leaves 0.
+                        dblSpeed = Globals.ConvertStringToDouble(strSogKnots, "") * (3600.0 / 1852.0) 'm/s to knots
 
                     Catch
                     End Try
