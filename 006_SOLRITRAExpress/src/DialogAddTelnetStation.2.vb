@@ -177,8 +177,9 @@ Public Class DialogAddTelnetStation
         txtPassword.UseSystemPasswordChar = True
     End Sub
     Private Sub btnUpdateMeshNodes_Click(sender As Object, e As EventArgs) Handles btnUpdateMeshNodes.Click
-        Dim frmUpdate As New DialogUpdateMeshNodes
-        frmUpdate.ShowDialog()
+        Using frmUpdate As New DialogUpdateMeshNodes
+            frmUpdate.ShowDialog()
+        End Using
         LoadMeshNodes()
     End Sub
     Private Sub cmbCallsign_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbCallsign.SelectedIndexChanged
