@@ -111,6 +111,19 @@ Public Class SessionFormsTests
     End Sub
 
     <Fact>
+    Public Sub PostOfficeStartWithNoServerChosenLeavesStartOn()
+        Dim frmSession As TelnetMESHSession = CType(OpenSession("Telnet Post Office"), TelnetMESHSession)
+        Try
+            Assert.True(WaitFor(Function() frmSession.mnuStart.Enabled, 10), "the session did not start")
+            frmSession.mnuStart.PerformClick()
+            Assert.Contains("You must select a server to connect to.", objDialogs.lstShown)
+            Assert.True(frmSession.mnuStart.Enabled)
+        Finally
+            CloseSession(frmSession)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub IridiumGoThatDoesNotAnswerKeepsStartOff()
         Dim frmSession As TelnetIridiumGoSession = CType(OpenSession("Iridium GO Tortatra"), TelnetIridiumGoSession)
         Try
