@@ -244,9 +244,13 @@ Public Class PacketP2PChannelSelector
 
         Dim sb As New Text.StringBuilder
 
+        ' The whole file is replaced by the grid contents, so rows removed or edited this session
+        ' are written as shown.
         For Each objRow As DataGridViewRow In grdChannels.Rows
             If objRow.Cells(0).Value IsNot Nothing AndAlso objRow.Cells(0).Value.ToString <> "" Then
                 Try
+                    ' A row with an empty cell in any column throws on ToString and is left out of
+                    ' the file without notice.
                     sb.AppendLine(objRow.Cells(0).Value.ToString & "|" & objRow.Cells(1).Value.ToString & "|" & objRow.Cells(2).Value.ToString & "|" & objRow.Cells(3).Value.ToString & "|" & objRow.Cells(4).Value.ToString)
                 Catch ex As Exception
                 End Try
@@ -268,33 +272,7 @@ Public Class PacketP2PChannelSelector
         'This writes the current contents of the grid, 
         'and may have been changed as new stations were added during ths session.
 
-        Dim sb As New Text.StringBuilder
-
-        ' The whole file is replaced by the grid contents, so rows removed or edited this session
-        ' are written as shown.
-        For Each objRow As DataGridViewRow In grdChannels.Rows
-
-            If objRow.Cells(0).Value IsNot Nothing Then
-                If objRow.Cells(0).Value.ToString <> "" Then
-                    Try
-                        ' A row with an empty cell in any column throws on ToString and is left
-                        ' out of the file without notice.
-                        Dim sLine As String = objRow.Cells(0).Value.ToString & "|" & objRow.Cells(1).Value.ToString & "|" & objRow.Cells(2).Value.ToString & "|" & objRow.Cells(3).Value.ToString & "|" & objRow.Cells(4).Value.ToString
-                        sb.AppendLine(sLine)
-                    Catch ex As Exception
-                    End Try
-                End If
-            End If
-
-        Next
-
-        Dim sData As String = strDataDirectory & "Packet Peer Stations.dat"
-
-        Try
-            System.IO.File.WriteAllText(sData, sb.ToString)
-        Catch ex As Exception
-            MessageBox.Show("Excpetion writing to " & sData & " " & ex.Message)
-        End Try
+        Call SaveGridToFile()
 
         'Save the size of the datagrid columns
         objINIFile.WriteString("Session Form", "P2P FM Channels column widths", SaveColumnWidths(grdChannels))
