@@ -222,18 +222,7 @@ Public Class CSVparse
 
             If strInLine(intIndex2) = """" Then
                 ' Ignore characters inside of quotes
-                intIndex2 += 1
-                While intIndex2 < intNumChars
-                    If strInLine(intIndex2) = """" Then
-                        If (intIndex2 < intNumChars - 1) AndAlso (strInLine(intIndex2 + 1) = """") Then
-                            intIndex2 += 2
-                        Else
-                            Exit While
-                        End If
-                    Else
-                        intIndex2 += 1
-                    End If
-                End While
+                intIndex2 = FindClosingQuote(strInLine, intIndex2 + 1)
                 intIndex2 += 1 ' *** Skip over close-quote
                 ' Spaces after a closing quote are skipped so the following delimiter is found.
                 While (intIndex2 < intNumChars) AndAlso (strInLine(intIndex2) = " ")
@@ -256,6 +245,27 @@ Public Class CSVparse
 
     End Function
 
+    ''' <summary>
+    ''' Returns the index of the quote that ends a quoted field whose text starts at intIndex,
+    ''' stepping over doubled quotes; the line length when no quote ends it.
+    ''' </summary>
+    Private Function FindClosingQuote(ByVal strInLine As String, ByVal intIndex As Integer) As Integer
+
+        While intIndex < strInLine.Length
+            If (strInLine(intIndex) = """") Then
+                If (intIndex < strInLine.Length - 1) AndAlso (strInLine(intIndex + 1) = """") Then ' *** Check for two quotes together
+                    intIndex += 2
+                Else
+                    Exit While
+                End If
+            Else
+                intIndex += 1
+            End If
+        End While
+        Return intIndex
+
+    End Function
+
     Private Sub ParseLine(ByVal strInLine As String, ByVal intIndex As Integer)
 
         Dim intNumChars As Integer
@@ -274,17 +284,7 @@ Public Class CSVparse
                 intIndex2 += 1
                 intStartUnquotedString = intIndex2
                 ' An unclosed quote takes the rest of the line as the field.
-                While intIndex2 < intNumChars
-                    If (strInLine(intIndex2) = """") Then
-                        If (intIndex2 < intNumChars - 1) AndAlso (strInLine(intIndex2 + 1) = """") Then ' *** Check for two quotes together
-                            intIndex2 += 2
-                        Else
-                            Exit While
-                        End If
-                    Else
-                        intIndex2 += 1
-                    End If
-                End While
+                intIndex2 = FindClosingQuote(strInLine, intIndex2)
                 ' We've reached the end or found a non-quoted-quote
                 m_strLines(intIndex, intField) = strInLine.Substring(intStartUnquotedString, intIndex2 - intStartUnquotedString)
                 ' For example, "say ""hi""" becomes say "hi".
