@@ -40,6 +40,15 @@ Public Class SessionDialTests
         Next
     End Sub
 
+    ' A KISS TNC over TCP from the TncHosts stand-in, set up as the packet sessions' TNC.
+    Private Sub UseKissTncStandIn()
+        Dim intPort As Integer = FreePort()
+        StartStandIn("TncHosts", "kiss=" & intPort.ToString, intPort, lstProcesses)
+        objINIFile.WriteString("Packet TNC", "Packet TNC", "KISS")
+        objINIFile.WriteString("Packet TNC", "Packet Serial Port", "TCP")
+        objINIFile.WriteInteger("Packet TNC", "TCPPort", intPort)
+    End Sub
+
     ' Opens the session type as the main window's Start Session does, once its TNC is ready.
     Private Function OpenSession(strType As String) As System.Windows.Forms.Form
         frmMain.cmbSessionType.Text = strType
@@ -125,11 +134,7 @@ Public Class SessionDialTests
 
     <Fact>
     Public Sub ClosingPacketP2PEndsTheSessionInTheMainWindow()
-        Dim intPort As Integer = FreePort()
-        StartStandIn("TncHosts", "kiss=" & intPort.ToString, intPort, lstProcesses)
-        objINIFile.WriteString("Packet TNC", "Packet TNC", "KISS")
-        objINIFile.WriteString("Packet TNC", "Packet Serial Port", "TCP")
-        objINIFile.WriteInteger("Packet TNC", "TCPPort", intPort)
+        UseKissTncStandIn()
         Dim frmSession As System.Windows.Forms.Form = OpenSession("Packet P2P")
         Assert.False(frmMain.mnuStartSession.Enabled)
         Dim strStatus As String = "", blnStartEnabled As Boolean
@@ -146,11 +151,7 @@ Public Class SessionDialTests
 
     <Fact>
     Public Sub PacketP2PAutoconnectCountsDownAgainAfterAScriptError()
-        Dim intPort As Integer = FreePort()
-        StartStandIn("TncHosts", "kiss=" & intPort.ToString, intPort, lstProcesses)
-        objINIFile.WriteString("Packet TNC", "Packet TNC", "KISS")
-        objINIFile.WriteString("Packet TNC", "Packet Serial Port", "TCP")
-        objINIFile.WriteInteger("Packet TNC", "TCPPort", intPort)
+        UseKissTncStandIn()
         objINIFile.WriteString("Packet TNC", "AutoConnect", "2 seconds")
         Dim frmSession As PacketP2PSession = CType(OpenSession("Packet P2P"), PacketP2PSession)
         Try
