@@ -99,7 +99,7 @@ Public Class VaraSetup
                 Exit Sub
             End If
         Catch ex As Exception
-            MessageBox.Show("Invalid TNC modem path: " & strVaraProgramPath, "Invalid TNC modem path", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("Invalid TNC modem path: " & strVaraProgramFile, "Invalid TNC modem path", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtVaraProgram.Focus()
             Exit Sub
         End Try
@@ -185,16 +185,17 @@ Public Class VaraSetup
     ''' Only fills the path box. The chosen file is checked when Update is pressed.
     ''' </summary>
     Private Sub btnBrowse_Click(sender As Object, e As EventArgs) Handles btnBrowse.Click
-        Dim OpenFileDialog = New OpenFileDialog()
+        Using OpenFileDialog = New OpenFileDialog()
 
-        OpenFileDialog.Title = "Please select the Vara HF program file"
-        OpenFileDialog.DefaultExt = "exe"
-        OpenFileDialog.Filter = "exe files (*.exe)|*.exe|All files (*.*)|*.*"
-        OpenFileDialog.FilterIndex = 1
+            OpenFileDialog.Title = "Please select the Vara HF program file"
+            OpenFileDialog.DefaultExt = "exe"
+            OpenFileDialog.Filter = "exe files (*.exe)|*.exe|All files (*.*)|*.*"
+            OpenFileDialog.FilterIndex = 1
 
-        Dim result = OpenFileDialog.ShowDialog()
-        If result = DialogResult.OK Then
-            txtVaraProgram.Text = OpenFileDialog.FileName
-        End If
+            Dim result = OpenFileDialog.ShowDialog()
+            If result = DialogResult.OK Then
+                txtVaraProgram.Text = OpenFileDialog.FileName
+            End If
+        End Using
     End Sub
 End Class
