@@ -152,7 +152,7 @@ CloseConnection:
             Return strResult
 
         Catch ex As Exception
-            objConnection.Close()
+            If objConnection IsNot Nothing Then objConnection.Close()
             Err.Raise(Err.Number, Me, Err.Description)
             Return ""
 
