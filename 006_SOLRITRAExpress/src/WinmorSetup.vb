@@ -12,33 +12,36 @@ Public Class WinmorSetup
     End Sub
 
     Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
-        blnWMMorseIdEnabled = chkMorseCodeId.Checked
-        strWMCaptureDevice = cmbCapture.Text.Trim
-        strWMPlaybackDevice = cmbPlayback.Text.Trim
-        strWMTNCAddress = txtTNCAddress.Text.Trim
+        Dim intCommandPort, intBandwidth, intDriveLevel As Integer
         Try
-            intWMCommandPort = Convert.ToInt32(nudCommandPort.Value)
+            intCommandPort = Convert.ToInt32(nudCommandPort.Value)
         Catch
             MessageBox.Show("Invalid value specified for Command Port")
             nudCommandPort.Focus()
             Exit Sub
         End Try
         Try
-            ' Empty text, when no bandwidth is selected, fails here. The fields set above stay
-            ' updated after this exit.
-            intWMBandwidth = CInt(cmbBandwidth.Text.Trim)
+            ' Empty text, when no bandwidth is selected, fails here.
+            intBandwidth = CInt(cmbBandwidth.Text.Trim)
         Catch
             MessageBox.Show("Invalid value specified for Bandwidth")
             cmbBandwidth.Focus()
             Exit Sub
         End Try
         Try
-            intWMDriveLevel = Convert.ToInt32(nudDriveLevel.Value)
+            intDriveLevel = Convert.ToInt32(nudDriveLevel.Value)
         Catch
             MessageBox.Show("Invalid value specified for Drive Level")
             nudDriveLevel.Focus()
             Exit Sub
         End Try
+        blnWMMorseIdEnabled = chkMorseCodeId.Checked
+        strWMCaptureDevice = cmbCapture.Text.Trim
+        strWMPlaybackDevice = cmbPlayback.Text.Trim
+        strWMTNCAddress = txtTNCAddress.Text.Trim
+        intWMCommandPort = intCommandPort
+        intWMBandwidth = intBandwidth
+        intWMDriveLevel = intDriveLevel
         objINIFile.WriteInteger("Winmor TNC", "Bandwidth", intWMBandwidth)
         objINIFile.WriteInteger("Winmor TNC", "Drive Level", intWMDriveLevel)
         objINIFile.WriteString("Winmor TNC", "Capture Device", strWMCaptureDevice)
