@@ -164,8 +164,8 @@ Public Class StandardFormsUpdate
     ''' otherwise. The progress window is closed on every path that reaches the end.
     ''' </summary>
     Private Function PerformUpdate(blnProcessUpdateTestMode As Boolean, strUpdateFile As String, strLocalPath As String) As String
-        ' Returns an empty string at once when closing, without showing a window or downloading.
-        If blnAutoupdateClosing OrElse blnProgramClosing Then Return ""
+        ' Returns the cancellation text at once when closing, without showing a window or downloading.
+        If blnAutoupdateClosing OrElse blnProgramClosing Then Return "Standard forms update cancelled because the program is closing."
 
         Dim strAvailableVersion As String = ExtractUpdateVersion(strUpdateFile)
         Dim strErrorResult As String = ""
