@@ -282,9 +282,10 @@ Public Class Main
                             End If
                             Try
                                 objPort.Write(txtKeyboard.Text & vbCr)
-                            Catch
+                                txtKeyboard.Clear()
+                            Catch ex As Exception
+                                MessageBox.Show(ex.Message)
                             End Try
-                            txtKeyboard.Clear()
                     End Select
                 Case BufferType.Word
                     ' In word mode Backspace returns early so the text box can delete normally.
@@ -298,12 +299,13 @@ Public Class Main
                         Try
                             objPort.Write(txtKeyboard.Text & " ")
                             My.Computer.FileSystem.WriteAllText(strLog, txtKeyboard.Text & " ", True)
-                        Catch
+                            txtKeyboard.Clear()
+                        Catch ex As Exception
+                            MessageBox.Show(ex.Message)
                         End Try
                         ' KeyChar is zeroed here so the space is not typed into the cleared box. A
                         ' zero KeyChar also cannot match the vbCr case below.
                         e.KeyChar = ChrW(0)
-                        txtKeyboard.Clear()
                     End If
                     Select Case e.KeyChar
                         Case vbCr
@@ -313,10 +315,11 @@ Public Class Main
                             End If
                             Try
                                 objPort.Write(txtKeyboard.Text & vbCr)
-                            Catch
+                                txtKeyboard.Clear()
+                            Catch ex As Exception
+                                MessageBox.Show(ex.Message)
                             End Try
                             e.KeyChar = ChrW(0)
-                            txtKeyboard.Clear()
                     End Select
                 Case BufferType.Character
                     If blnLocalEcho = True Then
@@ -331,7 +334,8 @@ Public Class Main
                     End If
                     Try
                         objPort.Write(e.KeyChar)
-                    Catch
+                    Catch ex As Exception
+                        MessageBox.Show(ex.Message)
                     End Try
                     ' In character mode every key is sent at once, and the box is kept empty.
                     e.KeyChar = ChrW(0)
