@@ -34,7 +34,7 @@ public class GatewayStatus : WebServiceRequest
     public GatewayStatus()
     {
         HistoryHours = 6;
-        Mode = GatewayOperatingMode.Packet;
+        Mode = GatewayOperatingMode.AnyAll;
         ServiceCodes = "PUBLIC";
     }
 }
