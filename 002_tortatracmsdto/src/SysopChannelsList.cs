@@ -17,7 +17,7 @@ namespace tortatra.cms.dto
       public int HistoryHours { get; set; }
 
       /// <summary>
-      /// The description says the default is AnyAll, but the constructor sets Packet.
+      /// The default is AnyAll, as the description says; the constructor sets it.
       /// </summary>
       [DataMember(Order = 2)]
       [ApiMember(Name = "Mode", Description = "One of Packet, Pactor, Winmor, RobustPacket, or AnyAll (default: AnyAll)", ParameterType = "query,body", DataType = "GatewayOperatingMode", IsRequired = false)]
@@ -36,9 +36,9 @@ namespace tortatra.cms.dto
       public SysopChannelsList ()
       {
          HistoryHours = 6;
-         // Packet is set here, not the AnyAll named in the Mode description, so an unset mode
-         // filters to Packet.
-         OperatingMode = GatewayOperatingMode.Packet;
+         // AnyAll is set here, as named in the Mode description, so an unset mode
+         // does not filter by mode.
+         OperatingMode = GatewayOperatingMode.AnyAll;
          ServiceCodes = "PUBLIC";
       }
    }
