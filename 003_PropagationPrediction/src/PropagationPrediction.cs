@@ -91,9 +91,20 @@ namespace PropagationPrediction
 
          // Load the dll and get the address of the Predict routine
          pDll = LoadLibrary(strDVOApath);
-         // Looks up the export named Predict; the delegate made on the next line is what
+         if (pDll == IntPtr.Zero)
+         {
+            strError = "Cannot load dvoa.dll";
+            return false;
+         }
+         // Looks up the export named Predict; the delegate made below is what
          // PredictPropagation invokes.
          pAddressOfFunctionToCall = GetProcAddress(pDll, "Predict");
+         if (pAddressOfFunctionToCall == IntPtr.Zero)
+         {
+            strError = "Cannot find Predict in dvoa.dll";
+            UnloadDll();
+            return false;
+         }
          PredictFunction = (Predict)Marshal.GetDelegateForFunctionPointer(pAddressOfFunctionToCall, typeof(Predict));
          return true;
       }
