@@ -77,7 +77,7 @@ namespace XMLlib
                             stackXel.Push(xelRoot);
                             xelRoot = xelLast;
                         }
-                        else if (intDepth < xelRoot.intDepth + 1)
+                        else while (intDepth < xelRoot.intDepth + 1)
                         {
                             xelRoot = stackXel.Pop();
                         }
@@ -88,6 +88,7 @@ namespace XMLlib
                         }
                         xelLast = xelNew;
                         break;
+                    case XmlNodeType.CDATA:
                     case XmlNodeType.Text:
                         // Text is stored on the most recently opened element.
                         xelLast.strValue = CleanValue(xmlReader.Value, blnRemoveCrLf);
@@ -162,6 +163,19 @@ namespace XMLlib
                             xatNew.strValue = xmlReader.Value;
                             xelRoot.lstAttributes.Add(xatNew);
                         }
+                        xmlReader.MoveToElement();
+                        if (xmlReader.IsEmptyElement)
+                        {
+                            intOpenElements--;
+                            if (intOpenElements <= 0)
+                            {
+                                blnEnd = true;
+                            }
+                            else
+                            {
+                                xelRoot = stackXel.Pop();
+                            }
+                        }
                         break;
                     case XmlNodeType.EndElement:
                         intOpenElements--;
@@ -174,6 +188,7 @@ namespace XMLlib
                             xelRoot = stackXel.Pop();
                         }
                         break;
+                    case XmlNodeType.CDATA:
                     case XmlNodeType.Text:
                         // Only the last text node of an element is kept; earlier text from mixed
                         // content is overwritten.
@@ -332,7 +347,7 @@ namespace XMLlib
                 {
                     sbdRes.Append("&#9;");
                 }
-                else if (((byte)chrNext > 127 || Char.IsControl(chrNext)))
+                else if (((chrNext > 127 && !Char.IsSurrogate(chrNext)) || Char.IsControl(chrNext)))
                 {
                     sbdRes.Append("&#");
                     sbdRes.Append((int)chrNext);

@@ -33,4 +33,13 @@ public class XMLclassTests
         Assert.Equal("d", objRoot.ValueOf("b", "d"));
         Assert.Null(objRoot.Find("b"));
     }
+
+    // An empty element ends where it stands, and a CDATA section is the value of its element.
+    [Fact]
+    public void EmptyElementKeepsItsSiblingsAndCDataIsTheValue()
+    {
+        XMLelement objRoot = new XMLclass().Parse("<form><cc/><subject><![CDATA[Hello]]></subject></form>");
+        Assert.Equal(2, objRoot.lstElements.Count);
+        Assert.Equal("Hello", objRoot.ValueOf("subject"));
+    }
 }
