@@ -719,6 +719,7 @@ Public Class WINMORSession
 			Log("*** The WINMOR TNC.exe is not found in the program directory..." & Chr(13))
 			MsgBox("The WINMOR TNC.exe is not found in the program directory...", MsgBoxStyle.Information)
 			Me.Close()
+			Exit Sub
 		End If
 
 		' When a sound device is missing, the setup dialog is shown. OK restarts the session;
@@ -925,7 +926,7 @@ InitDone:
 				objIPPortCommands.Disconnect()
 				System.Windows.Forms.Application.DoEvents()
 				objIPPortCommands.Dispose()
-				objIPPortData = Nothing
+				objIPPortCommands = Nothing
 			End If
 
 			Dim blnOpen As Boolean

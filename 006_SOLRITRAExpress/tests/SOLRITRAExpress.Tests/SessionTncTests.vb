@@ -191,6 +191,20 @@ Public Class SessionTncTests
         Return intPort
     End Function
 
+    ' The WINMOR form without its TNC program also says so and closes, and launches nothing after that.
+    <Fact>
+    Public Sub WinmorFormWithoutItsTncProgramClosesAndGoesNoFurther()
+        objINIFile.WriteString("WINMOR TNC", "Capture Device", "Stand-in")
+        objINIFile.WriteString("WINMOR TNC", "Playback Device", "Stand-in")
+        frmMain.cmbSessionType.Text = "WINMOR SELSALOR"
+        frmMain.StartSession()
+        Assert.True(WaitFor(Function() System.Windows.Forms.Application.OpenForms("WINMORSession") Is Nothing, 30), "the form did not close")
+        Assert.Contains("is not found in the program directory", objDialogs.lstShown(0))
+        For Each strLog As String In Directory.GetFiles(strLogsDirectory, "SOLRITRA Express Exceptions *.log")
+            Assert.DoesNotContain("WINMORSession", File.ReadAllText(strLog))
+        Next
+    End Sub
+
     <Fact>
     Public Sub WinmorCallExchangesMessagesThroughTheTnc()
         UseWinmorStandIn()
