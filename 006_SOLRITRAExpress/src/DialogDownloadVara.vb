@@ -74,6 +74,7 @@ Public Class DialogDownloadVara
         If dlg.ShowDialog() = DialogResult.OK Then
             txtVaraProgram.Text = dlg.FileName
         End If
+        dlg.Dispose()
 
     End Sub
 

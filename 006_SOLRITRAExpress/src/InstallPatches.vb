@@ -31,6 +31,7 @@ Public Class InstallPatches
         If dlg.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             txtPatchFile.Text = dlg.FileName
         End If
+        dlg.Dispose()
 
     End Sub
 

@@ -140,6 +140,7 @@ Public Class VaraFMSetup
         If fd.ShowDialog() = Windows.Forms.DialogResult.OK Then
             txtVaraProgram.Text = fd.FileName
         End If
+        fd.Dispose()
 
     End Sub
 

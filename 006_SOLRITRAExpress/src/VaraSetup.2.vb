@@ -114,6 +114,7 @@ Public Class VaraSetup
         If ofd.ShowDialog = DialogResult.OK Then
             txtVaraProgram.Text = ofd.FileName
         End If
+        ofd.Dispose()
     End Sub
 
 
