@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 24: the Vara FM channel list the web-service stand-in (stubs/WebServices) serves, the dial
+''' The Vara FM channel list the web-service stand-in (stubs/WebServices) serves, the dial
 ''' and the propagation question of the VARA form in Vara FM, a WINMOR channel whose path quality is
 ''' "Missing", and the main window after the Packet P2P form closes. The session forms are opened as
 ''' the main window's Start Session does, against the TNC stand-ins (stubs/TncHosts) on free ports.
