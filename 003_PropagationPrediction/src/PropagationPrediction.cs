@@ -160,7 +160,7 @@ namespace PropagationPrediction
          int[,] intReturnArray = new int[24, 2];
          DateTime startDate = new DateTime();
          RangeBearing objRangeBearing = new RangeBearing();
-         bool blnHighBand;
+         bool blnShortPath;
          int intScaledFrequency;
 
          // Clear the error
@@ -171,20 +171,20 @@ namespace PropagationPrediction
 
          // Reject prediction if less than 50km or less than 70km for frequency < 10MHz
          objRangeBearing = RangeAndBearing(strFromGridSquare, strToGridSquare);
-         // blnHighBand marks a path too short to predict. RangeAndBearing returns 1000 km when a
+         // blnShortPath marks a path too short to predict. RangeAndBearing returns 1000 km when a
          // locator fails to convert, so a bad locator never takes this branch and fails later in
          // CreateDVOACapQuery instead.
-         blnHighBand = false;
+         blnShortPath = false;
          
          // Example: at 7000 with a 60 km range the first test holds; at 14000 with 60 km neither
          // test holds and the library is called.
          if (dblFrequency < 10000.0 && objRangeBearing.m_intRange < 70)
-            blnHighBand = true;
+            blnShortPath = true;
          else if (objRangeBearing.m_intRange < 50)
-            blnHighBand = true;
+            blnShortPath = true;
 
          // If the path is too short to predict, fill every hour with a fixed value scaled from the frequency
-         if (blnHighBand == true)
+         if (blnShortPath == true)
          {
             // Example: 7000 / 1500000 truncates to 0, giving 101 in every cell. This branch
             // returns before the timing update, so short paths are not counted in the average.
