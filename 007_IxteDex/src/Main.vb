@@ -51,7 +51,7 @@ Public Class Main
         blnLocalEcho = objINIFile.GetBoolean("Properties", "Local Echo", False)
         blnWordWrap = objINIFile.GetBoolean("Properties", "Word Wrap", True)
         blnUseTCP = objINIFile.GetBoolean("Properties", "Use TCP", False)
-        enmBufferType = objINIFile.GetInteger("Properties", "Buffer Type", 1)
+        enmBufferType = objINIFile.GetInteger("Properties", "Buffer Type", BufferType.Line)
 
         If My.Computer.FileSystem.DirectoryExists(Application.StartupPath & "\Logs") = False Then
             My.Computer.FileSystem.CreateDirectory(Application.StartupPath & "\Logs")
