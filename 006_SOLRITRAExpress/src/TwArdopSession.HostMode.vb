@@ -9,7 +9,7 @@ Partial Public Class TwArdopSession
     ''' <summary>
     ''' Set by the first Activated event, so the TNC is set up only once.
     ''' </summary>
-    Private eh As Boolean
+    Private blnActivated As Boolean
     Private bytLastFrameSent() As Byte
     Private intRepeatCount As Integer
 

@@ -24,10 +24,10 @@ Partial Public Class TwArdopSession
 
         Try
 
-            If eh = True Then
+            If blnActivated = True Then
                 Exit Sub
             Else
-                eh = True
+                blnActivated = True
             End If
 
             ' A port name of Nothing closes the window at once, while an empty name falls through
