@@ -402,10 +402,10 @@ Partial Public Class VaraSession
         ' to about fifteen more.
         Me.Cursor = Cursors.WaitCursor
 
-        ' The shutdown block runs only while ft is False, and it sets ft to True before doing
-        ' anything else.
-        If Not ft Then
-            ft = True
+        ' The shutdown block runs only while blnShutdownStarted is False, and it sets it to True
+        ' before doing anything else.
+        If Not blnShutdownStarted Then
+            blnShutdownStarted = True
             Thread.Sleep(100)
             ' do not save window position if window is minimized
             ' Example: if running VARA SCS with other programs in it and it was
@@ -668,10 +668,11 @@ Partial Public Class VaraSession
 
             Loop
             strPhase = "Check set tune"
-            ' The label is redrawn only when intOffset differs from the value last copied into fu.
+            ' The label is redrawn only when intOffset differs from the value last copied into
+            ' intShownTuneOffset.
             ' For example, -20 shows "Tune: -20", 15 shows "Tune: +15", and 0 clears the label.
-            If Not fu = intOffset Then
-                fu = intOffset
+            If Not intShownTuneOffset = intOffset Then
+                intShownTuneOffset = intOffset
                 If intOffset < 0 Then
                     lblTune.Text = "Tune: " & intOffset.ToString
                 ElseIf intOffset > 0 Then

@@ -70,8 +70,8 @@ Partial Public Class VaraSession
 
     Private blnActive As Boolean                                       ' true if session is active window
     Private blnFormClosing As Boolean = False                           ' true after call to FormClosing
-    Private ft As Boolean                                              ' true once the FormClosed shutdown has started
-    Private fu As Integer                                              ' tune offset last shown in lblTune
+    Private blnShutdownStarted As Boolean                              ' true once the FormClosed shutdown has started
+    Private intShownTuneOffset As Integer                              ' tune offset last shown in lblTune
 
     Private blnBusy As Boolean ' true if frequency shows busy (based on indications from the TNC)
     Private blnCmd As Boolean  ' true if in cmd state
