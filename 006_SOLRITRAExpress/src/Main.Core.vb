@@ -65,7 +65,7 @@ Partial Public Class Main
         blnUpdateGridSquareFromGPS = objINIFile.GetBoolean("GPS", "Update grid square from GPS", blnUpdateGridSquareFromGPS)
         If strGPSSerialPort <> "None" Then objGPS.OpenGPS(strGPSSerialPort, strGPSBaud, strGPSIPaddress, strGPSIPport, False)
 
-        ' The icons are not in the first commit: an empty image stands for them
+        ' The icon images are missing: an empty image stands for them
         AttachmentsIcon.Image = New Bitmap(1, 1)
         StateIcon.Image = AttachmentsIcon.Image
         SetFont()

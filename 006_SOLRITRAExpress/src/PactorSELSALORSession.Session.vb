@@ -1,5 +1,5 @@
-' PactorSELSALORSession members that no numbered piece holds: the Session interface, the form's
-' component container, Load, the start-up tick and closing, the Start/Stop menu state, the log, and
+' PactorSELSALORSession members in this file: the Session interface, the form's component
+' container, Load, the start-up tick and closing, the Start/Stop menu state, the log, and
 ' starting and stopping auto-connect.
 Partial Public Class PactorSELSALORSession
 

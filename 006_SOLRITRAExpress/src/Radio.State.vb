@@ -1,5 +1,5 @@
-' Radio members that no numbered piece holds: the event delegates, the radio log, and the saving and
-' restoring of the radio's own settings around a session.
+' Radio members in this file: the event delegates, the radio log, and the saving and restoring of
+' the radio's own settings around a session.
 Imports System.IO
 
 Public Delegate Sub RadioCommandEventHandler(bytCommand() As Byte)

@@ -1,5 +1,5 @@
-' TwArdopSession members that no numbered piece holds: sending host-mode frames, closing the serial
-' port and the radio, the favourite and best-channel lists, the channel fields' handlers, the poll
+' TwArdopSession members in this file: sending host-mode frames, closing the serial port and the
+' radio, the favourite and best-channel lists, the channel fields' handlers, the poll
 ' timer and the form's closing.
 Imports System.IO.Ports
 Imports System.Threading

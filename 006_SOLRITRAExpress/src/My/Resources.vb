@@ -1,7 +1,7 @@
 Namespace My.Resources
 
-    ' The project's image resources. Their image files are not in the first commit, so each name the
-    ' code uses gives a blank 16 x 16 placeholder image.
+    ' The project's image resources. Their image files are missing, so each name the code uses
+    ' gives a blank 16 x 16 placeholder image.
     Friend Module Resources
 
         Private objResourceManager As Global.System.Resources.ResourceManager
