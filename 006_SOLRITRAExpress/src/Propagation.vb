@@ -2,10 +2,10 @@ Imports PropagationPrediction
 
 ''' <summary>
 ''' Computes the hourly path quality from our grid square to each gateway grid square and frequency
-''' in "SOLRITRA Channels.dat" with PredictionClass (003), and writes "SOLRITRA Path Indices.dat"
-''' (key grid.frequency, a tab, then 24 "quality;reliability" values separated by "|") and
-''' "Path Quality.csv". The prediction library must stand in the program folder; without it
-''' nothing is written and the reason is shown.
+''' in "SOLRITRA Channels.dat" with PropagationPrediction's PredictionClass, and writes
+''' "SOLRITRA Path Indices.dat" (key grid.frequency, a tab, then 24 "quality;reliability" values
+''' separated by "|") and "Path Quality.csv". The prediction library must stand in the program
+''' folder; without it nothing is written and the reason is shown.
 ''' </summary>
 Public Class Propagation
 
@@ -83,8 +83,8 @@ Public Class Propagation
     End Sub
 
     ''' <summary>
-    ''' 003 converts six-character grid squares only: a four-character one is given as its centre
-    ''' subsquare (FN31 as FN31LL).
+    ''' PropagationPrediction converts six-character grid squares only: a four-character one is given
+    ''' as its centre subsquare (FN31 as FN31LL).
     ''' </summary>
     Public Shared Function PredictionGridSquare(strGridSquare As String) As String
         Return If(strGridSquare.Trim.Length = 4, strGridSquare.Trim & "LL", strGridSquare)
