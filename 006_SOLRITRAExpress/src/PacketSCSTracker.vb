@@ -693,7 +693,7 @@ Public Class PacketSCSTracker
 
         intPosted += bytData.Count
 
-        intFullChunks = CInt(bytData.Length \ 128)
+        intFullChunks = bytData.Length \ 128
         intPartChunk = bytData.Length Mod 128
 
         If intFullChunks > 0 Then

@@ -608,7 +608,7 @@ Public Class PactorSCS
             intCRC = UpdCrc(bytFrame(intCrcHiByteIndex), intCRC)
         Next
         intCRC = Not intCRC
-        If CByte(bytFrame(intUpperbound - 1)) <> CByte(intCRC And &HFFS) Then
+        If bytFrame(intUpperbound - 1) <> CByte(intCRC And &HFFS) Then
             Return False
         ElseIf bytFrame(intUpperbound) <> CByte((intCRC And &HFF00) \ &H100) Then
             Return False
@@ -916,11 +916,11 @@ Public Class PactorSCS
         End If
 
         ' Divide data into 128-byte packets
-        Dim intNumberOf128BytePackets As Integer = CInt(bytDataToSend.Length \ 128)
-        Dim intRemainder As Integer = CInt(bytDataToSend.Length Mod 128)
+        Dim intNumberOf128BytePackets As Integer = bytDataToSend.Length \ 128
+        Dim intRemainder As Integer = bytDataToSend.Length Mod 128
         For intNextSend As Integer = 0 To intNumberOf128BytePackets - 1
             Dim bytData(127) As Byte
-            Array.Copy(bytDataToSend, CInt(intNextSend * 128), bytData, 0, 128)
+            Array.Copy(bytDataToSend, intNextSend * 128, bytData, 0, 128)
             PostDataPacket(bytData)
         Next
         If intRemainder <> 0 Then ' remainder not 0
@@ -2712,7 +2712,7 @@ Public Class PactorSCS
         Get
             Dim intNewBPS As Integer
             Try
-                intNewBPS = intPactorBPS(CInt(intLinkLevel - 1))(intPactorSpeed)
+                intNewBPS = intPactorBPS(intLinkLevel - 1)(intPactorSpeed)
             Catch ex As Exception
                 intNewBPS = 0
             End Try
