@@ -1065,7 +1065,7 @@ Public Class PacketP2PSession
 
         objMain.UpdateMainStatusBar("No active session.", "", False)
         txtPacketSession.Clear()
-        Log("*** Closing...".ToString & vbCr)
+        Log("*** Closing..." & vbCr)
         ' Runs while the TNC object is still open, since FormClosed closes it afterwards.
         Cleanup()
     End Sub
