@@ -50,9 +50,7 @@ Public Class MergeFormVariables
         If strLastError <> "" Then Return Nothing
 
         Dim ProcessTagFields As New ProcessTagFields
-        Dim strDisplayHtmlFileName As String = ProcessTagFields.ConvertFormToHtmlFile(strDisplayFileName, dicVar)
-
-        Return strDisplayHtmlFileName
+        Return ProcessTagFields.ConvertFormToHtmlFile(strDisplayFileName, dicVar)
 
     End Function
 

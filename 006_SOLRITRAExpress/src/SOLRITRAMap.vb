@@ -686,8 +686,7 @@ Public Class SOLRITRAMap
 
         Dim LatRad As Double = DegreesToRadians(Latitude)
         Dim dblY As Double = ZoomFactor * (MapPixelLatitude0 - (ASinh(Math.Tan(LatRad)) * MapScaleLatitude))
-        Dim intY As Integer = CInt(0.5 + dblY)
-        Return intY
+        Return CInt(0.5 + dblY)
 
     End Function
 
