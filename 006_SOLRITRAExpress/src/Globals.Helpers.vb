@@ -3,7 +3,7 @@ Option Compare Text
 Imports System.IO
 Imports Microsoft.Win32
 
-' Globals members that the callers use but no file of the first commit holds.
+' Globals members: the channel list filters, the packet TNC queues and small helpers.
 Partial Public Module Globals
 
     ' Channel list filters (ChannelsFilter, ChannelsSelector); each default lies inside its control's range

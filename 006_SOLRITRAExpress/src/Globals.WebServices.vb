@@ -3,10 +3,9 @@ Option Compare Text
 Imports System.IO
 Imports Newtonsoft.Json.Linq
 
-' Globals members that ask the message server's web services directly (the callers use them but no
-' file of the first commit holds them). Each request is the same query the program otherwise sends
-' by radio to INQUIRY (subject CMSWEBSVC), made here with an HTTP GET below the interop object's
-' WebServicesURL.
+' Globals members that ask the message server's web services directly. Each request is the same
+' query the program otherwise sends by radio to INQUIRY (subject CMSWEBSVC), made here with an HTTP
+' GET below the interop object's WebServicesURL.
 Partial Public Module Globals
 
     ' The JSON answer to strQuery, or Nothing with the reason in strError
