@@ -898,7 +898,7 @@ Partial Public Module Globals
         Catch
         End Try
 
-        ' Always return Minimum date on parse error. Issue #261.
+        ' Always return Minimum date on parse error.
 
         Return New Date
 
