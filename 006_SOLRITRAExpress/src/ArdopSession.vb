@@ -660,7 +660,7 @@ Public Class ArdopSession
                             objRadio.USBMod = True
                         End If
                     ElseIf KHzToHz(strCenterFreq) >= 1800000 And KHzToHz(strCenterFreq) < 450000000 Then      'looks like a valid entry
-                        txtDialFrequency.Text = Format((CDbl(KHzToHz(strCenterFreq) / 1000) - 1.5), "0.000")            'convert center frequency to dial frequency
+                        txtDialFrequency.Text = Format((KHzToHz(strCenterFreq) / 1000 - 1.5), "0.000")            'convert center frequency to dial frequency
                         If objB2Protocol IsNot Nothing Then
                             objB2Protocol.SetFrequency(txtCenterFrequency.Text)
                         End If
@@ -1425,7 +1425,7 @@ Public Class ArdopSession
                 If KHzToHz(strCenterFreq) < 1800000 Then
                     txtDialFrequency.Clear()
                 ElseIf KHzToHz(strCenterFreq) >= 1800000 And KHzToHz(strCenterFreq) < 450000000 Then      'looks like a valid entry
-                    txtDialFrequency.Text = Format((CDbl(KHzToHz(strCenterFreq) / 1000) - 1.5), "0.000")        'convert center frequency to dial frequency
+                    txtDialFrequency.Text = Format((KHzToHz(strCenterFreq) / 1000 - 1.5), "0.000")        'convert center frequency to dial frequency
                     If Not objRadio Is Nothing Then
                         objRadio.SetFrequency(KHzToHz(strCenterFreq), "", True, 0)
                         objRadio.USBMod = True
@@ -2413,7 +2413,7 @@ Public Class ArdopSession
             'Clear the offset frequency until a valid dial frequency is entered
             txtDialFrequency.Clear()
         ElseIf KHzToHz(strCenterFreq) >= 1800000 And KHzToHz(strCenterFreq) < 450000000 Then      'looks like a valid entry
-            txtDialFrequency.Text = Format((CDbl(KHzToHz(strCenterFreq) / 1000) - 1.5), "0.000")          'convert center frequency to dial frequency
+            txtDialFrequency.Text = Format((KHzToHz(strCenterFreq) / 1000 - 1.5), "0.000")          'convert center frequency to dial frequency
 
             If objB2Protocol IsNot Nothing Then
                 objB2Protocol.SetFrequency(txtCenterFrequency.Text)

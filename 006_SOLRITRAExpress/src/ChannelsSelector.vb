@@ -100,7 +100,7 @@ Public Class ChannelsSelector
                         objRow.Cells(0).Value = strFields(0)
                         ' Hz to kHz: 14107000 shows as "14107.000". SelectRow and the
                         ' content-click handler rebuild Hz from this text.
-                        objRow.Cells(1).Value = Format(CDbl(strFields(2) / 1000), "0.000")
+                        objRow.Cells(1).Value = Format(strFields(2) / 1000, "0.000")
                         Select Case CInt(strFields(3))
                             Case 11 : objRow.Cells(2).Value = "P1"
                             Case 12 : objRow.Cells(2).Value = "P1, P2"

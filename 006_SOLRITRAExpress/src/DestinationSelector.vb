@@ -90,7 +90,7 @@ Public Class DestinationSelector
 
 
             For Each kvp As KeyValuePair(Of String, ContactEntry) In objContactEntries
-                objContact = CType(kvp.Value, ContactEntry)
+                objContact = kvp.Value
                 ' Entries without "@" are always listed. Entries with "@" are listed only outside
                 ' peer-to-peer mode, so peer-to-peer shows callsigns only.
                 If objContact.strContact.IndexOf("@") = -1 Or (Not blnP2P And (objContact.strContact.IndexOf("@") <> -1)) Then ' Only display callsigns in peer-to-peer mode

@@ -324,7 +324,7 @@ Public Class DialogFormDataSummary
 
 		' With no values this is 0.0 / 0, which yields NaN rather than throwing. The count test
 		' below keeps it from being shown.
-		dblAverage = CDbl(dblSum / intCount)
+		dblAverage = dblSum / intCount
 		If intCount > 0 Then
 			' The average gets two more decimals than the most precise value. For example, 2.5 and
 			' 3.25 give min and max at 2 places and the average at 4.

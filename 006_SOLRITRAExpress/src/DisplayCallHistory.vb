@@ -140,18 +140,18 @@ Public Class DisplayCallHistory
                 If arrDat.Count >= 8 Then
                     '   Build a channel and stats entry
                     objChanStats = New ChannelStats
-                    objChanStats.strCallsign = CStr(arrDat(0))
+                    objChanStats.strCallsign = arrDat(0)
                     objChanStats.intFrequency = CInt(arrDat(1))
                     objChanStats.intNumSuccess = CInt(arrDat(2))
                     objChanStats.intNumFail = CInt(arrDat(3))
-                    objChanStats.dttLastCall = ParseNetworkDate(CStr(arrDat(4)), #1/1/1990#, "")
-                    objChanStats.dttLastSuccess = ParseNetworkDate(CStr(arrDat(5)), #1/1/1990#, "")
-                    objChanStats.dttLastFail = ParseNetworkDate(CStr(arrDat(6)), #1/1/1990#, "")
-                    objChanStats.dblConnectionSpeed = ConvertStringToDouble(CStr(arrDat(7)), "")
+                    objChanStats.dttLastCall = ParseNetworkDate(arrDat(4), #1/1/1990#, "")
+                    objChanStats.dttLastSuccess = ParseNetworkDate(arrDat(5), #1/1/1990#, "")
+                    objChanStats.dttLastFail = ParseNetworkDate(arrDat(6), #1/1/1990#, "")
+                    objChanStats.dblConnectionSpeed = ConvertStringToDouble(arrDat(7), "")
                     If arrDat.Count >= 10 Then
                         '   SNR data exists
                         objChanStats.intSNRcount = CInt(arrDat(8))
-                        objChanStats.dblSNRtotal = ConvertStringToDouble(CStr(arrDat(9)), "")
+                        objChanStats.dblSNRtotal = ConvertStringToDouble(arrDat(9), "")
                     End If
                     Dim strKey As String = objChanStats.strCallsign
                     ' Key is the callsign alone, or callsign and frequency such as

@@ -822,7 +822,7 @@ Partial Public Module Globals
     Public Function FormatDate(ByVal dttDate As Date) As String
 
         If dttDate = New Date Then Return "(never)"
-        Return CStr(Format(dttDate, "yyyy\/MM\/dd HH\:mm"))
+        Return Format(dttDate, "yyyy\/MM\/dd HH\:mm")
 
     End Function
 
@@ -833,7 +833,7 @@ Partial Public Module Globals
         ' The value is converted only when blnTimeLocal is True. ToLocalTime treats a value of
         ' Unspecified kind as UTC.
         If blnTimeLocal Then dttDate = dttDate.ToLocalTime
-        Return CStr(Format(dttDate, "yyyy\/MM\/dd HH\:mm"))
+        Return Format(dttDate, "yyyy\/MM\/dd HH\:mm")
 
     End Function
 
@@ -849,9 +849,9 @@ Partial Public Module Globals
         If dttDate = New Date Then
             Return "(never)"
         ElseIf blnSeconds Then
-            Return CStr(Format(dttDate, "yyyy-MM-dd HH\:mm\:ss"))
+            Return Format(dttDate, "yyyy-MM-dd HH\:mm\:ss")
         Else
-            Return CStr(Format(dttDate, "yyyy-MM-dd HH\:mm"))
+            Return Format(dttDate, "yyyy-MM-dd HH\:mm")
         End If
 
     End Function

@@ -118,7 +118,7 @@ Partial Public Module Globals
             Select Case element
                 ' The backslash is doubled before anything else, because it is the escape
                 ' character itself.
-                Case CStr("\")
+                Case "\"
                     objBuilder.Append("\\")  ' SQL
                 Case "'"c
                     objBuilder.Append("\'")  ' SQL
@@ -518,7 +518,7 @@ Partial Public Module Globals
             ' Each two-character slice is parsed as hex in either letter case. For example, "0AFF"
             ' gives bytes 10 and 255. A pair that is not hex throws, and this method does not
             ' catch it.
-            bytes(i) = CByte(Byte.Parse(hex, Globalization.NumberStyles.HexNumber, System.Globalization.CultureInfo.InvariantCulture))
+            bytes(i) = Byte.Parse(hex, Globalization.NumberStyles.HexNumber, System.Globalization.CultureInfo.InvariantCulture)
         Next
         Return bytes
     End Function

@@ -70,7 +70,7 @@ Partial Public Module Globals
 
     Public Function FormatDateEx(ByVal dttDate As Date) As String
         If dttDate = New Date Then Return "(never)"
-        Return CStr(Format(dttDate, "yyyy\/MM\/dd HH\:mm\:ss"))
+        Return Format(dttDate, "yyyy\/MM\/dd HH\:mm\:ss")
     End Function
 
     Public Sub FormDataDebug(strText As String)

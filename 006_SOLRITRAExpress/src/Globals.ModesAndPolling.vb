@@ -505,7 +505,7 @@ Partial Public Module Globals
                 ' optional. A non-numeric flags field throws outside the Try and is not caught in
                 ' this function.
                 aryFields = strLine.Split("|"c)
-                strCallsign = CStr(aryFields(0))
+                strCallsign = aryFields(0)
                 objMPS.strCallsign = strCallsign
                 If aryFields.Length >= 2 Then
                     objMPS.strGridSquare = aryFields(1)
