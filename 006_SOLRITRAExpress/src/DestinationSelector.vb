@@ -208,7 +208,6 @@ Public Class DestinationSelector
         'This method takes a ContactEntry object and returns a ListView object.
 
         Dim strData(-1) As String
-        Dim liEntry As New ListViewItem
         ReDim strData(3)
 
         strData(0) = "Contact"
@@ -216,8 +215,7 @@ Public Class DestinationSelector
         strData(2) = objContact.strContact
         strData(3) = objContact.strNotes
         If strData(1) = "" Then strData(1) = strData(2)
-        liEntry = New ListViewItem(strData)
-        Return liEntry
+        Return New ListViewItem(strData)
 
     End Function
 
@@ -225,15 +223,13 @@ Public Class DestinationSelector
         'This method takes a group name and address and returns a ListView object.
 
         Dim strData(-1) As String
-        Dim liEntry As New ListViewItem
         ReDim strData(3)
 
         strData(0) = "Group"
         strData(1) = strGroupName
         strData(2) = strAddress
         strData(3) = "(Group address)"
-        liEntry = New ListViewItem(strData)
-        Return liEntry
+        Return New ListViewItem(strData)
 
     End Function
 

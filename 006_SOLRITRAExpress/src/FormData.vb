@@ -487,8 +487,6 @@ Public Class FormData
         ' ----- This routine takes a FormSet filter selections and stores them
         ' -----   as a FilterSet record
 
-        Dim strReply As String
-
         If Not IsFilterName(strFilterName) Then Return ""
 
         ' ----- We need to add a record to the filter records
@@ -555,9 +553,7 @@ Public Class FormData
         End If
 
         ' The whole list is rewritten, so the JSON file always mirrors lstFilterSet.
-        strReply = WriteFilterFile(objFormSet)
-
-        Return strReply
+        Return WriteFilterFile(objFormSet)
 
     End Function
     ''' <summary>

@@ -240,11 +240,7 @@ Partial Public Module Globals
     ''' </summary>
     Public Function LookupChannelRangeMiles(strCallsign As String) As Integer
 
-        Dim intResult As Integer
-
-        intResult = CInt(LookupChannelRangeDouble(strCallsign) * dblKmToMiles)
-
-        Return intResult
+        Return CInt(LookupChannelRangeDouble(strCallsign) * dblKmToMiles)
 
     End Function
 
@@ -253,11 +249,7 @@ Partial Public Module Globals
     ''' </summary>
     Public Function LookupChannelRange(strCallsign As String) As Integer
 
-        Dim intResult As Integer
-
-        intResult = CInt(LookupChannelRangeDouble(strCallsign))
-
-        Return intResult
+        Return CInt(LookupChannelRangeDouble(strCallsign))
 
     End Function
 

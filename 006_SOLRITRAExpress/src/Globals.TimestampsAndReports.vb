@@ -382,9 +382,8 @@ Partial Public Module Globals
         Dim utf8 As New UTF8Encoding(True)
 
         Dim utf8Bytes As Byte() = utf8.GetBytes(str)
-        Dim strX As String = utf8.GetString(utf8Bytes)
 
-        Return strX
+        Return utf8.GetString(utf8Bytes)
 
     End Function
     ''' <summary>

@@ -227,7 +227,6 @@ Public Class InstallPatches
 
     Private Function UpdateTargetFiles(ByVal strAppPath As String, ByVal strSourcePath As String) As Boolean
         Dim objFileSystemEntries As New List(Of FileTarget)
-        Dim blnStatus As Boolean
         Dim blnGoError As Boolean = False
         Dim strFiles() As String = IO.Directory.GetFiles(strSourcePath)
 
@@ -322,8 +321,7 @@ Public Class InstallPatches
 
         ' Remove the Patches folder and files it contains
         RemovePatchesFolder(strPatchesPath)
-        blnStatus = Not (blnGoError)
-        Return blnStatus
+        Return Not (blnGoError)
     End Function
 
     Private Sub RemovePatchesFolder(ByVal strFolder As String)
