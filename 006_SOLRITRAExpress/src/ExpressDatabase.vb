@@ -1224,7 +1224,7 @@ Public Class ExpressDatabase
 
             If dicRegister.ContainsKey(strMessageId) Then
                 Try
-                    Return (dicRegister(strMessageId).Flags And 1) <> 0
+                    Return (dicRegister(strMessageId).Flags And RegisterEntry.reSentAck) <> 0
                 Catch
                     Exceptions("[ExpressDatabase.SentAck] " + Err.Description, True)
                     Exceptions("[ExpressDatabase.SendAck] " + strMessageId, True)
@@ -1256,12 +1256,12 @@ Public Class ExpressDatabase
             If dicRegister.ContainsKey(strMessageId) Then
                 Try
                     If blnSentAck Then
-                        intSent = 1
+                        intSent = RegisterEntry.reSentAck
                     End If
 
                     Dim objReg As RegisterEntry = dicRegister(strMessageId)
-                    If (objReg.Flags And 1) <> intSent Then
-                        objReg.Flags = (objReg.Flags And Not 1) Or intSent
+                    If (objReg.Flags And RegisterEntry.reSentAck) <> intSent Then
+                        objReg.Flags = (objReg.Flags And Not RegisterEntry.reSentAck) Or intSent
                         dicRegister.Remove(strMessageId)
                         dicRegister.Add(strMessageId, objReg)
                         blnNeedRegistryWrite = True
@@ -1289,7 +1289,7 @@ Public Class ExpressDatabase
 
             If dicRegister.ContainsKey(strMessageId) Then
                 Try
-                    Return (dicRegister(strMessageId).Flags And 2) <> 0
+                    Return (dicRegister(strMessageId).Flags And RegisterEntry.reUploadedToLog) <> 0
                 Catch
                     Exceptions("[ExpressDatabase.MessageUploadedToLog] " + Err.Description, True)
                     Exceptions("[ExpressDatabase.MessageUploadedToLog] " + strMessageId, True)
@@ -1320,11 +1320,11 @@ Public Class ExpressDatabase
 
             If dicRegister.ContainsKey(strMessageId) Then
                 Try
-                    If blnUploadedToLog Then intUploaded = 2
+                    If blnUploadedToLog Then intUploaded = RegisterEntry.reUploadedToLog
 
                     Dim objReg As RegisterEntry = dicRegister(strMessageId)
-                    If (objReg.Flags And 2) <> intUploaded Then
-                        objReg.Flags = (objReg.Flags And Not 2) Or intUploaded
+                    If (objReg.Flags And RegisterEntry.reUploadedToLog) <> intUploaded Then
+                        objReg.Flags = (objReg.Flags And Not RegisterEntry.reUploadedToLog) Or intUploaded
                         dicRegister.Remove(strMessageId)
                         dicRegister.Add(strMessageId, objReg)
                         blnNeedRegistryWrite = True
@@ -1916,7 +1916,7 @@ Public Class ExpressDatabase
                     Dim objEntry As RegisterEntry = objItem.Value
 
                     If objEntry.PeerToPeer = "True" Or objEntry.RoutingFlag = "R" Or objEntry.RoutingFlag = "L" Then
-                        If Not objEntry.EventAction = "" And (objEntry.Flags And 2) = 0 Then
+                        If Not objEntry.EventAction = "" And (objEntry.Flags And RegisterEntry.reUploadedToLog) = 0 Then
                             Dim dblAgeDays As Double = (Date.UtcNow - CDate(objEntry.Time)).TotalDays
                             Dim intSize As Integer = Convert.ToInt32(objEntry.CSize)
                             If dblAgeDays < 20.0 And intSize < 100000 Then
