@@ -809,7 +809,7 @@ Public Class HFChannelSelector
 
     End Sub
 
-    Private Sub mnuSSN_Click(sender As Object, e As EventArgs) Handles mnuSFI.Click
+    Private Sub mnuSFI_Click(sender As Object, e As EventArgs) Handles mnuSFI.Click
 
         Dim strErrorMessage As String
         Dim strUserValue As String

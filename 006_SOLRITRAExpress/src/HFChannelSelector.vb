@@ -907,7 +907,7 @@ Public Class HFChannelSelector
     ''' with no change. Non-numeric text keeps the old intSFI but still writes it and recomputes. A
     ''' number from 1 to 300 is stored; 0 or any other number keeps the current estimate.
     ''' </summary>
-    Private Sub mnuSSN_Click(sender As Object, e As EventArgs) Handles mnuSFI.Click
+    Private Sub mnuSFI_Click(sender As Object, e As EventArgs) Handles mnuSFI.Click
         '
         ' Allow the user to configure the current SFI
         '
