@@ -786,18 +786,18 @@ Public Class BestChannel
     ''' </summary>
     Public Function SelectAutoSolritraAndFrequency(Optional intStartIndex As Integer = 0) As HFChannel
         Dim intMaxQuality As Integer = 0
-        Dim intMaxChanne As HFChannel = Nothing
+        Dim stcMaxChannel As HFChannel = Nothing
         For I As Integer = intStartIndex To intNumChannels - 1
             Dim stcChannel As HFChannel = aryHFChannels(I)
             If IsViableChannel(stcChannel, True, True) Then
                 If stcChannel.PathQuality > intMaxQuality Then
-                    intMaxChanne = stcChannel
+                    stcMaxChannel = stcChannel
                     intMaxQuality = stcChannel.PathQuality
-                    intMaxChanne.ChannelIndex = I
+                    stcMaxChannel.ChannelIndex = I
                 End If
             End If
         Next
-        Return intMaxChanne
+        Return stcMaxChannel
     End Function
 
     ''' <summary>
@@ -806,17 +806,17 @@ Public Class BestChannel
     ''' </summary>
     Private Function SelectAutoFrequency(strCallsign As String) As HFChannel
         Dim intMaxQuality As Integer = 0
-        Dim intMaxChanne As HFChannel = Nothing
+        Dim stcMaxChannel As HFChannel = Nothing
         For I As Integer = 0 To intNumChannels - 1
             Dim stcChannel As HFChannel = aryHFChannels(I)
             If stcChannel.Callsign = strCallsign AndAlso IsViableChannel(stcChannel, True, False) Then
                 If stcChannel.PathQuality > intMaxQuality Then
-                    intMaxChanne = stcChannel
+                    stcMaxChannel = stcChannel
                     intMaxQuality = stcChannel.PathQuality
                 End If
             End If
         Next
-        Return intMaxChanne
+        Return stcMaxChannel
     End Function
     ''' <summary>
     ''' Blocks while pumping messages, the same way LoadChannels does, until LoadChannelStatsThread

@@ -330,9 +330,9 @@ Partial Public Module Globals
 
             ' The fixed-width yyyyMMddHHmmss prefix makes a plain string sort chronological. Files
             ' created in the same second are then ordered by path.
-            Dim dttCreated2 As String = dttCreated.ToString("yyyyMMddHHmmss")
+            Dim strCreated As String = dttCreated.ToString("yyyyMMddHHmmss")
 
-            lstFiles.Add(dttCreated2 & "|" & objFile.FullName)
+            lstFiles.Add(strCreated & "|" & objFile.FullName)
 
         Next objFile
 

@@ -158,32 +158,32 @@ Partial Public Module Globals
 
         ' Two parts mean degrees-minutes, three mean degrees-minutes-seconds; anything else
         ' returns 360.
-        Dim intParts As String() = strLat.Trim.Split("-"c)
-        If intParts.Length < 2 Or intParts.Count > 3 Then
+        Dim strParts As String() = strLat.Trim.Split("-"c)
+        If strParts.Length < 2 Or strParts.Count > 3 Then
             Return 360
         End If
         Try
-            Dim dblLatRet As Double = ConvertStringToDouble(intParts(0), "ParseLatLong longitude")
+            Dim dblLatRet As Double = ConvertStringToDouble(strParts(0), "ParseLatLong longitude")
             Dim dblMin As Double
             Dim dblSec As Double = 0
             Dim blnNeg As Boolean = False
             Dim intLen As Integer
 
-            If intParts.Length = 2 Then
+            If strParts.Length = 2 Then
 
-                intLen = intParts(1).Length
+                intLen = strParts(1).Length
                 ' The final character of the last part is always dropped as the hemisphere letter,
                 ' so that part must end with one. Under Option Compare Text this = test matches
                 ' lowercase s and w too.
-                If (intParts(1).Substring(intLen - 1, 1) = "S" _
-                    Or intParts(1).Substring(intLen - 1, 1) = "W") Then blnNeg = True
-                dblMin = ConvertStringToDouble(intParts(1).Substring(0, intLen - 1), "PositionReport Longitude minutes")
+                If (strParts(1).Substring(intLen - 1, 1) = "S" _
+                    Or strParts(1).Substring(intLen - 1, 1) = "W") Then blnNeg = True
+                dblMin = ConvertStringToDouble(strParts(1).Substring(0, intLen - 1), "PositionReport Longitude minutes")
             Else
-                dblMin = ConvertStringToDouble(intParts(1), "Position report longitude minutes 2")
-                intLen = intParts(2).Length
-                If (intParts(2).Substring(intLen - 1, 1) = "S" _
-                    Or intParts(2).Substring(intLen - 1, 1) = "W") Then blnNeg = True
-                dblSec = ConvertStringToDouble(intParts(2).Substring(0, intLen - 1), "Positionreport seconds 2")
+                dblMin = ConvertStringToDouble(strParts(1), "Position report longitude minutes 2")
+                intLen = strParts(2).Length
+                If (strParts(2).Substring(intLen - 1, 1) = "S" _
+                    Or strParts(2).Substring(intLen - 1, 1) = "W") Then blnNeg = True
+                dblSec = ConvertStringToDouble(strParts(2).Substring(0, intLen - 1), "Positionreport seconds 2")
 
             End If
             ' Example: 45-30-36S gives minutes 30+36/60 = 30.6, then 45+30.6/60 = 45.51, negated

@@ -78,9 +78,9 @@ Public Class MapRegion
         Dim intr As Integer
         Dim intt As Integer
         Dim intb As Integer
-        Dim dblResolution As String
-        dblResolution = updnResolution.Value.ToString
-        strParam = strParam & "|RES:" & dblResolution
+        Dim strResolution As String
+        strResolution = updnResolution.Value.ToString
+        strParam = strParam & "|RES:" & strResolution
         If m_StartPoint.X < m_MousePoint.X Then
             intl = m_StartPoint.X
             intr = m_MousePoint.X

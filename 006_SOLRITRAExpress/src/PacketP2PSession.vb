@@ -1073,7 +1073,7 @@ Public Class PacketP2PSession
     ' Added to shut down the modem if it was opened by the program.
     Private Sub StopKISSmodem()
         ' Check to see if still running
-        Dim strResult As Boolean = False
+        Dim blnResult As Boolean = False
         ' The process list is scanned for the saved id first, because GetProcessById throws for a
         ' process that no longer exists.
         Dim objProcesses() As System.Diagnostics.Process
@@ -1084,14 +1084,14 @@ Public Class PacketP2PSession
             objProcesses = System.Diagnostics.Process.GetProcesses
             For intI = 0 To objProcesses.Length - 1
                 If objProcesses(intI).Id = intTNCProcessId Then
-                    strResult = True
+                    blnResult = True
                     Exit For
                 End If
             Next
             ' After Kill, exit is checked every 100 ms. The loop leaves once the count passes 150,
             ' which is 151 checks or about 15.1 seconds. The id is cleared only if exit was
             ' actually seen.
-            If strResult Then
+            If blnResult Then
                 Try
                     Dim objProcess As Process = System.Diagnostics.Process.GetProcessById(intTNCProcessId)
                     If Not objProcess Is Nothing Then
@@ -1411,10 +1411,10 @@ Public Class PacketP2PSession
         End If
 
         ' Starting from an empty array means a failed GetFiles simply leaves the combo empty.
-        Dim bytScriptFile() As String = {}
+        Dim strScriptFiles() As String = {}
         Try
             ' Get the selected login script file
-            bytScriptFile = Directory.GetFiles(strScriptsDirectory)
+            strScriptFiles = Directory.GetFiles(strScriptsDirectory)
         Catch
         End Try
 
@@ -1430,11 +1430,11 @@ Public Class PacketP2PSession
         ' For example, a folder path of length L and the file "...\Scripts_P2P\Relay.txt" give
         ' Substring(L, index - L), which is "Relay". Files without ".txt" are skipped. IndexOf
         ' finds the first ".txt", so "Relay.txt.bak" is listed as "Relay".
-        For Each bytConnectScriptFile In bytScriptFile
+        For Each strConnectScriptFile In strScriptFiles
             Dim intStart As Integer = strScriptsDirectory.Length
-            Dim intTxt As Integer = bytConnectScriptFile.IndexOf(".txt")
+            Dim intTxt As Integer = strConnectScriptFile.IndexOf(".txt")
             If intTxt > 0 Then
-                Dim strScriptName As String = bytConnectScriptFile.Substring(intStart, intTxt - intStart)
+                Dim strScriptName As String = strConnectScriptFile.Substring(intStart, intTxt - intStart)
                 cmbConnectScript.Items.Add(strScriptName)
                 ' If the remembered name is not found, intSelection stays 0 and the first listed
                 ' script is shown.

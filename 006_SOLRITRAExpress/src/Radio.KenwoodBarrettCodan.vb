@@ -196,7 +196,7 @@ Partial Public Class Radio
         Dim strReceiverCommand As String
         ' Declared as String despite its prefix; it holds the channel text "9999" that is inserted
         ' into the PC and XC commands.
-        Dim intReceiver As String
+        Dim strReceiver As String
         Dim strFrequencyCommand As String
 
         If blnLogRadioCommands Then
@@ -220,9 +220,9 @@ Partial Public Class Radio
 
         SendASCIICommand("XOY" & vbCr, 50, "", Nothing)
 
-        intReceiver = "9999"
+        strReceiver = "9999"
         ' Produces "PC9999L099" followed by a carriage return.
-        strReceiverCommand = "PC" & intReceiver & "L099" & vbCr
+        strReceiverCommand = "PC" & strReceiver & "L099" & vbCr
         SendASCIICommand(strReceiverCommand, 50, "", Nothing)
 
         'the following duplicates the "######" VFO A displayed to the user
@@ -230,13 +230,13 @@ Partial Public Class Radio
 
         ' Receive and transmit get the same eight-digit frequency, for example
         ' "PC9999R14103500T14103500ZNSNBU" for 14105000 Hz with a 1500 Hz offset.
-        strFrequencyCommand = "PC" & intReceiver & "R" & strFrequency & "T" & strFrequency & "ZNSNBU" & vbCr
+        strFrequencyCommand = "PC" & strReceiver & "R" & strFrequency & "T" & strFrequency & "ZNSNBU" & vbCr
 
         SendASCIICommand(strFrequencyCommand, 50, "", Nothing)
 
 
         ' Sent last, after the channel and frequency commands.
-        SendASCIICommand("XC" & intReceiver & vbCr, 50, "", Nothing)
+        SendASCIICommand("XC" & strReceiver & vbCr, 50, "", Nothing)
 
     End Sub
 

@@ -109,10 +109,10 @@ Partial Public Class TwArdopSession
     ''' </summary>
     Private Sub OnFrameDataReceived(s As Object, e As System.IO.Ports.SerialDataReceivedEventArgs) Handles objSerialPort.DataReceived
 
-        ' bytBuffer is a byte count used as the read offset and starts at zero on every event, so
+        ' intReadOffset is a byte count used as the read offset and starts at zero on every event, so
         ' each chunk is handled alone. A frame split across events is carried over by
         ' AssembleReceivedHostFrame's static state, not here.
-        Dim bytBuffer As Integer = 0
+        Dim intReadOffset As Integer = 0
 
         Dim intLen As Integer
         Dim intBytesRead As Integer
@@ -127,13 +127,13 @@ Partial Public Class TwArdopSession
         End Try
 
         'resize array to acommodate new bytes
-        ReDim Preserve bytInbound(bytBuffer + intLen - 1)
+        ReDim Preserve bytInbound(intReadOffset + intLen - 1)
 
         ' Read may return fewer bytes than BytesToRead reported; the check below drops the whole
         ' chunk in that case.
         Try
             'read odd bytes there
-            intBytesRead = objSerialPort.Read(bytInbound, bytBuffer, intLen)
+            intBytesRead = objSerialPort.Read(bytInbound, intReadOffset, intLen)
         Catch
             Globals.Exceptions("[TwArdopSession.OnFrameDataReceived] Error reading serial data: " & Err.Description, False)
             Globals.ArdopLog("[OnFrameDataReceived B] " & Err.Description, True)
@@ -145,10 +145,10 @@ Partial Public Class TwArdopSession
             Exit Sub
         End If
 
-        bytBuffer = bytBuffer + intBytesRead
+        intReadOffset = intReadOffset + intBytesRead
 
         ' An event that produced no bytes ends here, before blnInputReceived is set.
-        If bytBuffer <= 0 Then Exit Sub
+        If intReadOffset <= 0 Then Exit Sub
 
         ' The string form is used only by the FAULT check on the non-host path.
         Dim strInput As String = Globals.ByteArrayToString(bytInbound)
