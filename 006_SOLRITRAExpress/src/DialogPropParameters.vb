@@ -32,8 +32,15 @@ Public Class DialogPropParameters
     End Sub
 
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
-        ' CInt throws on an empty or non-numeric field and rounds halves to even ("70.5" becomes
-        ' 70); values converted before a failing field have already replaced their globals.
+        ' An empty or non-numeric whole-number field keeps the dialog open with nothing saved.
+        ' CInt rounds halves to even ("70.5" becomes 70).
+        For Each txtField As TextBox In {txtRFPower, txtManmadeNoise, txtMinQualityYellow, txtMinQualityGreen, txtSFIdelta}
+            If Not IsNumeric(txtField.Text.Trim) Then
+                MessageBox.Show("Not a numeric value", "Bad value", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                txtField.Focus()
+                Return
+            End If
+        Next
         intRFpower = CInt(txtRFPower.Text.Trim)
         dblMinAngle = ConvertStringToDouble(txtMinAngle.Text.Trim, "")
         dblMultipathDelay = ConvertStringToDouble(txtMultipathDelay.Text.Trim, "")

@@ -200,4 +200,44 @@ Public Class MainJobsTests
         Assert.True(objExpressDatabase.IsMIDInFolder(strId, "Saved Items"))
     End Sub
 
+    ' Propagation parameters saved with a whole-number field emptied: the dialog stays open and
+    ' neither the globals nor the settings file change.
+    <Fact>
+    Public Sub PropagationParametersWithAnEmptyFieldSaveNothing()
+        intRFpower = 50
+        Dim objError As Exception = Nothing
+        Dim blnStayedOpen As Boolean
+        Dim tmrDialog As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler tmrDialog.Tick, Sub()
+                                       Dim dlgProp As DialogPropParameters = System.Windows.Forms.Application.OpenForms.OfType(Of DialogPropParameters).FirstOrDefault
+                                       If dlgProp Is Nothing Then Return
+                                       tmrDialog.Stop()
+                                       dlgProp.txtRFPower.Text = "75"
+                                       dlgProp.txtManmadeNoise.Text = ""
+                                       ' The refusal shows a message box; close it as soon as it appears
+                                       Dim tmrClose As New System.Windows.Forms.Timer With {.Interval = 200}
+                                       AddHandler tmrClose.Tick, Sub()
+                                                                     For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
+                                                                         If frmOpen IsNot dlgProp AndAlso frmOpen IsNot frmMain Then frmOpen.Close()
+                                                                     Next
+                                                                 End Sub
+                                       tmrClose.Start()
+                                       Try
+                                           dlgProp.btnSave.PerformClick()
+                                       Catch ex As Exception
+                                           objError = ex
+                                       End Try
+                                       tmrClose.Stop()
+                                       blnStayedOpen = dlgProp.Visible
+                                       dlgProp.Close()
+                                   End Sub
+        tmrDialog.Start()
+        frmMain.mnuSetPropParameters.PerformClick()
+
+        Assert.Null(objError)
+        Assert.True(blnStayedOpen)
+        Assert.Equal(50, intRFpower)
+        Assert.Equal(-1, objINIFile.GetInteger("Propagation", "Power", -1))
+    End Sub
+
 End Class
