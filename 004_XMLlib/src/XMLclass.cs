@@ -44,7 +44,7 @@ namespace XMLlib
                 }
                 catch
                 {
-                    continue;
+                    return null;
                 }
                 if (!blnRead)
                 {
@@ -136,7 +136,7 @@ namespace XMLlib
                 }
                 catch
                 {
-                    blnRead = false;
+                    return null;
                 }
                 if (!blnRead)
                 {

@@ -42,4 +42,11 @@ public class XMLclassTests
         Assert.Equal(2, objRoot.lstElements.Count);
         Assert.Equal("Hello", objRoot.ValueOf("subject"));
     }
+
+    // XML cut short gives no tree, which callers report as a bad file.
+    [Fact]
+    public void TruncatedXmlGivesNoTree()
+    {
+        Assert.Null(new XMLclass().Parse("<a><n>x</n><b>"));
+    }
 }
