@@ -222,7 +222,9 @@ Public Class DialogAutoPoll
 
     End Function
 
-    Private Sub dgvChannels_CellContentDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvChannels.CellContentDoubleClick
+    ' Not wired to CellContentDoubleClick: a double-click on the content also raises CellDoubleClick,
+    ' which opens the entry already.
+    Private Sub dgvChannels_CellContentDoubleClick(sender As Object, e As DataGridViewCellEventArgs)
 
         Select Case e.RowIndex
             Case -1
