@@ -440,9 +440,8 @@ Public Class TelnetIridiumGoSession
 L0:
         If objTCPPort Is Nothing Then Exit Sub
 
-        ' Static, so the 40-try limit is counted across all calls of this method rather than per
-        ' frame.
-        Static intTries As Integer
+        ' Counts the tries of this frame; Resume keeps the count, and each call starts at 0.
+        Dim intTries As Integer
         ' Any error other than would-block, or one after 40 tries, falls out of the handler and
         ' the frame is dropped without notice.
         If intTries < 40 And Err.Description.StartsWith("Operation would block") Then
