@@ -149,9 +149,9 @@ Public Class PacketTimewave
             objSerial = New SerialPort
 
             AddHandler objSerial.DataReceived, AddressOf DataReceivedEvent
-            objSerial.PortName = strPacketTNCSerialPort
+            objSerial.PortName = strserialport
             objSerial.ReceivedBytesThreshold = 1
-            objSerial.BaudRate = intPacketSerialPortBaud
+            objSerial.BaudRate = intserialbaud
             objSerial.DataBits = 8
             objSerial.StopBits = IO.Ports.StopBits.One
             objSerial.Parity = IO.Ports.Parity.None

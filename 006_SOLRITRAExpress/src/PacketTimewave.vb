@@ -263,9 +263,9 @@ Public Class PacketTimewave
             ' The handler is attached before Open so no received byte is missed.
             ' ReceivedBytesThreshold of 1 raises the event for every arriving byte.
             AddHandler objSerial.DataReceived, AddressOf DataReceivedEvent
-            objSerial.PortName = strPacketTNCSerialPort
+            objSerial.PortName = strserialport
             ' ReceivedBytesThreshold stays at its default of 1: Mono's setter throws.
-            objSerial.BaudRate = intPacketSerialPortBaud
+            objSerial.BaudRate = intserialbaud
             objSerial.DataBits = 8
             objSerial.StopBits = StopBits.One
             objSerial.Parity = Parity.None
