@@ -43,6 +43,19 @@ Public Class MainJobsTests
         Return objMessage.MessageId
     End Function
 
+    ' The refusal shows a message box over dlgRefusing; close it as soon as it appears. Stop the
+    ' timer returned once the refusal is over.
+    Private Function CloseMessageBoxesOf(dlgRefusing As System.Windows.Forms.Form) As System.Windows.Forms.Timer
+        Dim tmrClose As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler tmrClose.Tick, Sub()
+                                      For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
+                                          If frmOpen IsNot dlgRefusing AndAlso frmOpen IsNot frmMain Then frmOpen.Close()
+                                      Next
+                                  End Sub
+        tmrClose.Start()
+        Return tmrClose
+    End Function
+
     Private Sub SelectOnly(strMessageId As String)
         Dim grdList As System.Windows.Forms.DataGridView = FindControl(Of System.Windows.Forms.DataGridView)("grdMessageList")
         For Each objRow As System.Windows.Forms.DataGridViewRow In grdList.Rows
@@ -151,18 +164,7 @@ Public Class MainJobsTests
                 Exit For
             End If
         Next
-        ' The refusal shows a message box; close it as soon as it appears
-        Dim tmrClose As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler tmrClose.Tick, Sub()
-                                      Dim lstOpen As New List(Of System.Windows.Forms.Form)
-                                      For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
-                                          If frmOpen IsNot dlgSetup AndAlso frmOpen IsNot frmMain Then lstOpen.Add(frmOpen)
-                                      Next
-                                      For Each frmOpen As System.Windows.Forms.Form In lstOpen
-                                          frmOpen.Close()
-                                      Next
-                                  End Sub
-        tmrClose.Start()
+        Dim tmrClose As System.Windows.Forms.Timer = CloseMessageBoxesOf(dlgSetup)
         strMyCallsign = "N0CALL"
         dlgSetup.AcceptButton.PerformClick()
         tmrClose.Stop()
@@ -214,14 +216,7 @@ Public Class MainJobsTests
                                        tmrDialog.Stop()
                                        dlgProp.txtRFPower.Text = "75"
                                        dlgProp.txtManmadeNoise.Text = ""
-                                       ' The refusal shows a message box; close it as soon as it appears
-                                       Dim tmrClose As New System.Windows.Forms.Timer With {.Interval = 200}
-                                       AddHandler tmrClose.Tick, Sub()
-                                                                     For Each frmOpen As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
-                                                                         If frmOpen IsNot dlgProp AndAlso frmOpen IsNot frmMain Then frmOpen.Close()
-                                                                     Next
-                                                                 End Sub
-                                       tmrClose.Start()
+                                       Dim tmrClose As System.Windows.Forms.Timer = CloseMessageBoxesOf(dlgProp)
                                        Try
                                            dlgProp.btnSave.PerformClick()
                                        Catch ex As Exception
